@@ -1,0 +1,4 @@
+Partial Public Class frmDTransVal
+    Inherits TeldaRix.frmDataGridEditorBasic
+
+End Class

@@ -1,0 +1,14 @@
+''' <summary>
+''' Module members can be used unqualified wherever TeldaRix is imported.
+''' </summary>
+Public Module IXLAROUnivConst
+
+#Region "Universal Constants"
+    ''' <summary>
+    ''' Constant: conDummyTestConstant
+    ''' </summary>
+    Public Const conDummyTestConstant As String = "Dummy"
+
+#End Region
+
+End Module

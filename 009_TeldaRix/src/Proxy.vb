@@ -1,0 +1,61 @@
+Option Explicit On
+Option Strict On
+
+Imports System.Net
+Imports System.Windows.Forms
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' Holds proxy settings; GetProxyObject turns them into an IWebProxy.
+''' </summary>
+<ComClass()>
+<ComVisible(True)>
+Public Class Proxy
+
+    Public Property ProxyMode As clsWebClient.ProxyModeEnum = clsWebClient.ProxyModeEnum.noProxy
+
+    Public Property ProxyParameters As ProxyParameters
+
+    ''' <summary>
+    ''' COM clients create the class through this parameterless constructor, so it leaves
+    ''' ProxyParameters non-null for GetProxyObject.
+    ''' </summary>
+    Public Sub New()
+        ProxyMode = clsWebClient.ProxyModeEnum.noProxy
+        ProxyParameters = New ProxyParameters
+    End Sub
+    Public Sub New(proxyMode As clsWebClient.ProxyModeEnum, proxyParameters As ProxyParameters)
+        Me.ProxyMode = proxyMode
+        Me.ProxyParameters = proxyParameters
+    End Sub
+
+
+    Public Function GetProxyObject() As IWebProxy
+        ' Only a starting value; every branch below replaces it.
+        Dim p As IWebProxy = New WebProxy
+        Select Case Me.ProxyMode
+            Case clsWebClient.ProxyModeEnum.noProxy
+                p = WebRequest.GetSystemWebProxy
+            Case clsWebClient.ProxyModeEnum.useSettingsFromIE
+                p = WebRequest.GetSystemWebProxy
+            Case clsWebClient.ProxyModeEnum.useGivenParameters
+                Dim net As WebProxy
+                ' Unlike CreateProxyObj, a port of 0 here means the address is used alone.
+                If Me.ProxyParameters.Port > 0 Then
+                    net = New WebProxy(Me.ProxyParameters.Address, Me.ProxyParameters.Port)
+                Else
+                    net = New WebProxy(Me.ProxyParameters.Address)
+                End If
+                ' Credentials are attached even when the user name is empty.
+                net.Credentials = New NetworkCredential(Me.ProxyParameters.UserName,
+                                                        Me.ProxyParameters.UserPwd)
+                p = net
+            Case Else
+                ' Unknown modes fall back to the system proxy rather than Nothing.
+                p = WebRequest.GetSystemWebProxy
+        End Select
+        Return p
+    End Function
+
+
+End Class

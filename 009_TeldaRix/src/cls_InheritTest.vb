@@ -1,0 +1,18 @@
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' No automatic class interface; COM clients use the interface that ComClass generates.
+''' </summary>
+<ClassInterface(ClassInterfaceType.None)>
+<ComClass()>
+<ComVisible(True)>
+Public Class cls_InheritTest
+    Inherits Stopwatch
+
+
+    Public Sub Dummy()
+
+    End Sub
+
+
+End Class
