@@ -623,13 +623,13 @@ Public Class clsFiveRxSendDocBuilder
     End Function
 
     ''' <summary>
-    ''' GKV and KVH both map to "GKV". Any other type gives an empty string, and rTyp is still
+    ''' GKV and GKV_SprechBed both map to "GKV". Any other type gives an empty string, and rTyp is still
     ''' written.
     ''' </summary>
     Friend Shared Function GetGKV_PKV_FromRezTypID(ByVal intRezTypID As RezTypEnum) As String
         Try
             Select Case intRezTypID
-                Case RezTypEnum.rezTypID_GKV, RezTypEnum.rezTypID_KVH
+                Case RezTypEnum.rezTypID_GKV, RezTypEnum.rezTypID_GKV_SprechBed
                     Return "GKV"
                 Case RezTypEnum.rezTypID_PKV
                     Return "PKV"

@@ -323,7 +323,7 @@ Public Class clsFiveRxSender
 
             If blnSendeBlockAbschliessendAlsVerarbeitetWerten = True Then
                 'Die Request XML-Datei in das Archive-Verzeichnis verschieben.
-                strMoveFilePath = clsToolsDiv.MoveFileToSubfolder(strSendFileFullName, "Archiv\" & DateTime.Now.ToString("yyyy-MM"))
+                strMoveFilePath = clsToolsDiv.MoveFileToSubfolder(strSendFileFullName, "Archiv/" & DateTime.Now.ToString("yyyy-MM"))
 
                 'Im Browser das verschobene File öffnen
                 If blnShowResultInBrowser Then
