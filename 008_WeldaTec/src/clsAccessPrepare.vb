@@ -217,12 +217,12 @@ Public Class clsAccessPrepare
 
                 ' The UPDATE runs only on columns where the count found matches.
                 If InteMatchRecord > 0 Then
-                    lstAff.Add(strTblName & ": " & strColName & "  (" & lngRecs.ToString & ")")
                     strCleanTextColumnsWhiteSpaceToDBNullSQL = "UPDATE [" & strTblName & "] SET [" & strColName _
                         & "]=NULL WHERE " & strFld
                     cmd.CommandText = strCleanTextColumnsWhiteSpaceToDBNullSQL
                     InteMatchRecord = cmd.ExecuteNonQuery
                     lngRecs += InteMatchRecord
+                    lstAff.Add(strTblName & ": " & strColName & "  (" & InteMatchRecord.ToString & ")")
                 End If
 
             Next

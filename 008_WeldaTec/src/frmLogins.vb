@@ -13,6 +13,25 @@ Public Class frmLogins
     Private conUsrLogHistDays As Integer = -180
     Private Const conSchemaName As String = "dbo"
 
+    ''' <summary>
+    ''' The connection the opener hands in: the main form's cnnSql.
+    ''' </summary>
+    Friend Property cnn As SqlConnection
+
+    ''' <summary>
+    ''' Refreshes the main form's list of the databases on the server.
+    ''' </summary>
+    Public Sub LoadDatabaseList()
+        _MainForm.ShowExistingDBList(cnn)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the server's logins.
+    ''' </summary>
+    Public Sub LoadLoginList()
+        btnShowSqlSrvLogins_Click(Me, EventArgs.Empty)
+    End Sub
+
     Protected Overrides Sub OnLoad(e As EventArgs)
         ' Precondition: the form is shown with a frm_MM as Owner. Any other owner makes this cast
         ' throw, and a missing owner leaves _MainForm as Nothing, so the next call throws.
@@ -306,8 +325,8 @@ Public Class frmLogins
     End Sub
 
     Private Sub btnSqlSrvMgmtLogins_Click(sender As Object, e As EventArgs) Handles btnSqlSrvMgmtLogins.Click
-        Dim frmLogins As New frmLoginAndPermission
-        frmLogins.Owner = Me
+        Dim frmLogins As New frmLogins
+        frmLogins.Owner = _MainForm
         ' The new form works on the main form's connection object, not a copy of its settings.
         frmLogins.cnn = _MainForm.cnnSql
         frmLogins.Show()

@@ -4,7 +4,7 @@ Imports System.Data.OleDb
 Imports System.IO
 Imports System.Reflection
 Imports TeldaRix
-Imports WAESqlSrvMgmt
+Imports IXLAROSqlSrvMgmt
 
 Public Class frmSqlSrvSetup
     Public Const conSqlSrvSetupSubDirName = "SqlSrv-Setup"
@@ -158,11 +158,11 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
             ret = RunSilentSetup(strSetupExtractDir, strSAPwd)
             If Not ret Then Return False
 
-            'WAEUpdateShare-Verzeichnis
+            'IXLAROUpdateShare-Verzeichnis
             Dim strWAEUpdateShareDir As String = ""
             ' This share folder lies under SqlSrvDB, not under FileSrv. It is created only after
             ' the installer has exited.
-            strWAEUpdateShareDir = Path.Combine(strSQLUSERDBDIR, "WAEUpdateShare")
+            strWAEUpdateShareDir = Path.Combine(strSQLUSERDBDIR, frm_MM.conIXLAROUpdShareFolderName)
             CreateDir(strWAEUpdateShareDir)
 
             Return True
@@ -525,7 +525,7 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
     Private Sub btnExtractSetupPackage_Click(sender As Object, e As EventArgs) Handles btnExtractSetupPackage.Click
         Dim strPathOut As String = ""
         ExtractSetupPackageAndCopyConfigIni(strRet_ExtractDir:=strPathOut)
-        clsToolsDiv.ShowWinExplorer(strUrl:=strPathOut)
+        clsToolsDiv.ShowWinExplorer(vInitDirOrFileToSelect:=strPathOut)
     End Sub
 
     Private Sub btnCheckFirewallState_Click(sender As Object, e As EventArgs) Handles btnCheckFirewallState.Click

@@ -17,8 +17,6 @@ Partial Public Class frm_MM
 
 #Region " --- Member-Variables ---"
 
-    Friend Property cnnSql As System.Data.SqlClient.SqlConnection
-
 #End Region 'Member-Variables
 
 
@@ -311,7 +309,7 @@ Partial Public Class frm_MM
                 Finally
                     ' The reader must be closed before oleComm runs its next command. It is closed
                     ' here even when the copy failed.
-                    If Not drRead.IsClosed Then drRead.Close()
+                    If drRead IsNot Nothing AndAlso Not drRead.IsClosed Then drRead.Close()
 
                 End Try
 

@@ -351,13 +351,13 @@ Partial Public Class frm_MM
         strSqlSrvDatabaseName = strSqlSrvDatabaseName.ToUpper
 
         Select Case strSqlSrvDatabaseName
-            Case "WAESB", "WAESBUSRLOG", "WAESECPHA"
+            Case "WAESB", "WAESBUSRLOG", "IXLAROSECPHA"
                 Return "<ACCESS_DB_PASSWORD_MAIN>"
             Case "WAEABDA"
                 Return "<ACCESS_DB_PASSWORD_ABDA>"
             Case "WAEHL7"
                 Return "" 'standard leer
-            Case "WAETOOLTBL"
+            Case "IXLAROTOOLTBL"
                 Return "<ACCESS_DB_PASSWORD_TOOLTBL>"
             Case Else
                 Return txtAccDBPassword.Text
@@ -384,13 +384,13 @@ Partial Public Class frm_MM
                 strMDBDBID = "MAINDB"
             Case "WAESBUSRLOG"
                 strMDBDBID = "USRLOG"
-            Case "WAESECPHA"
+            Case "IXLAROSECPHA"
                 strMDBDBID = "WAESECPHA"
             Case "WAEABDA"
                 strMDBDBID = "ARTSTA"
             Case "WAEHL7"
                 strMDBDBID = "HL7"
-            Case "WAETOOLTBL"
+            Case "IXLAROTOOLTBL"
                 strMDBDBID = "WAETOOLTBL"
             Case Else
                 strMDBDBID = ""
@@ -512,7 +512,7 @@ Partial Public Class frm_MM
             '-------------------------------
 
             Me.Cursor = Cursors.WaitCursor
-            frmPb.Init1(0, 100, 1, strMsgTitel, strHeadline, ShowFormMode:=1)
+            frmPb.Init1(0, 100, 1, strMsgTitel, strHeadline, intShowFormMode:=1)
             frmPb.Refresh()
 
             frmPb.AnimateBar1(100)

@@ -9,14 +9,6 @@ Partial Public Class frm_MM
 
 #Region "Members and Declarations"
 
-    Friend Property cnnSql As SqlConnection
-        Get
-            Return _cnnSql
-        End Get
-        Set(value As SqlConnection)
-            _cnnSql = value
-        End Set
-    End Property
 
 #End Region 'Members and Declarations
 
@@ -32,7 +24,7 @@ Partial Public Class frm_MM
             ' The four system databases are excluded, so only user databases are listed, sorted by
             ' name.
             strSQL = "SELECT name, create_date FROM master.sys.Databases WHERE name NOT IN ('master','model','msdb','tempdb') ORDER BY name"
-            Dim dt As DataTable = clsDataSQLTools.GetDataTableByReader(_cnnSql, strSQL)
+            Dim dt As DataTable = clsDataSQLTools.GetDataTableByReader(cnn, strSQL)
             For Each dr As DataRow In dt.Rows
                 ' Each entry is the name followed by the creation date in the current culture's
                 ' short date format.
@@ -150,7 +142,7 @@ Partial Public Class frm_MM
     ''' Owner keeps the tool window above this form. Show is modeless, so both forms stay usable.
     ''' </summary>
     Private Sub btnTools_Click(sender As Object, e As EventArgs) Handles btnTools.Click
-        Dim MgmtFrm As New frmLoginAndPermission
+        Dim MgmtFrm As New frmLogins
         MgmtFrm.Owner = Me
         CreateSqlCnn(True)
         ' The tool form gets the same SqlConnection object, not a copy. Opening or closing it

@@ -12,15 +12,6 @@ Imports IXLAROSqlSrvMgmt
 Partial Public Class frm_MM
     Inherits System.Windows.Forms.Form
 
-    Friend Property cnnSql() As SqlConnection
-        Get
-            Return _cnnSql
-        End Get
-        Set(ByVal value As SqlConnection)
-            _cnnSql = value
-        End Set
-    End Property
-
     'Wird vom Windows Form-Designer benötigt.
 
     'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
