@@ -386,9 +386,9 @@ Public Class clsCOMcnn
     Public Function GetRecAsCOMDict(ByVal SQL As String, _
         Optional ByRef strRet_ExceptionString As String = "", _
         Optional ByVal blnShowSqlInExceptionString As Boolean = False, _
-        Optional ByVal blnReThrowEx As Boolean = False) As clsCOMDictStrObj
+        Optional ByVal blnReThrowEx As Boolean = False) As clsCOMDictionary
         Dim CnnOpenRet As CnnOpenRetEnum
-        Dim dictRet As New clsCOMDictStrObj
+        Dim dictRet As New clsCOMDictionary
         Try
 
             Dim cmd As System.Data.SqlClient.SqlCommand
@@ -406,7 +406,7 @@ Public Class clsCOMcnn
                 If dt.Rows.Count > 0 Then
                     Dim row As DataRow = dt.Rows(0)
                     For Each col As DataColumn In dt.Columns
-                        dictRet.AddEntry(col.ColumnName, row.Item(col.ColumnName), False)
+                        dictRet.AddStringObjEntry(col.ColumnName, row.Item(col.ColumnName), False)
                     Next
                 End If
                 Return dictRet

@@ -5,7 +5,6 @@ Imports System.Text.RegularExpressions
 Imports System.Runtime.InteropServices
 
 <ComClass()>
-<ClassInterface(ClassInterfaceType.None)>
 <ComVisible(True)>
 Public Class clsDataGrid
 
@@ -593,7 +592,7 @@ Public Class clsDataGrid
 		' Commas are turned into semicolons, so either separator works. A numeric entry always
 		' counts as an index, so a column whose name is only digits cannot be addressed by name.
 		' Missing columns are reported one by one, and the rest are still processed.
-		For Each ColNameOrIdx In clsString.ValueListStringToList(Replace(strColNameOrIdxList, ",", ";"))
+		For Each ColNameOrIdx In clsString.ValueListStringToList(Replace(strColNameOrIdxList, ",", ";"), ";")
 			Dim vColNameOrIdx As Object
 			If IsNumeric(ColNameOrIdx) Then
 				vColNameOrIdx = Convert.ToInt32(ColNameOrIdx)
@@ -624,7 +623,7 @@ Public Class clsDataGrid
 		Dim col As DataGridViewColumn = Nothing
 		Dim fnt As System.Drawing.Font
 
-		For Each strColNameOrIdx In clsString.ValueListStringToList(Replace(strColNameOrIdxList, ",", ";"))
+		For Each strColNameOrIdx In clsString.ValueListStringToList(Replace(strColNameOrIdxList, ",", ";"), ";")
 			Dim vColNameOrIdx As Object
 			If IsNumeric(strColNameOrIdx) Then
 				vColNameOrIdx = Convert.ToInt32(strColNameOrIdx)
@@ -651,7 +650,7 @@ Public Class clsDataGrid
 	Public Shared Sub SetColumnsFormat(ByVal dgv As DataGridView, ByVal strColNameOrIdxList As String, ByVal strFormat As String)
 		Dim col As DataGridViewColumn = Nothing
 
-		For Each strColNameOrIdx In clsString.ValueListStringToList(Replace(strColNameOrIdxList, ",", ";"))
+		For Each strColNameOrIdx In clsString.ValueListStringToList(Replace(strColNameOrIdxList, ",", ";"), ";")
 			Dim vColNameOrIdx As Object
 			If IsNumeric(strColNameOrIdx) Then
 				vColNameOrIdx = Convert.ToInt32(strColNameOrIdx)

@@ -18,7 +18,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
     ''' <param name="DGV">DataGridView auf Form</param>
     ''' <param name="BndNav">BindingNavigator auf Form</param>
     ''' <param name="blnAddBndNav">True=BindingNavigator hinzufügen und Items Add, Delete etc. hinzufügen</param>
-    Sub Init(ByRef Frm As System.Windows.Forms.Form, _
+    Overloads Sub Init(ByRef Frm As System.Windows.Forms.Form, _
                 ByVal intDataBndObjType As DataBndObjTypeEnum, _
                 ByVal cnn As System.Data.Common.DbConnection, _
                 Optional ByRef DGV As System.Windows.Forms.DataGridView = Nothing, _
@@ -98,7 +98,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
         Catch ex As Exception
             ' Errors are shown in a message box and not rethrown. Fields assigned before the
             ' failing step keep their new values.
-            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.tDB_NoProtection, "", "Error-Display", True)
+            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
         End Try
 
     End Sub
@@ -133,7 +133,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
     ''' <param name="BndNav">Optionale Referenz auf BindingNavigator-Objekt</param>
     ''' <param name="blnAddBndNav">Bindnavigator hinzufügen?</param>
     ''' <returns></returns>
-    Public Function AddChildDataMgr(ByRef Frm As System.Windows.Forms.Form, _
+    Public Overloads Function AddChildDataMgr(ByRef Frm As System.Windows.Forms.Form, _
                 ByVal intDataBndObjType As DataBndObjTypeEnum, _
                 ByVal strChildTblName As String, _
                 ByVal strParentFldName As String, _
@@ -211,7 +211,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
             Return ObjChildDataMgr
 
         Catch ex As Exception
-            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.tDB_NoProtection, "", "Error-Display", True)
+            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             ' On any failure the caller gets Nothing after the error display, so the result must
             ' be checked.
             Return Nothing
@@ -329,7 +329,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
             clsDataGrid.SetColumnsBoundToFieldsReadOnly(Me.MyDataGridView, strBndPropNameList, False, 0)
 
         Catch ex As Exception
-            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.tDB_NoProtection, "", "Error-Display", True)
+            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
         End Try
     End Sub
 
@@ -401,7 +401,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
             clsWinFrmBnd.SetColumnsBoundToFieldsReadOnly(ContainerControl, strBndPropNameList, False, 0)
 
         Catch ex As Exception
-            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.tDB_NoProtection, "", "Error-Display", True)
+            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
         End Try
 
     End Sub
@@ -429,7 +429,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
             End If
 
         Catch ex As Exception
-            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.tDB_NoProtection, "", "Error-Display", True)
+            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
         End Try
     End Sub
 
@@ -460,7 +460,7 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
             End If
 
         Catch ex As Exception
-            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.tDB_NoProtection, "", "Error-Display", True)
+            Call clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.EX_EXCEPTION_WITH_STACKTRACE_MSGBOX, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
         End Try
 
     End Sub

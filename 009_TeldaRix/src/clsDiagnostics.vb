@@ -9,7 +9,6 @@ Option Explicit On
 '******************************************************************************************************************
 
 <Microsoft.VisualBasic.ComClass()>
-<Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None)>
 <Runtime.InteropServices.ComVisible(True)>
 Public Class clsDiagnostics
 

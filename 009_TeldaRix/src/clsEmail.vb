@@ -11,7 +11,6 @@ Imports System.IO
 '******************************************************************************************************************
 
 <Microsoft.VisualBasic.ComClass()>
-<Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None)>
 <System.Runtime.InteropServices.ComVisible(True)>
 Public Class clsEmail
 

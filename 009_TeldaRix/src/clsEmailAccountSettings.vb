@@ -2,7 +2,6 @@ Option Explicit On
 Option Strict On
 
 <Microsoft.VisualBasic.ComClass(), _
-Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), _
 Runtime.InteropServices.ComVisible(True)> _
 Public Class clsEmailAccountSettings
 

@@ -351,6 +351,12 @@ Public Class clsEnums
 		ThreeDigits
 		FourCharCode
 		FiveCharCode
+		''' <summary>
+		''' Names from other versions: None means NoProtection; FilesProtected (file dialogs) shows the
+		''' error without a code.
+		''' </summary>
+		None = NoProtection
+		FilesProtected = NoProtection
 	End Enum
 	'-------------------------------------------
 

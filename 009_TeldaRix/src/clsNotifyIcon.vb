@@ -2,7 +2,6 @@ Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 <ComVisible(True)>
 <ClassInterface(ClassInterfaceType.None)>
-<Microsoft.VisualBasic.ComClass()>
 Public Class clsNotifyIcon
     Implements _clsNotifyIcon
 

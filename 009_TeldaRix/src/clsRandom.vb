@@ -6,7 +6,6 @@ Imports System.Runtime.InteropServices
 
 <ComVisible(True)>
 <ClassInterface(ClassInterfaceType.None)>
-<Microsoft.VisualBasic.ComClass()>
 Public Class clsRandom
     Implements _clsRandom
     ''' <summary>

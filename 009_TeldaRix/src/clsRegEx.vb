@@ -6,7 +6,6 @@ Imports System.Text.RegularExpressions
 Imports System.Runtime.InteropServices
 <ComVisible(True)>
 <ClassInterface(ClassInterfaceType.None)>
-<Microsoft.VisualBasic.ComClass()>
 Public Class clsRegEx
     Implements _clsRegEx
     <ComVisible(True)>

@@ -12,7 +12,6 @@ Imports System.Text
 ''' COM clients only see instance members of this class. Shared helpers are marked
 ''' ComVisible(False), and the *COM instance methods forward to them.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass()>
 <ComVisible(True)>
 Public Class clsString

@@ -8,7 +8,6 @@ Imports System.Xml.Schema
 ''' Contains some demands related to Xml-Processing. Wrapper for frequently used System.Xml-Code in one common place.
 ''' Hint: Is an Early Bound COM-Class. New objects could therefore be created using the keyword "New" 
 ''' </summary>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
 <ComClass()>
 <System.Runtime.InteropServices.ComVisible(True)>
 Public Class clsXML

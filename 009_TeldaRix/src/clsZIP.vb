@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.IO.Compression ' .NET 4.5
 Imports System.Runtime.InteropServices
 
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass()>
 <ComVisible(True)>
 Public Class clsZIP

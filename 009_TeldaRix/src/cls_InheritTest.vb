@@ -3,7 +3,6 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' No automatic class interface; COM clients use the interface that ComClass generates.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass()>
 <ComVisible(True)>
 Public Class cls_InheritTest

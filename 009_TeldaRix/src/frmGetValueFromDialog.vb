@@ -684,7 +684,7 @@ Partial Public Class frmGetValueFromDialog
                 strFilterCrit &= " OR " & col.Name & strSQLWhere
             Next
             ' Every term starts with " OR ", so the leading one has to be cut off.
-            strFilterCrit = clsString.CutString(strFilterCrit, " OR ", clsEnums.CutStringLeftRightEnum.CutLeft, True)
+            strFilterCrit = clsString.CutString(strFilterCrit, " OR ", clsEnums.CutStringLeftRightEnum.CutStringLeft, True)
 
             Return strFilterCrit
 

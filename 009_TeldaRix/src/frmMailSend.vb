@@ -206,7 +206,7 @@ Public Class frmMailSend
         Dim ctrl As New clsToolsDiv
 
 
-        strNewData = clsToolsDiv.GetValueFromDialog(clsDataSQLTools.CreateCnn(FormData.SearchEmail_DBDysID, FormData.SearchEmail_CnnStr), FormData.SearchEmail_SQLSelect, "Bitte email-Adresse auswählen.", "email Auswählen", 0, Nothing, "", False, "", "", clsEnums.ShowFormMode.show_modal_without_infobox, frmGetValueFromDialog.GetValueFromDialogCreateValueListModeEnum.show_cache, False, clsErrHandler.ExHandlingModeEnum.ShowMsgAndReThrow, clsDataGrid.DataGridViewAutoSizeRowsModeEnum.None).ToString.Trim
+        strNewData = clsToolsDiv.GetValueFromDialog(clsDataSQLTools.CreateCnn(FormData.SearchEmail_DBDysID, FormData.SearchEmail_CnnStr), FormData.SearchEmail_SQLSelect, "Bitte email-Adresse auswählen.", "email Auswählen", 0, Nothing, "", False, "", "", clsEnums.ShowFormMode.showDialog, frmGetValueFromDialog.GetValueFromDialogCreateValueListModeEnum.FromSqlOnFormLoad, False, clsErrHandler.ExHandlingModeEnum.ShowMsgAndReThrow, clsDataGrid.DataGridViewAutoSizeRowsModeEnum.None).ToString.Trim
 
 
         ' Nothing was chosen, so all address fields stay unchanged.

@@ -1,6 +1,5 @@
 Namespace DAOsim
 <Microsoft.VisualBasic.ComClass(), _
-Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), _
 Runtime.InteropServices.ComVisible(True)> _
 Public Class DAOField
 

@@ -5,7 +5,6 @@ Imports TeldaRix.clsDataSQLTools
 Namespace DAOsim
 
 <Microsoft.VisualBasic.ComClass(), _
-Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), _
 Runtime.InteropServices.ComVisible(True)> _
  Public Class DAORecordset
 
@@ -327,7 +326,7 @@ Runtime.InteropServices.ComVisible(True)> _
             Dim lstColNames As List(Of String) = Nothing
             If Not String.IsNullOrEmpty(strSkipColumnNameList) Then
                 ' Commas are turned into semicolons, so either separator is accepted.
-                lstColNames = IXLAROUtils.clsString.ValueListStringToList(strSkipColumnNameList.Replace(",", ";"), ";", True, False, False)
+                lstColNames = clsString.ValueListStringToList(strSkipColumnNameList.Replace(",", ";"), ";", True, False, False)
             End If
             clsDataSQLTools.SaveDataTableToDB(_cnn, _dt, intDataPerm, _
                             _strTblName, _strPrimKeyFldNames, _InsertRecPrimKeyMode, _
