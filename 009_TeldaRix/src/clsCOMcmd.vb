@@ -343,8 +343,8 @@ Public Class clsCOMcmd
     <ComVisible(True)>
     Function ExecuteReader() As DbDataReader
         Dim Opened As CnnOpenRetEnum = clsDataSQLTools.OpenCnn(_Cnn)
-        Dim RetDataReader As DbDataReader = _Cmd.ExecuteReader
-        clsDataSQLTools.CloseCnnIfOpenedBefore(_Cnn, Opened, False)
+        ' A connection opened here is closed with the reader.
+        Dim RetDataReader As DbDataReader = If(Opened = CnnOpenRetEnum.Opened, _Cmd.ExecuteReader(CommandBehavior.CloseConnection), _Cmd.ExecuteReader)
         Return RetDataReader
     End Function
 #End Region

@@ -169,8 +169,8 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
             End If
 
             '--- Übertragen
-            Me.MyForm = Frm
-            Me.MyDataBndObjType = intDataBndObjType
+            ObjChildDataMgr.MyForm = Frm
+            ObjChildDataMgr.MyDataBndObjType = intDataBndObjType
 
             If intDataBndObjType = DataBndObjTypeEnum.DataGridViewControl Then
                 If DGV Is Nothing Then 'DataGridView-Parameter nicht übergeben.
@@ -186,12 +186,12 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
                     Throw New Exception("DataGridView-Paramter is Nothing and no DataGridView-Control found on Form!")
                 End If
             End If
-            Me.MyDataGridView = DGV
+            ObjChildDataMgr.MyDataGridView = DGV
 
             If BndNav Is Nothing Then
                 If blnAddBndNav Then
-                    AddBindingNavigator(DockStyle.Top, True)
-                    BndNav = Me.MyBndNav
+                    ObjChildDataMgr.AddBindingNavigator(DockStyle.Top, True)
+                    BndNav = ObjChildDataMgr.MyBndNav
                 Else
                     '--- BindingNavigator auf Form suchen
                     For Each C As System.Windows.Forms.Control In Frm.Controls
@@ -202,10 +202,10 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
                     Next
                 End If
             End If
-            Me.MyBndNav = BndNav
+            ObjChildDataMgr.MyBndNav = BndNav
 
             If intDataBndObjType = DataBndObjTypeEnum.WinFormControls Then
-                AddHandler Me.MyForm.FormClosing, AddressOf FormClosing
+                AddHandler ObjChildDataMgr.MyForm.FormClosing, AddressOf ObjChildDataMgr.FormClosing
             End If
 
             Return ObjChildDataMgr

@@ -130,8 +130,8 @@ Partial Public Class clsDataSQLTools
         Dim CnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
         Dim DbReaderResTbl As DbDataReader
         CnnOpenRet = clsDataSQLTools.OpenCnn(cmd.Connection)
-        DbReaderResTbl = cmd.ExecuteReader
-        Call clsDataSQLTools.CloseCnnIfOpenedBefore(cmd.Connection, CnnOpenRet)
+        ' A connection opened here is closed with the reader.
+        DbReaderResTbl = If(CnnOpenRet = CnnOpenRetEnum.Opened, cmd.ExecuteReader(CommandBehavior.CloseConnection), cmd.ExecuteReader)
         Return DbReaderResTbl
     End Function
 
@@ -178,7 +178,7 @@ Partial Public Class clsDataSQLTools
             Else
                 strSQLScriptText = strSQLorFullPath
             End If
-            vSqlArr = strSQLScriptText.Split(Chr(13))
+            vSqlArr = strSQLScriptText.Split(New String() {vbCrLf, vbCr, vbLf}, StringSplitOptions.None)
 
             ' The connection is closed in Finally only if it was opened here, so a connection the
             ' caller opened stays open.
@@ -193,8 +193,10 @@ Partial Public Class clsDataSQLTools
             If vWithTransaction Then DbTrans = cnn.BeginTransaction()
             For i = 0 To vSqlArr.Length - 1
                 strSQL = vSqlArr(i)
-                ' The text was split on carriage returns only, so pieces are rejoined with
-                ' vbNewLine to keep the line breaks of multi-line statements and literals.
+                ' Comment lines before a statement are left out, so that the statement itself runs.
+                If strWork.Length = 0 AndAlso strSQL.TrimStart().StartsWith("--") Then Continue For
+                ' The text was split into lines, so pieces are rejoined with vbNewLine to keep
+                ' the line breaks of multi-line statements and literals.
                 strWork &= IIf(strWork.Length > 0, vbNewLine, "") & strSQL
                 ' A statement ends only where a line, trimmed, ends with the separator. Several
                 ' statements on one line go to the database as one command text. Text after the

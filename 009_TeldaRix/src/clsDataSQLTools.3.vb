@@ -143,11 +143,10 @@ Partial Public Class clsDataSQLTools
 
                 Dim iCnt As Integer = 0
 
-                ' Counting starts at index 1, so an entry at index 0 is never counted. From there
-                ' the second entry that begins with the field name and a space is removed. Exit
+                ' The second entry that begins with the field name and a space is removed. Exit
                 ' For right after RemoveAt is required: the For bound was fixed when the loop
                 ' began, and going on would index past the shortened list.
-                For i = 1 To colOrderByRegex.Count - 1
+                For i = 0 To colOrderByRegex.Count - 1
 
                     If colOrderByRegex.Item(i).StartsWith(FldName & " ", StringComparison.OrdinalIgnoreCase) Then
 

@@ -168,9 +168,9 @@ Public Class clsDateTime
             Case DateTimeFormatEnum.DateWithTimeOnHourInternat
                 If blnTimeInBrackets Then
                     ' Minutes are printed as a literal 00, whatever the actual minute.
-                    Return "dd.MM.yyyy (HH:00)"
+                    Return "yyyy-MM-dd (HH:00)"
                 Else
-                    Return "dd.MM.yyyy HH:00"
+                    Return "yyyy-MM-dd HH:00"
                 End If
             Case DateTimeFormatEnum.DateWithTimeOnMinuteGerman
                 If blnTimeInBrackets Then
@@ -181,7 +181,7 @@ Public Class clsDateTime
 
             Case DateTimeFormatEnum.DateWithTimeOnMinuteInternat
                 If blnTimeInBrackets Then
-                    Return "yyyy-MM-(dd HH:mm)"
+                    Return "yyyy-MM-dd (HH:mm)"
                 Else
                     Return "yyyy-MM-dd HH:mm"
                 End If

@@ -23,7 +23,7 @@ Public Class clsGlobalization
                      Nothing,
                      "0",
                      False,
-                     RetOnCancel,
+                     Nothing,
                      "",
                      clsEnums.ShowFormMode.ShowDialog,
                      False,
@@ -36,7 +36,7 @@ Public Class clsGlobalization
             Return New Globalization.CultureInfo(strIsoLangName)
         End If
 
-        Return Nothing
+        Return RetOnCancel
 
     End Function
 

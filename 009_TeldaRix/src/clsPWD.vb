@@ -156,7 +156,7 @@ Public Class clsPWD
         Optional ByVal strCharList As String = "2,3,4,5,6,7,8,9,A,B,C,D,E,F,G,H,J,K,L,M,N,P,Q,R,S,T,U,V,W,X,Y,Z,a,b,c,d,e,f,g,h,i,j,k,m,n,o,p,q,r,s,t,u,v,w,x,y,z,-,+,%,&,$,~,#,<,>,(,),!,§",
         Optional ByVal intRndSeedSleep_ms As Integer = 1) As String
 
-        Dim strBuf As String = clsRandom.CreateRandomCode(intLen, 1, strCharList, "0,1,2,3,4,5,6,7,8,9,a,b,c,d,e,f,g,h,i,j,k,l,m,n,o,p,q,r,s,t,u,v,w,x,y,z", False, intRndSeedSleep_ms)
+        Dim strBuf As String = clsRandom.CreateRandomCode(intLen, 1, "", strCharList, False, intRndSeedSleep_ms)
         Return strBuf
 
     End Function

@@ -33,7 +33,8 @@ Public Class clsPZN
         While Not strWork Like "[0-9]*"
             strWork = strWork.Substring(1)
         End While
-        If Not IsNumeric(strWork) Then
+        ' A PZN has at most eight significant digits; longer numbers would overflow Int32.Parse.
+        If Not IsNumeric(strWork) OrElse strWork.TrimStart("0"c).Length > conPZNLen Then
             Return False
         End If
         ' Zero is rejected here because "00000000" would pass the check digit test with a sum of

@@ -161,7 +161,6 @@ Public Class clsReflection
     Public Shared Function CallMethodByName(strAssemblyNameOrPath As String, strTypeName As String, strMethodName As String, strMethodParamSignTypNameList As String, ParamArray strArgsArr As String()) As Object
         Dim objAssembly As Assembly = Nothing
         Dim objMethodInfo As MethodInfo = Nothing
-        Dim arrParamTypes() As String
         Dim objClass As Object
         Dim arrArgs() As Object
         CallMethodByName = Nothing
@@ -199,21 +198,18 @@ Public Class clsReflection
             ' An unresolved assembly returns Nothing without any message.
             If objAssembly Is Nothing Then CallMethodByName = Nothing : Exit Function
 
-            ' Both "," and ";" are accepted between type names. Unqualified names such as
-            ' System.Int32 resolve only for types Type.GetType finds without an assembly name.
-            arrParamTypes = Split(strMethodParamSignTypNameList.Replace(",", ";"), ";")
-
             objMethodInfo = clsReflection.FindMethodInAssembly(objAssembly, strTypeName, strMethodName, strMethodParamSignTypNameList)
             If objMethodInfo Is Nothing Then CallMethodByName = Nothing : Exit Function
 
             ReDim arrArgs(-1)
             If strArgsArr.Length > 0 Then
                 ReDim arrArgs(strArgsArr.Length - 1)
-                ' There must be at least one type name per argument, or indexing arrParamTypes
-                ' throws. An unresolved type name makes ChangeType throw, which the catch reports.
+                ' Each argument is converted to the type of the found method's parameter, also with
+                ' "$AutoDetect$". More arguments than parameters make the indexing throw, which
+                ' the catch reports.
                 For i As Integer = 0 To strArgsArr.Length - 1
                     'hier soll kein Automatismus notwendig sein, sondern die Übergabe des Parameterstrings kontrolliert erfolgen!
-                    arrArgs(i) = Convert.ChangeType(strArgsArr(i), System.Type.GetType(arrParamTypes(i)))
+                    arrArgs(i) = Convert.ChangeType(strArgsArr(i), objMethodInfo.GetParameters(i).ParameterType)
                 Next
             End If
 

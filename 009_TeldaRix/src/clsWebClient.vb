@@ -35,9 +35,9 @@ Public Class clsWebClient
     End Property
 
     <ComVisible(True)>
-    Public ReadOnly Property DownloadedString As Boolean
+    Public ReadOnly Property DownloadedString As String
         Get
-            Return CBool(_DownloadedString)
+            Return _DownloadedString
         End Get
     End Property
 

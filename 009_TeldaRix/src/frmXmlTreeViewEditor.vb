@@ -281,16 +281,14 @@ Public Class frmXmlTreeViewEditor
     Dim nXmlCur As XmlNode = Nothing
     Select Case _NodeType
 
-      ' Only a Text tree node in first position becomes the element's value. Text tree nodes
-      ' elsewhere fall into the empty Text case and create nothing.
+      ' The first Text tree node, also after attribute nodes, becomes the element's value. Text
+      ' tree nodes fall into the empty Text case below and create nothing.
       Case XmlNodeType.Element
         nXmlCur = xmlDoc.CreateElement(nTree.Text)
-        Dim nTreeData As TreeNode = nTree.FirstNode
-        If nTreeData IsNot Nothing Then
-          If DirectCast(nTreeData.Tag, XmlNodeType) = XmlNodeType.Text Then
-            If Not String.IsNullOrEmpty(nTreeData.Text) Then
-              nXmlCur.InnerText = nTreeData.Text
-            End If
+        Dim nTreeData As TreeNode = Nothing
+        If ElementHasTextNode(nTree, nTreeData) Then
+          If Not String.IsNullOrEmpty(nTreeData.Text) Then
+            nXmlCur.InnerText = nTreeData.Text
           End If
         End If
       Case XmlNodeType.Attribute

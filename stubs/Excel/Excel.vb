@@ -12,7 +12,6 @@ Public Class Application
 
     Public Property Visible As Boolean
     Public Property DisplayAlerts As Boolean = True
-    Public Property ScreenUpdating As Boolean = True
 
     Public ReadOnly Property Workbooks As Workbooks
         Get
@@ -35,12 +34,6 @@ Public Class Workbooks
         Return wb
     End Function
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return _List.Count
-        End Get
-    End Property
-
     Friend Sub Remove(wb As Workbook)
         _List.Remove(wb)
     End Sub
@@ -57,7 +50,6 @@ Public Class Workbook
     Private ReadOnly _Parent As Workbooks
     Private ReadOnly _Wb As New XLWorkbook
     Private ReadOnly _Sheets As Sheets
-    Private _FullName As String = ""
 
     Friend Sub New(parent As Workbooks)
         _Parent = parent
@@ -71,39 +63,14 @@ Public Class Workbook
         End Get
     End Property
 
-    Public ReadOnly Property Sheets As Sheets
-        Get
-            Return _Sheets
-        End Get
-    End Property
-
-    Public ReadOnly Property ActiveSheet As Worksheet
-        Get
-            Return New Worksheet(_Wb.Worksheet(1))
-        End Get
-    End Property
-
-    Public ReadOnly Property FullName As String
-        Get
-            Return _FullName
-        End Get
-    End Property
-
-    ' FileFormat and the further arguments of Excel's SaveAs are taken and not used: the file is
-    ' always written in the Open XML format.
-    Public Sub SaveAs(Filename As String, Optional FileFormat As Object = Nothing)
+    ' The file is always written in the Open XML format.
+    Public Sub SaveAs(Filename As String)
         _Wb.SaveAs(Filename)
-        _FullName = Filename
     End Sub
 
-    Public Sub Save()
-        _Wb.Save()
-    End Sub
-
-    Public Sub Close(Optional SaveChanges As Object = Nothing, Optional Filename As Object = Nothing)
-        If SaveChanges IsNot Nothing AndAlso CBool(SaveChanges) Then
-            If Filename IsNot Nothing Then SaveAs(CStr(Filename)) Else Save()
-        End If
+    ' Changes since the last SaveAs are kept only with SaveChanges = True.
+    Public Sub Close(Optional SaveChanges As Boolean = False)
+        If SaveChanges Then _Wb.Save()
         _Wb.Dispose()
         _Parent.Remove(Me)
     End Sub
@@ -117,17 +84,10 @@ Public Class Sheets
         _Wb = wb
     End Sub
 
-    ' Excel counts sheets from 1; a string picks the sheet by its name.
-    Default Public ReadOnly Property Item(Index As Object) As Worksheet
+    ' Excel counts sheets from 1.
+    Default Public ReadOnly Property Item(Index As Integer) As Worksheet
         Get
-            If TypeOf Index Is String Then Return New Worksheet(_Wb.Worksheet(CStr(Index)))
-            Return New Worksheet(_Wb.Worksheet(CInt(Index)))
-        End Get
-    End Property
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return _Wb.Worksheets.Count
+            Return New Worksheet(_Wb.Worksheet(Index))
         End Get
     End Property
 End Class
@@ -140,19 +100,16 @@ Public Class Worksheet
         _Ws = ws
     End Sub
 
-    Public Property Name As String
-        Get
-            Return _Ws.Name
-        End Get
+    Public WriteOnly Property Name As String
         Set(value As String)
             _Ws.Name = value
         End Set
     End Property
 
     ' Cells(row, column) as Excel's late-bound callers write it.
-    Public ReadOnly Property Cells(Row As Object, Column As Object) As Range
+    Public ReadOnly Property Cells(Row As Integer, Column As Integer) As Range
         Get
-            Return New Range(_Ws.Cell(CInt(Row), CInt(Column)).AsRange)
+            Return New Range(_Ws.Cell(Row, Column).AsRange)
         End Get
     End Property
 
@@ -171,11 +128,8 @@ Public Class Range
         _Rng = rng
     End Sub
 
-    ' A single cell takes and gives its value; DBNull and Nothing leave the cell empty.
-    Public Property Value As Object
-        Get
-            Return _Rng.FirstCell.Value
-        End Get
+    ' A single cell takes its value; DBNull and Nothing leave the cell empty.
+    Public WriteOnly Property Value As Object
         Set(v As Object)
             Dim c = _Rng.FirstCell
             If v Is Nothing OrElse TypeOf v Is DBNull Then
@@ -186,6 +140,7 @@ Public Class Range
         End Set
     End Property
 
+    ' Columns.AutoFit: every used column is fitted to its contents.
     Public Sub AutoFit()
         If _Rng IsNot Nothing Then _Rng.Worksheet.Columns().AdjustToContents()
     End Sub
