@@ -1,6 +1,8 @@
 Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Text.RegularExpressions
+Imports Microsoft.SqlServer.Management.Common
+Imports Microsoft.SqlServer.Management.Smo
 Imports TeldaRix
 
 Namespace Global.IXLAROSqlSrvMgmt
@@ -178,6 +180,21 @@ Namespace Global.IXLAROSqlSrvMgmt
             lstMsc.Sort()
             Process.Start("mmc.exe", """" & lstMsc(lstMsc.Count - 1) & """")
             Return True
+        End Function
+
+        ''' <summary>
+        ''' Creates an SMO server object on a new connection to the server with the login's
+        ''' credentials, and connects it when asked.
+        ''' </summary>
+        Public Function CreateSmoServerObj(ByRef smoServer As Server, strSrvName As String, objLogIn As clsLogIn, Optional blnConnect As Boolean = True) As Boolean
+            Try
+                smoServer = New Server(New ServerConnection(New SqlConnection(BuildConnectionString(strSrvName, objLogIn, "master"))))
+                If blnConnect Then smoServer.ConnectionContext.Connect()
+                Return True
+            Catch ex As Exception
+                clsErrHandler.DisplayError(ex)
+                Return False
+            End Try
         End Function
 
         ''' <summary>
