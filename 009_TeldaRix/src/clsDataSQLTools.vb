@@ -70,6 +70,10 @@ Partial Public Class clsDataSQLTools
         Dim ProvFactName As String = GetPvdrFactNameOnDBSysID(intDBSysID)
         ' The factory is returned ByRef so the caller can create commands and parameters from the
         ' same provider as the connection.
+        ' Access connections are created directly: under Mono the registered OleDb factory cannot
+        ' be loaded, and the OleDb classes compiled into this library stand in for it. The
+        ' factory is then Nothing.
+        If intDBSysID = DBSysEnum.MSAccess Then Ret_PvdrFact = Nothing : Return New OleDb.OleDbConnection
         Ret_PvdrFact = DbProviderFactories.GetFactory(ProvFactName)
         Return Ret_PvdrFact.CreateConnection
     End Function
@@ -412,9 +416,10 @@ Partial Public Class clsDataSQLTools
     ''' <param name="cnn">Connection-Objekt, auf das sich die Funktion bezieht.</param>
     ''' <param name="strSQL">SQL für eine Query</param>
     ''' <param name="objRetIfRecNotExists">Rückgabe Default-Wert, wenn kein Record gefunden wurde. Der Wert 'Nothing' ist für Compiler schwierig und muß daher als Parameter übergeben werden.</param>
+    ''' <param name="objRetIfNullOrNotExists">wenn nicht Nothing: Rückgabe, wenn kein Record gefunden wurde oder der Wert NULL ist.</param>
     ''' <returns>gibt einen Rückgabewert als Object zurück odeer Nothing im Fehlerfall. Der Wert objRetIfRecNotExists wird in diesem Fall zurückgegeben, wenn keine Datensatz gefunden wurde.</returns>
     <ComVisible(False)>
-    Public Overloads Shared Function DLookup(cnn As DbConnection, strSQL As String, Optional ByRef objRetIfRecNotExists As Object = Nothing) As Object
+    Public Overloads Shared Function DLookup(cnn As DbConnection, strSQL As String, Optional ByRef objRetIfRecNotExists As Object = Nothing, Optional ByVal objRetIfNullOrNotExists As Object = Nothing) As Object
         Try
             Dim cmd As DbCommand = cnn.CreateCommand
             cmd.CommandText = strSQL
@@ -428,6 +433,7 @@ Partial Public Class clsDataSQLTools
             If ret Is Nothing AndAlso Not objRetIfRecNotExists Is Nothing Then
                 ret = objRetIfRecNotExists
             End If
+            If (ret Is Nothing OrElse ret Is DBNull.Value) AndAlso objRetIfNullOrNotExists IsNot Nothing Then ret = objRetIfNullOrNotExists
             Return ret
         Catch ex As Exception
             MsgBox(ex.Message & vbNewLine & ex.Source)
