@@ -84,6 +84,12 @@ Public Enum ThreeStateReturnEnum
     ThirdState = - 1
     CANCEL = - 1
     Indifferent = - 1
+    ''' <summary>
+    ''' Names from other versions (clsSqlSrvMgmt.CreateLogin): failure, and the login exists
+    ''' already.
+    ''' </summary>
+    NoActionOrFailure = 0
+    FailurButPermissionExists = - 1
 End Enum
 
 #End Region

@@ -9,6 +9,11 @@ Public Module IXLAROUnivConst
     ''' </summary>
     Public Const conDummyTestConstant As String = "Dummy"
 
+    ''' <summary>
+    ''' Constant: DQ, a double quote
+    ''' </summary>
+    Public Const DQ As String = """"
+
 #End Region
 
 End Module

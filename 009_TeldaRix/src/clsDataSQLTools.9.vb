@@ -535,4 +535,187 @@ Partial Public Class clsDataSQLTools
 
 #End Region
 
+#Region "DataSet-Funktionen, DLookup mit DBNull-Ersatz, Tabellen-Editor"
+
+    ''' <summary>
+    ''' Entfernt die Systemspalten einer Tabelle: die Zeilenversions-Spalten der Migrationswerkzeuge (SSMA_TimeStamp, upsize_ts),
+    ''' mit blnAlsoAllReadOnlyBinaryColumns auch jede andere schreibgeschützte Byte()-Spalte (rowversion/timestamp).
+    ''' Solche Spalten lassen sich weder einfügen noch ändern.
+    ''' </summary>
+    ''' <returns>Anzahl entfernter Spalten</returns>
+    Public Shared Function RemoveTblSysColumns(ByVal dt As DataTable, Optional ByVal blnAlsoAllReadOnlyBinaryColumns As Boolean = False) As Integer
+        Dim lstRemove As New List(Of String)
+        For Each dc As DataColumn In dt.Columns
+            Dim blnSys As Boolean = dc.ColumnName.Equals("SSMA_TimeStamp", StringComparison.OrdinalIgnoreCase) OrElse dc.ColumnName.Equals("upsize_ts", StringComparison.OrdinalIgnoreCase)
+            If Not blnSys AndAlso blnAlsoAllReadOnlyBinaryColumns Then blnSys = dc.ReadOnly AndAlso dc.DataType Is GetType(Byte())
+            If blnSys Then lstRemove.Add(dc.ColumnName)
+        Next
+        For Each strCol As String In lstRemove
+            RemoveTableColumn(dt, strCol, True)
+        Next
+        Return lstRemove.Count
+    End Function
+
+    ''' <summary>
+    ''' Name einer Relation aus Eltern- und Kindspalte: "Eltern.Feld-Kind.Feld".
+    ''' </summary>
+    Public Shared Function GetRelAutoName(ByVal strParentTblName As String, ByVal strParentFldName As String, ByVal strChildTblName As String, ByVal strChildFldName As String) As String
+        Return strParentTblName & "." & strParentFldName & "-" & strChildTblName & "." & strChildFldName
+    End Function
+
+    Public Shared Function TableExistsInDataSet(ByVal ds As DataSet, ByVal strTblName As String) As Boolean
+        Return ds IsNot Nothing AndAlso ds.Tables.Contains(strTblName)
+    End Function
+
+    ''' <summary>
+    ''' Tabellennamen des DataSets in dessen Reihenfolge.
+    ''' </summary>
+    Public Shared Function GetDataSetTableLNameList(ByVal ds As DataSet) As List(Of String)
+        Dim lst As New List(Of String)
+        For Each dt As DataTable In ds.Tables
+            lst.Add(dt.TableName)
+        Next
+        Return lst
+    End Function
+
+    ''' <summary>
+    ''' Fügt dem DataSet eine Relation Eltern.Feld -> Kind.Feld hinzu (Name leer: GetRelAutoName); mit blnCreateConstraints
+    ''' erhält ihr ForeignKeyConstraint die Update-, Delete- und AcceptReject-Regel.
+    ''' </summary>
+    ''' <returns>die neue Relation oder Nothing bei Fehler</returns>
+    Public Shared Function AddRelationToDataSet(ByVal ds As DataSet, ByVal strParentTblName As String, ByVal strParentFldName As String,
+                                                ByVal strChildTblName As String, ByVal strChildFldName As String,
+                                                Optional ByVal intUpdateRule As Rule = Rule.Cascade, Optional ByVal intDeleteRule As Rule = Rule.Cascade,
+                                                Optional ByVal strRelName As String = "", Optional ByVal blnCreateConstraints As Boolean = True,
+                                                Optional ByVal intAcceptRejectRule As AcceptRejectRule = AcceptRejectRule.None,
+                                                Optional ByVal blnNested As Boolean = False) As DataRelation
+        Try
+            If String.IsNullOrEmpty(strRelName) Then strRelName = GetRelAutoName(strParentTblName, strParentFldName, strChildTblName, strChildFldName)
+            Dim rel As New DataRelation(strRelName, ds.Tables(strParentTblName).Columns(strParentFldName), ds.Tables(strChildTblName).Columns(strChildFldName), blnCreateConstraints)
+            ds.Relations.Add(rel)
+            If rel.ChildKeyConstraint IsNot Nothing Then
+                rel.ChildKeyConstraint.UpdateRule = intUpdateRule
+                rel.ChildKeyConstraint.DeleteRule = intDeleteRule
+                rel.ChildKeyConstraint.AcceptRejectRule = intAcceptRejectRule
+            End If
+            rel.Nested = blnNested
+            Return rel
+        Catch ex As Exception
+            clsErrHandler.DisplayError(ex, strParentTblName & "." & strParentFldName & "-" & strChildTblName & "." & strChildFldName)
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Entfernt die ForeignKey- (blnForeignKeys) und/oder Unique-Constraints (blnUniqueConstraints, ohne Primary Keys) aller Tabellen des DataSets.
+    ''' Die Relationen bleiben, ohne Constraint.
+    ''' </summary>
+    ''' <returns>die entfernten Constraints (zum Wiederherstellen mit AddContraintsToDataSet)</returns>
+    Public Shared Function RemoveConstraintsFromDataSet(ByVal ds As DataSet, Optional ByVal blnForeignKeys As Boolean = True, Optional ByVal blnUniqueConstraints As Boolean = False) As List(Of Constraint)
+        Dim lstRemoved As New List(Of Constraint)
+        If blnForeignKeys Then
+            For Each dt As DataTable In ds.Tables
+                For Each c As Constraint In dt.Constraints.Cast(Of Constraint).ToList
+                    If TypeOf c Is ForeignKeyConstraint Then
+                        dt.Constraints.Remove(c)
+                        lstRemoved.Add(c)
+                    End If
+                Next
+            Next
+        End If
+        If blnUniqueConstraints Then
+            For Each dt As DataTable In ds.Tables
+                For Each c As Constraint In dt.Constraints.Cast(Of Constraint).ToList
+                    If TypeOf c Is UniqueConstraint AndAlso Not CType(c, UniqueConstraint).IsPrimaryKey AndAlso dt.Constraints.CanRemove(c) Then
+                        dt.Constraints.Remove(c)
+                        lstRemoved.Add(c)
+                    End If
+                Next
+            Next
+        End If
+        Return lstRemoved
+    End Function
+
+    ''' <summary>
+    ''' Fügt die Constraints wieder ihren Tabellen hinzu (Unique-Constraints zuerst). Ein Constraint, den die Daten verletzen, wird übergangen
+    ''' und zurückgegeben; mit blnStopOnFirstError bricht die Schleife dann ab.
+    ''' </summary>
+    ''' <param name="blnWithDetails">True: je übergangenem Constraint eine Zeile mit Tabelle, Name und Fehlermeldung an strRet_Msg anhängen</param>
+    ''' <returns>die Constraints, die nicht hinzugefügt werden konnten</returns>
+    Public Shared Function AddContraintsToDataSet(ByVal ds As DataSet, ByVal lstConstraints As List(Of Constraint),
+                                                  Optional ByVal blnStopOnFirstError As Boolean = False, Optional ByVal blnWithDetails As Boolean = True,
+                                                  Optional ByRef strRet_Msg As String = "") As List(Of Constraint)
+        Dim lstFailed As New List(Of Constraint)
+        Dim lstOrdered As List(Of Constraint) = lstConstraints.OrderBy(Function(c) If(TypeOf c Is UniqueConstraint, 0, 1)).ToList
+        For Each c As Constraint In lstOrdered
+            Dim dt As DataTable = If(TypeOf c Is ForeignKeyConstraint, CType(c, ForeignKeyConstraint).Table, c.Table)
+            Try
+                If Not dt.Constraints.Contains(c.ConstraintName) Then dt.Constraints.Add(c)
+            Catch ex As Exception
+                lstFailed.Add(c)
+                If blnWithDetails Then strRet_Msg &= dt.TableName & ": " & c.ConstraintName & ": " & ex.Message & vbCrLf
+                If blnStopOnFirstError Then Exit For
+            End Try
+        Next
+        Return lstFailed
+    End Function
+
+    ''' <summary>
+    ''' Liest ein DataSet aus XML-Text (mit oder ohne eingebettetes Schema).
+    ''' </summary>
+    ''' <returns>das DataSet oder Nothing bei Fehler</returns>
+    Public Shared Function LoadDataSetFromXmlString(ByVal strXml As String) As DataSet
+        Try
+            Dim ds As New DataSet
+            Using sr As New IO.StringReader(strXml)
+                ds.ReadXml(sr)
+            End Using
+            Return ds
+        Catch ex As Exception
+            clsErrHandler.DisplayError(ex)
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' SQL-Datum für den SQL-Server.
+    ''' </summary>
+    <ComVisible(False)>
+    Public Shared Function CreateSQLDate(ByVal dtmDateIn As Date) As String
+        Return CreateSQLDate(dtmDateIn, DBSysEnum.MSSQLServer)
+    End Function
+
+    ''' <summary>
+    ''' Zeigt eine Tabelle der Datenbank (mit Filter und Sortierung) in frmDataGridEditorBasic zum Bearbeiten; die Schaltflächen
+    ''' Neu/Speichern/Löschen folgen der Berechtigung intPermVal. Gespeichert wird über den Data-Manager des Formulars.
+    ''' </summary>
+    ''' <returns>das angezeigte Formular oder Nothing bei Fehler</returns>
+    Public Function OpenTableEditorBasicAccessDB(ByVal cnn As DbConnection, ByVal strTblName As String,
+                                                 Optional ByVal strFilter As String = "", Optional ByVal strSort As String = "",
+                                                 Optional ByVal intPermVal As clsEnums.PermValEnum = clsEnums.PermValEnum.permVal_ReadOnly,
+                                                 Optional ByVal strTitle As String = "") As frmDataGridEditorBasic
+        Try
+            Dim frm As New frmDataGridEditorBasic
+            frm.Text = If(String.IsNullOrEmpty(strTitle), strTblName, strTitle)
+            frm.lblTopLeft.Text = strTblName
+            frm.DataMgr.Init(frm, clsDataMgr.DataBndObjTypeEnum.DataGridViewControl, cnn, frm.dgvMyGrid)
+            If Not frm.DataMgr.SetData(strTblName, strFilter, Nothing, strTblName, "", SetDataTableColumDftValModeEnum.SetDBColulumnExprToExtendedProp, PrimKeyFldValueGenModeEnum.NotDefined, intPermVal) Then Return Nothing
+            frm.DataMgr.BindAndFillDataGridView("$keepCurrent$", CType(-1, DataViewRowState), strSort, intPermVal)
+            Dim blnAdd As Boolean = clsPermission.CheckPerm(intPermVal, clsEnums.permLvlEnum.permLvl_Add)
+            Dim blnEdit As Boolean = clsPermission.CheckPerm(intPermVal, clsEnums.permLvlEnum.permLvl_Edit)
+            Dim blnDel As Boolean = clsPermission.CheckPerm(intPermVal, clsEnums.permLvlEnum.permLvl_Delete)
+            frm.dgvMyGrid.ReadOnly = Not (blnAdd OrElse blnEdit)
+            frm.dgvMyGrid.AllowUserToAddRows = blnAdd
+            frm.dgvMyGrid.AllowUserToDeleteRows = blnDel
+            frm.EnableDataActionButtons(blnAdd, blnAdd OrElse blnEdit OrElse blnDel, blnDel, blnAdd OrElse blnEdit OrElse blnDel)
+            frm.Show()
+            Return frm
+        Catch ex As Exception
+            clsErrHandler.DisplayError(ex, strTblName)
+            Return Nothing
+        End Try
+    End Function
+
+#End Region
+
 End Class

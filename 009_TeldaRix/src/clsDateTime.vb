@@ -112,6 +112,13 @@ Public Class clsDateTime
         FileNameOnDay = 105
         FileNameOnMonth = 106
         FileNameOnYear = 107
+
+        'Namen aus anderen Versionen
+        DateAndTimeWithSeconds = DateWithTimeOnSecondGerman
+        LocalDateAndTime = DateWithTimeOnMinuteGerman
+        DateTimeDefaultSepDotsMinutes = DateWithTimeOnMinuteGerman
+        FilenameSortable = FileNameOnSecond
+        FileNameDateTime = FileNameOnSecond
     End Enum
     ''' <summary>
     ''' The values match the calendar month numbers, so they can be passed as month arguments, e.g.

@@ -304,6 +304,18 @@ Public Class clsEnums
 		permVal_EditDelete = 1 + 2 + 8
 		permVal_AddDelete = 1 + 4 + 8
 		permVal_EditAddDelete = 1 + 2 + 4 + 8
+		''' <summary>
+		''' Names from other versions. DataView, DataChanging, DataAdding and DataDeleting are the
+		''' single permission bits, so DataView + DataChanging + DataAdding + DataDeleting is
+		''' permVal_EditAddDelete.
+		''' </summary>
+		clsEnums_ALL = permVal_EditAddDelete
+		InsertRecProhibited = permVal_EditDelete
+		ViewEvaluateOnly = permVal_ReadOnly
+		DataView = permVal_ReadOnly
+		DataChanging = 2
+		DataAdding = 4
+		DataDeleting = 8
 	End Enum
 	'-------------------------------------------
 
@@ -368,6 +380,11 @@ Public Class clsEnums
 		CutStringLeft = 1
 		CutStringRight = 2
 		CutStringBoth = 3
+		''' <summary>
+		''' Names from other versions.
+		''' </summary>
+		Left = CutStringLeft
+		RightOhneCutString = CutStringRight
 	End Enum
 	'-------------------------------------------
 
@@ -380,6 +397,16 @@ Public Class clsEnums
 		show
 		showTopLevel
 		showDialog
+		''' <summary>
+		''' Names from other versions: the modal ones mean showDialog, the others show.
+		''' </summary>
+		Modal = showDialog
+		clsEnums_Modal = showDialog
+		DialogForm = showDialog
+		SelectListWithBtns2 = showDialog
+		NormalForm = show
+		[ReadOnly] = show
+		ResultOnly = show
 	End Enum
 	'-------------------------------------------
 

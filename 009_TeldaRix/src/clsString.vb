@@ -549,14 +549,14 @@ Public Class clsString
     ''' </summary>
     ''' <param name="strIN">Input string</param>
     ''' <param name="strToCutOff">String to cut off</param>
-    ''' <param name="intCutLeftRight">Where to cut</param>
+    ''' <param name="intCutLeftRight">Where to cut (default: both sides)</param>
     ''' <param name="blnIgnoreCase">Ignore case, optional, default: true</param>
     ''' <returns>Changed input string</returns>
     ''' <remarks></remarks>
     <ComVisible(False)>
     <DebuggerStepThrough>
     Public Shared Function CutString(ByVal strIN As String, ByVal strToCutOff As String,
-                                     ByVal intCutLeftRight As clsEnums.CutStringLeftRightEnum,
+                                     Optional ByVal intCutLeftRight As clsEnums.CutStringLeftRightEnum = clsEnums.CutStringLeftRightEnum.CutStringBoth,
                                      Optional ByVal blnIgnoreCase As Boolean = True,
                                      Optional ByVal blnTrimFirst As Boolean = False,
                                      Optional ByVal intCutXtimesOnly As Integer = -1,

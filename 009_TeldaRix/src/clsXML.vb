@@ -343,7 +343,7 @@ Public Class clsXML
     Public Shared Function SetChildElementInnerTextValue(ByRef nParentElement As XmlElement, _
                                                          ByVal strXPathToChildElement As String, _
                                                          ByVal objValue As Object, _
-                                                         ByVal intDataTypeCode As TypeCode, _
+                                                         Optional ByVal intDataTypeCode As TypeCode = TypeCode.Empty, _
                                                          Optional ByVal objFormatProvider As IFormatProvider = Nothing, _
                                                          Optional ByVal strDBNullKeyString As String = "$NULL$", _
                                                          Optional ByRef blnRet_ElementWasMissing As Boolean = False, _
