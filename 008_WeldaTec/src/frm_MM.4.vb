@@ -346,7 +346,7 @@ ALTER LOGIN [WAESBSys] ENABLE;"
             ' server database, so the stored value always decides how the file is opened.
             accDBPassword = GetAccDbPwdOnSqlSrvDatabaseName(_SqlSrvDatabase)
 
-            Dim accDBFileConnect As New OleDb.OleDbConnection(BuildConnetionString(clsDataSQLTools.DBSysEnum.OleDB_NonSecure, "", accDatabaseFullPath, , accDBPassword))
+            Dim accDBFileConnect As New OleDb.OleDbConnection(BuildConnetionString(clsDataSQLTools.DBSysEnum.OleDB_NonSecure, "", accDatabaseFullPath, "", accDBPassword))
             Dim WorkParam As Integer
             ' The option values do not follow the display order: value 3 is listed first as A.
             ' Cancel gives 0, and both 0 and Case Else end without work.

@@ -233,7 +233,7 @@ Namespace Global.IXLAROSqlSrvMgmt
                                     Optional blnCheckExpiration As Boolean = False, Optional blnCheckPolicy As Boolean = False,
                                     Optional blnMustChange As Boolean = False) As ThreeStateReturnEnum
             Try
-                If LoginExists(cnn, strLoginName) Then Return ThreeStateReturnEnum.ThirdState
+                If LoginExists(cnn, strLoginName) Then Return ThreeStateReturnEnum.FailurButPermissionExists
 
                 Dim strOptions As String = "DEFAULT_DATABASE=" & QuoteNameIfNeeded(If(String.IsNullOrEmpty(strDefaultDB), "master", strDefaultDB))
                 If Not String.IsNullOrEmpty(strDefaultLanguage) Then strOptions &= ", DEFAULT_LANGUAGE=" & QuoteNameIfNeeded(strDefaultLanguage)
@@ -249,7 +249,7 @@ Namespace Global.IXLAROSqlSrvMgmt
                 Return ThreeStateReturnEnum.YES
             Catch ex As Exception
                 clsErrHandler.DisplayError(ex)
-                Return ThreeStateReturnEnum.No
+                Return ThreeStateReturnEnum.NoActionOrFailure
             End Try
         End Function
 

@@ -1,4 +1,6 @@
 -- Creates the tables of the WAESB database on SQL Server (run through SMO, batches split at GO).
+USE [WAESB]
+GO
 CREATE TABLE dbo.DBInfo (DBInfoID int NOT NULL PRIMARY KEY, DBVer nvarchar(20) NULL)
 GO
 CREATE TABLE dbo.DBInfoFK (DBInfoFKID int IDENTITY(1,1) NOT NULL PRIMARY KEY, FKName nvarchar(128) NOT NULL, FKTblName nvarchar(128) NOT NULL, FKColName nvarchar(128) NOT NULL, PKTblName nvarchar(128) NOT NULL, PKColName nvarchar(128) NOT NULL)

@@ -1,0 +1,6 @@
+-- Creates the tables of WAEHL7 in their plainest form (run through SMO, batches split at GO):
+-- it holds its structure version.
+USE [WAEHL7]
+GO
+CREATE TABLE dbo.DBInfo (DBInfoID int NOT NULL PRIMARY KEY, DBVer nvarchar(20) NULL)
+GO

@@ -1,0 +1,6 @@
+-- Creates the tables of WAESBUsrLog in their plainest form (run through SMO, batches split at GO):
+-- it holds its structure version.
+USE [WAESBUsrLog]
+GO
+CREATE TABLE dbo.DBInfo (DBInfoID int NOT NULL PRIMARY KEY, DBVer nvarchar(20) NULL)
+GO
