@@ -256,7 +256,7 @@ Partial Public Class clsDataImport
 
 
             '*** Formatierung ***
-            fDTransVal.MyReadOnlyColumnNameList = "DTValID;ExtApplID;ExtSysID;ExtID;IntID;InsDat;ChangeDat"
+            fDTransVal.MyReadOnlyColumnNameList = "DTValID;ExtApplID;ExtSysID;ExtID;IntID;InsDate;ChangeDate"
 
 
             '*** BindAndFillDataGridView ***
@@ -338,21 +338,21 @@ Partial Public Class clsDataImport
         If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
         Dim col As DataGridViewColumn = dgv.Columns(e.ColumnIndex)
         Dim cell As DataGridViewCell = dgv.Rows(e.RowIndex).Cells(e.ColumnIndex)
-        Dim intDTransContextID As clsDTrans.DTransContextEnum
+        Dim intDTransContextID As PelneRexEnums.clsDTrans.DTransContextEnum
 
 
         Select Case col.Name
 
             Case "LookupIntVal"
                 ' The lookup context comes from the row's ContextID, which must hold an integer.
-                intDTransContextID = CType(CInt(dgv.Rows(e.RowIndex).Cells("ContextID").Value), clsDTrans.DTransContextEnum)
+                intDTransContextID = CType(CInt(dgv.Rows(e.RowIndex).Cells("ContextID").Value), PelneRexEnums.clsDTrans.DTransContextEnum)
                 LookupAndSetIntVal(intDTransContextID, dgv.Rows(e.RowIndex).Cells("IntID"), dgv.Rows(e.RowIndex).Cells("IntName"), dgv.Rows(e.RowIndex).Cells("ExtName").Value.ToString)
 
         End Select
     End Sub
 
     Private Sub FrmDTransValDgvCellKeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs)
-        Dim intDTransContextID As clsDTrans.DTransContextEnum
+        Dim intDTransContextID As PelneRexEnums.clsDTrans.DTransContextEnum
 
 
         Select Case e.KeyCode
@@ -366,7 +366,7 @@ Partial Public Class clsDataImport
                 Select Case col.Name
 
                     Case "LookupIntVal"
-                        intDTransContextID = CType(CInt(dgv.Rows(cell.RowIndex).Cells("ContextID").Value), clsDTrans.DTransContextEnum)
+                        intDTransContextID = CType(CInt(dgv.Rows(cell.RowIndex).Cells("ContextID").Value), PelneRexEnums.clsDTrans.DTransContextEnum)
                         LookupAndSetIntVal(intDTransContextID, dgv.Rows(cell.RowIndex).Cells("IntID"), dgv.Rows(cell.RowIndex).Cells("IntName"), dgv.Rows(cell.RowIndex).Cells("ExtName").Value.ToString)
 
                 End Select
@@ -380,7 +380,7 @@ Partial Public Class clsDataImport
     ''' Shows a modal selection list for the row's context. Nothing means the dialog was cancelled,
     ''' and the cells stay unchanged. IntID is written as a string formatted with _ci.
     ''' </summary>
-    Public Sub LookupAndSetIntVal(intDTransContextID As clsDTrans.DTransContextEnum, dgvCellDestIntID As DataGridViewCell, dgvCellDestIntName As DataGridViewCell, Optional strExtName As String = "")
+    Public Sub LookupAndSetIntVal(intDTransContextID As PelneRexEnums.clsDTrans.DTransContextEnum, dgvCellDestIntID As DataGridViewCell, dgvCellDestIntName As DataGridViewCell, Optional strExtName As String = "")
         Dim strSQL As String = ""
         Dim oNewIntVal As Object = Nothing
         Dim oNewIntName As String
@@ -416,7 +416,7 @@ Partial Public Class clsDataImport
     ''' literal is formatted for _DBSysID. A DBNull result becomes Nothing, and an error also
     ''' returns Nothing.
     ''' </summary>
-    Private Function GetIntHumanDisplayName(intDTransContextID As clsDTrans.DTransContextEnum, ByRef objIntVal As Object) As String
+    Private Function GetIntHumanDisplayName(intDTransContextID As PelneRexEnums.clsDTrans.DTransContextEnum, ByRef objIntVal As Object) As String
         Dim functReturn As String
 
         Try

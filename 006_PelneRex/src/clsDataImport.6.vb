@@ -635,7 +635,7 @@ Partial Public Class clsDataImport
 
         Try
 
-            _dtDTransValMissing = clsDataSQLTools.GetDataTable(cnn_rcvr, "DTransVal")
+            _dtDTransValMissing = clsDataSQLTools.GetDataTable(cnn_rcvr, "DTransVal", , , , , , , True, True, True)
             clsDataSQLTools.RemoveTblSysColumns(_dtDTransValMissing, True)
 
             Dim DTValIDCol As DataColumn = _dtDTransValMissing.Columns("DTValID")

@@ -148,7 +148,7 @@ Partial Public Class clsDataImport
                 strTblName = GetTblTblName(nTbl)
                 Debug.Print(strTblName)
 
-                dt = GetDataTable(cnn, strTblName, , , strTblName, ds)
+                dt = GetDataTable(cnn, strTblName, , , strTblName, ds, , , True, True, True)
                 RemoveTblSysColumns(dt)
 
                 ' Only auto-increment columns that belong to the primary key are changed. Other

@@ -403,6 +403,7 @@ Partial Public Class clsDataImport
     OrigVal = 1
     FixValOnImpDfn = 2
     DTransVal = 3
+    DTransValOrOriginal = DTransVal
     Funct = 4
   End Enum
 

@@ -1,4 +1,4 @@
-Imports System.Xml
+﻿Imports System.Xml
 Imports TeldaRix
 Imports PelneRexEnums
 Imports IXLAROSqlSrvMgmt
@@ -36,7 +36,7 @@ Partial Public Class clsDataImport
     ''' <summary>
     ''' Used by the cnnStr_rcvr setter and by InitImport to create and build the connection.
     ''' </summary>
-    Private _DBSysID As clsDataSQLTools.DBSysEnum = clsDataSQLTools.DBSysEnum.MSSQLSvr 'source DB System
+    Private _DBSysID As clsDataSQLTools.DBSysEnum = clsDataSQLTools.DBSysEnum.MSSQLServer 'source DB System
     ''' <summary>
     ''' Placeholder inside the import definition that is replaced by the primary key value of the
     ''' current record.
@@ -48,7 +48,7 @@ Partial Public Class clsDataImport
     Private _DTransValMissingRetKeyStr As String = "" '<$NotFound$> vor value translation return in DataMode=1 (Lookup) and no hit had been generated
     Private _DTransValMissingFldValInitKeyStr As String = "" '<!DTransValMissing!> for value of field to be translated ("-&O(|fldvalue) in combination with FldMissingInRawDataIndicatorKeyValue "$FldMissingInRawData$") will be entered for fldval
     Private _dtDTransValMissing As DataTable = Nothing '<DTransValMissing>-Tabelle in welcher fehlende Translation vor Value-Translate ausgewiesen wird. Wird zur Laufzeit für each Record gefüllt!
-    Private _TranslatedDTransContextIDList As List(Of clsDTrans.DTransContextEnum)  'nach Translation einen einzelnen Context wird seine ID hinzugefügt (nur 1 Eintrag pro Context!)
+    Private _TranslatedDTransContextIDList As List(Of PelneRexEnums.clsDTrans.DTransContextEnum)  'nach Translation einen einzelnen Context wird seine ID hinzugefügt (nur 1 Eintrag pro Context!)
     Private _RelationList As List(Of DataRelation) '<RelationList>
     Private _dtMgmtInfo As DataTable = Nothing '<MgmtInfo>
     Private Const _MgmtInfoTblName As String = "MgmtInfo"
@@ -599,7 +599,7 @@ Partial Public Class clsDataImport
             'create DTransValMissing table stub
             CreateDTransValMissingTable()
             'create _TranslatedDTransContextIDList to register DTransContext beeing processed before
-            _TranslatedDTransContextIDList = New List(Of clsDTrans.DTransContextEnum)
+            _TranslatedDTransContextIDList = New List(Of PelneRexEnums.clsDTrans.DTransContextEnum)
 
             'create _dtExpressionColMemo DataTable to memorize, which column holds expression for insert update later on
             CreateExpressionColMemoTable()
@@ -742,6 +742,13 @@ Partial Public Class clsDataImport
     Public Event TranslateSenderDataRowStarted As TranslateSenderDataRowStartedEventHandler
     Public Event SaveTable2DBStart As SaveTable2DBStartEventHandler
     Public Event SaveSenderDataRow2DBStarted As SaveSenderDataRow2DBStartedEventHandler
+
+    Public Delegate Sub ImportStepStartedEventHandler(ByVal strStepDescription As String)
+    Public Delegate Sub PrepareImportTableStartEventHandler(ByVal strTblName As String)
+    Public Delegate Sub TranslateSenderDataRowStartedEventHandler(ByVal strTblName As String, ByVal strPrimKeyExtID As String)
+    Public Delegate Sub SaveTable2DBStartEventHandler(ByVal strTblName As String)
+    Public Delegate Sub SaveSenderDataRow2DBStartedEventHandler(ByVal strTblName As String, ByVal strPrimKeyExtID As String)
+    Public Delegate Sub SaveToDBFinishedEventHandler(ByVal blnSuccess As Boolean)
 
 #End Region
 
