@@ -180,7 +180,7 @@ Public Module Program
 
     ''' <summary>The sendHeader must carry this service's customer number, IK and password.</summary>
     Private Sub CheckLogin(doc As XmlDocument)
-        Dim header As XmlNode = Child(doc.DocumentElement, "sendHeader")
+        Dim header As XmlNode = doc.SelectSingleNode("//*[local-name()='sendHeader']")
         If header Is Nothing Then Throw New FiveRxFault("Der sendHeader fehlt.")
         If Text(header, "rzKdNr") <> m_RzKdNr OrElse Text(header, "apoIk") <> m_ApoIk OrElse Text(header, "pw") <> m_Pw Then
             Throw New FiveRxFault("Anmeldung abgelehnt: Kundennummer, IK oder Kennwort ist falsch.")
