@@ -47,9 +47,9 @@ Public Class PatchMeTests
                "</VersionInfo><CmdList>" & String.Join("", cmds) & "</CmdList></PatchUpdInfo>"
     End Function
 
-    Private Shared Function Cmd(strAction As String, strSrc As String, strDest As String) As String
+    Private Shared Function Cmd(strAction As String, strSrc As String, strDest As String, Optional strArguments As String = "", Optional strExecuteMode As String = "") As String
         Return "<Cmd><Action>" & strAction & "</Action><Src>" & strSrc & "</Src><Dest>" & Security.SecurityElement.Escape(strDest) &
-               "</Dest><ExecuteMode></ExecuteMode></Cmd>"
+               "</Dest><Arguments>" & Security.SecurityElement.Escape(strArguments) & "</Arguments><ExecuteMode>" & strExecuteMode & "</ExecuteMode></Cmd>"
     End Function
 
     ' Opens the window as a user does and types the web base into the advanced box.
@@ -70,12 +70,13 @@ Public Class PatchMeTests
     End Function
 
     <Fact>
-    Public Sub PatchRun_DownloadsAndUnzipsIntoTheResolvedDestsAndShowsSuccess()
+    Public Sub PatchRun_DownloadsUnzipsAndStartsAProcessAndShowsSuccess()
         SetRegistry("1.00.005", "1.00.005")
         Environment.SetEnvironmentVariable("PATCHME_TEST_DIR", strDir)
         server.AddText(conInfo, InfoXml("1.00.000", "1.01.000",
                                         Cmd("download", "readme.txt", "%PATCHME_TEST_DIR%/dl/readme.txt"),
-                                        Cmd("unzip", "files.zip", "<HKEY_CURRENT_USER\" & conRegPath & "\InstDir>/a.txt")))
+                                        Cmd("unzip", "files.zip", "<HKEY_CURRENT_USER\" & conRegPath & "\InstDir>/a.txt"),
+                                        Cmd("startprocess", "/bin/sh", "", "-c ""cat %PATCHME_TEST_DIR%/inst/sub/b.txt > %PATCHME_TEST_DIR%/started.txt""", "+Wait")))
         server.AddText("/readme.txt", "readme 1.01")
         Using ms As New MemoryStream()
             Using zip As New ZipArchive(ms, ZipArchiveMode.Create, True)
@@ -96,9 +97,10 @@ Public Class PatchMeTests
             Assert.Equal("readme 1.01", File.ReadAllText(Path.Combine(strDir, "dl", "readme.txt")))
             Assert.Equal("new a.txt", File.ReadAllText(Path.Combine(strDir, "inst", "a.txt")))
             Assert.Equal("new sub/b.txt", File.ReadAllText(Path.Combine(strDir, "inst", "sub", "b.txt")))
+            Assert.Equal("new sub/b.txt", File.ReadAllText(Path.Combine(strDir, "started.txt")))
             Assert.True(f.pbxOK.Visible)
             Assert.NotEqual(Drawing.Color.Red, f.BackColor)
-            Assert.Equal("2 Schritte beendet", f.lblProgressInfo.Text)
+            Assert.Equal("3 Schritte beendet", f.lblProgressInfo.Text)
             Assert.Equal("1.01.000", f.txtDestVersion.Text)
         Finally
             f.Close()
