@@ -39,7 +39,6 @@ Partial Class frmGetNumValueFromDialog
         Me.ctlNumValue.Name = "ctlNumValue"
         Me.ctlNumValue.Size = New System.Drawing.Size(180, 20)
         Me.ctlNumValue.TabIndex = 1
-        Me.ctlNumValue.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         '
         'lblMinMaxValInfo
         '
