@@ -289,7 +289,8 @@ Public Class Form1
                 If _lngCurSize >= 0 Then
                     Dim intPercent As Double = CDbl(_lngCurSize) / CDbl(_lngInitSize) * 100.0
                     Debug.Print(intPercent.ToString)
-                    Me.BGWorker.ReportProgress(CInt(intPercent))
+                    ' Set here on the UI thread: the worker may already be done, and ReportProgress then throws.
+                    Me.ProgressBar1.Value = CInt(intPercent)
                 End If
             Else
                 Exit Do
