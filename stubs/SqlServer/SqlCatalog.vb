@@ -57,6 +57,8 @@ Namespace SqlServerStandIn
                     "UNION ALL SELECT object_id, name, schema_id, 'V', 'VIEW', 0, 0 FROM sys_views " &
                     "UNION ALL SELECT object_id, name, schema_id, 'PK', 'PRIMARY_KEY_CONSTRAINT', parent_object_id, 0 FROM sys_key_constraints " &
                     "UNION ALL SELECT object_id, name, schema_id, 'F', 'FOREIGN_KEY_CONSTRAINT', parent_object_id, 0 FROM sys_foreign_keys",
+                "sys_all_objects AS SELECT * FROM sys_objects",
+                "sys_dm_server_services AS SELECT 'SQL Server (MSSQLSERVER)' AS servicename, 2 AS startup_type, 'Automatic' AS startup_type_desc, 4 AS status, 'Running' AS status_desc, 'NT Service\MSSQLSERVER' AS service_account",
                 "sys_extended_properties AS SELECT 0 AS class, '' AS class_desc, 0 AS major_id, 0 AS minor_id, '' AS name, NULL AS value WHERE 0",
                 "sys_database_files AS SELECT 1 AS file_id, 0 AS type, 'ROWS' AS type_desc, " & db & " AS name, " & Tok.StrLit(_catalog.DatabaseFile(CurrentDatabase)).Text & " AS physical_name, 0 AS state, 'ONLINE' AS state_desc, 1024 AS size, -1 AS max_size, 128 AS growth " &
                     "UNION ALL SELECT 2, 1, 'LOG', " & db & " || '_log', " & Tok.StrLit(_catalog.DatabaseFile(CurrentDatabase) & "-wal").Text & ", 0, 'ONLINE', 128, -1, 10",
@@ -126,7 +128,8 @@ Namespace SqlServerStandIn
                 Case "isintegratedsecurityonly", "isclustered", "isfulltextinstalled", "issingleuser", "ishadrenabled" : Return 0
                 Case "processid" : Return Diagnostics.Process.GetCurrentProcess().Id
                 Case "buildclrversion" : Return "v4.0.30319"
-                Case "instancedefaultdatapath", "instancedefaultlogpath" : Return _catalog.DataDir & IO.Path.DirectorySeparatorChar
+                Case "instancedefaultdatapath", "instancedefaultlogpath", "instancedefaultbackuppath" : Return _catalog.DataDir & IO.Path.DirectorySeparatorChar
+                Case "sqlsortordername" : Return "nocase_iso"
                 Case Else : Return DBNull.Value
             End Select
         End Function

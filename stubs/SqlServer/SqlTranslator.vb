@@ -235,11 +235,18 @@ Namespace SqlServerStandIn
 
     Partial Friend Class SqlSession
 
+        Private Shared ReadOnly IsoDateT As New Text.RegularExpressions.Regex("^\d{4}-\d{2}-\d{2}T\d{2}:\d{2}(:\d{2}(\.\d{1,7})?)?$")
         Private Shared ReadOnly HintWords As String() = {"NOLOCK", "READUNCOMMITTED", "ROWLOCK", "UPDLOCK", "HOLDLOCK", "TABLOCK", "TABLOCKX", "PAGLOCK", "READPAST", "XLOCK", "NOWAIT", "SERIALIZABLE", "READCOMMITTED", "REPEATABLEREAD"}
 
         ''' <summary>Translates one statement's tokens to SQLite text.</summary>
         Public Function Translate(toks As List(Of Tok)) As String
-            Dim t As List(Of Tok) = ResolveNames(toks)
+            Dim t As List(Of Tok) = ResolveNames(RemoveHints(toks))
+            ' date literals in ISO form with "T" compare like the stored text "yyyy-MM-dd HH:mm:ss.fff"
+            For k As Integer = 0 To t.Count - 1
+                If t(k).Kind = TokKind.Str AndAlso IsoDateT.IsMatch(t(k).Name) Then
+                    t(k) = Tok.StrLit(SqlFunctions.DateText(Date.Parse(t(k).Name, CultureInfo.InvariantCulture, DateTimeStyles.None)))
+                End If
+            Next
             t = RewriteFunctions(t)
             t = RewriteTop(t)
             t = RewriteConcat(t)
@@ -396,6 +403,7 @@ Namespace SqlServerStandIn
                     Case "OBJECT_NAME" : repl = "(SELECT name FROM sqlite_master WHERE rowid = (" & inner(0) & "))"
                     Case "COL_NAME" : repl = "(SELECT name FROM pragma_table_info((SELECT name FROM sqlite_master WHERE rowid = (" & inner(0) & "))) WHERE cid + 1 = (" & inner(1) & "))"
                     Case "SERVERPROPERTY" : repl = Tok.Literal(ServerProperty(args(0)(0).Name)).Text
+                    Case "CONNECTIONPROPERTY" : repl = If(args(0)(0).Name.Equals("net_transport", StringComparison.OrdinalIgnoreCase), "'TCP'", If(args(0)(0).Name.Equals("protocol_type", StringComparison.OrdinalIgnoreCase), "'TSQL'", "NULL"))
                     Case "DB_NAME" : repl = Tok.StrLit(CurrentDatabase).Text
                     Case "DB_ID" : repl = Tok.Literal(DatabaseId(If(args.Count = 0, CurrentDatabase, args(0)(0).Name))).Text
                     Case "SUSER_SNAME", "SUSER_NAME", "ORIGINAL_LOGIN" : repl = Tok.StrLit(Login.Name).Text

@@ -1,0 +1,175 @@
+Imports System.Data
+Imports System.Data.Common
+Imports System.Data.SqlClient
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports Xunit
+Imports SQLTools = TeldaRix.clsDataSQLTools
+
+''' <summary>
+''' Starts the SQL Server stand-in (stubs/SqlServer, built with the solution) under mono on a free
+''' port with an empty data folder, and stops it.
+''' </summary>
+Public Class SqlServerStandInProcess
+    Implements IDisposable
+
+    Public Const SaPassword As String = "Test-sa-1"
+    Public ReadOnly Port As Integer
+    Public ReadOnly DataDir As String
+    Private ReadOnly _proc As Process
+
+    Public Sub New()
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(dir, "ProofsAndAlgorithms.sln"))
+            dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
+        End While
+        Dim exe As String = Path.Combine(dir, "stubs", "SqlServer", "bin", "Debug", "net48", "SqlServerStandIn.exe")
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Port = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        DataDir = Path.Combine(Path.GetTempPath(), "SqlStandIn-" & Guid.NewGuid().ToString("N"))
+        _proc = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & Port & " --data """ & DataDir & """ --sa-password " & SaPassword) With {.UseShellExecute = False})
+        Dim until As Date = Date.Now.AddSeconds(30)
+        Do
+            Try
+                Using c As New TcpClient("127.0.0.1", Port)
+                    Exit Do
+                End Using
+            Catch ex As SocketException
+                If Date.Now > until Then Throw
+                Threading.Thread.Sleep(200)
+            End Try
+        Loop
+    End Sub
+
+    ''' <summary>A connection built by 009's CreateCnn, as the parts build it from their settings.</summary>
+    Public Function CreateCnn(strDBName As String) As DbConnection
+        Return SQLTools.CreateCnn(SQLTools.DBSysEnum.MSSQLServer, "127.0.0.1", strDBName, "sa", SaPassword, False, "$UseDft$", Port)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SqlConnection.ClearAllPools()
+        If Not _proc.HasExited Then _proc.Kill()
+        _proc.WaitForExit(5000)
+        Try
+            Directory.Delete(DataDir, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
+
+''' <summary>009's SQL Server paths (clsDataSQLTools with DBSysEnum.MSSQLServer) against the stand-in.</summary>
+Public Class SqlServerStandInPathsTests
+    Implements IClassFixture(Of SqlServerStandInProcess)
+
+    Private ReadOnly _srv As SqlServerStandInProcess
+
+    Public Sub New(srv As SqlServerStandInProcess)
+        _srv = srv
+    End Sub
+
+    ''' <summary>A fresh database with a table keyed by an identity column.</summary>
+    Private Function NewDatabase() As DbConnection
+        Dim strDB As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim cnnMaster As DbConnection = _srv.CreateCnn("master")
+        Assert.Equal(-1, SQLTools.ExecuteSqlText(cnnMaster, "CREATE DATABASE [" & strDB & "]"))
+        Dim cnn As DbConnection = _srv.CreateCnn(strDB)
+        SQLTools.ExecuteSqlText(cnn, "CREATE TABLE [dbo].[Artikel] ([ArtID] [int] IDENTITY(1,1) NOT NULL, [Name] [nvarchar](50) NOT NULL, " &
+                                     "[Preis] [money] NULL, [Stand] [datetime] NULL, CONSTRAINT [PK_Artikel] PRIMARY KEY CLUSTERED ([ArtID] ASC))")
+        Return cnn
+    End Function
+
+    <Fact>
+    Public Sub CreateCnn_ExecuteSqlText_DLookup_RoundTrip()
+        Dim cnn As DbConnection = NewDatabase()
+        Assert.IsType(Of SqlConnection)(cnn)
+        Assert.Equal(ConnectionState.Open, If(SQLTools.OpenCnn(cnn) = SQLTools.CnnOpenRetEnum.Opened, cnn.State, ConnectionState.Broken))
+        Assert.Equal(2, SQLTools.ExecuteSqlText(cnn, "INSERT INTO dbo.Artikel (Name, Preis) VALUES (N'Salbe', 4.5); INSERT INTO dbo.Artikel (Name, Preis) VALUES (N'Tee', 2)"))
+        cnn.Close()
+
+        ' DLookup opens and closes the connection itself; names compare case-insensitively as on SQL Server
+        Assert.Equal(4.5D, CDec(SQLTools.DLookup(cnn, "SELECT Preis FROM dbo.Artikel WHERE Name = 'salbe'")))
+        Assert.Equal(2, SQLTools.DLookup(cnn, "SELECT TOP 1 ArtID FROM Artikel ORDER BY ArtID DESC"))
+        Assert.Equal("keiner", SQLTools.DLookup(cnn, "SELECT Name FROM Artikel WHERE ArtID = 99", "keiner"))
+        Assert.Equal(ConnectionState.Closed, cnn.State)
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteSqlText_WithNoCount_ReturnsRowCountFromAtAtRowcount()
+        Dim cnn As DbConnection = NewDatabase()
+        SQLTools.ExecuteSqlText(cnn, "INSERT INTO Artikel (Name) VALUES ('A'); INSERT INTO Artikel (Name) VALUES ('B'); INSERT INTO Artikel (Name) VALUES ('C')")
+        cnn.Open()
+        Try
+            ' under NOCOUNT the statement reports no count (-1); the branch for SQL Server asks @@ROWCOUNT
+            Assert.Equal(-1, SQLTools.ExecuteSqlText(cnn, "SET NOCOUNT ON; UPDATE Artikel SET Preis = 1 WHERE Name <> 'B'"))
+            Assert.Equal(2, SQLTools.ExecuteSqlText(cnn, "SET NOCOUNT ON; UPDATE Artikel SET Preis = 1 WHERE Name <> 'B'", True))
+        Finally
+            cnn.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetDataTable_FillSchema_ThenSaveDataTableToDB_WritesInsertUpdateDelete()
+        Dim cnn As DbConnection = NewDatabase()
+        SQLTools.ExecuteSqlText(cnn, "INSERT INTO Artikel (Name, Preis, Stand) VALUES ('Alt', 1, '2024-03-01T10:00:00'); INSERT INTO Artikel (Name, Preis) VALUES ('Weg', 2)")
+
+        Dim dt As DataTable = SQLTools.GetDataTable(cnn, "Artikel", blnFillShema:=True)
+        Assert.NotNull(dt)
+        ' the schema comes from the server: key, identity, NOT NULL and the column types
+        Assert.Equal({"ArtID"}, dt.PrimaryKey.Select(Function(c) c.ColumnName).ToArray())
+        Assert.True(dt.Columns("ArtID").AutoIncrement)
+        Assert.False(dt.Columns("Name").AllowDBNull)
+        Assert.Equal(GetType(Decimal), dt.Columns("Preis").DataType)
+        Assert.Equal(GetType(Date), dt.Columns("Stand").DataType)
+        Assert.Equal(New Date(2024, 3, 1, 10, 0, 0), dt.Rows.Find(1)("Stand"))
+
+        dt.Rows.Find(1)("Preis") = 7.25D
+        dt.Rows.Find(2).Delete()
+        Dim drNew As DataRow = dt.NewRow()
+        drNew("Name") = "Neu"
+        dt.Rows.Add(drNew)
+        Dim blnError As Boolean = False
+        Dim intDel, intIns, intUpd As Integer
+        SQLTools.SaveDataTableToDB(cnn, dt, Global.TeldaRix.clsEnums.PermValEnum.permVal_EditAddDelete, "Artikel", "ArtID",
+                                   SQLTools.PrimKeyFldValueGenModeEnum.DBAutoVal, blnError:=blnError, intCntDel:=intDel, intCntIns:=intIns, intCntUpd:=intUpd)
+        Assert.False(blnError)
+        Assert.Equal({1, 1, 1}, {intDel, intIns, intUpd})
+        ' the identity value the server gave is set back into the new row
+        Assert.Equal(3, CInt(drNew("ArtID")))
+
+        Dim dtDB As DataTable = SQLTools.GetDataTable(cnn, "SELECT ArtID, Name, Preis FROM Artikel ORDER BY ArtID")
+        Assert.Equal({"1:Alt:7.25", "3:Neu:"}, dtDB.Rows.Cast(Of DataRow).Select(Function(r) r("ArtID").ToString() & ":" & r("Name").ToString() & ":" & If(r.IsNull("Preis"), "", CDec(r("Preis")).ToString("0.##", Globalization.CultureInfo.InvariantCulture))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SqlBulkCopy_OfDataTable_LandsRowsWithKeptIdentity()
+        Dim cnn As SqlConnection = DirectCast(NewDatabase(), SqlConnection)
+        Dim src As New DataTable()
+        src.Columns.Add("ArtID", GetType(Integer))
+        src.Columns.Add("Name", GetType(String))
+        src.Columns.Add("Preis", GetType(Decimal))
+        For i As Integer = 1 To 250
+            src.Rows.Add(100 + i, "Artikel " & i, If(i Mod 10 = 0, CObj(DBNull.Value), CObj(i / 4D)))
+        Next
+        cnn.Open()
+        Try
+            Using bulkCopy As New SqlBulkCopy(cnn, SqlBulkCopyOptions.KeepIdentity Or SqlBulkCopyOptions.KeepNulls, Nothing)
+                bulkCopy.DestinationTableName = "dbo.Artikel"
+                bulkCopy.BatchSize = 100
+                bulkCopy.WriteToServer(src)
+            End Using
+        Finally
+            cnn.Close()
+        End Try
+        Assert.Equal(250, SQLTools.DLookup(cnn, "SELECT COUNT(*) FROM Artikel"))
+        Assert.Equal(350, SQLTools.DLookup(cnn, "SELECT MAX(ArtID) FROM Artikel"))
+        Assert.Equal(25, SQLTools.DLookup(cnn, "SELECT COUNT(*) FROM Artikel WHERE Preis IS NULL"))
+        Assert.Equal(12.25D, CDec(SQLTools.DLookup(cnn, "SELECT Preis FROM Artikel WHERE ArtID = 149")))
+        ' the next identity value follows the kept ones
+        SQLTools.ExecuteSqlText(cnn, "INSERT INTO Artikel (Name) VALUES ('danach')")
+        Assert.Equal(351, SQLTools.DLookup(cnn, "SELECT ArtID FROM Artikel WHERE Name = 'danach'"))
+    End Sub
+
+End Class
