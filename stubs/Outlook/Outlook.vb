@@ -217,9 +217,12 @@ Namespace Microsoft.Office.Interop.Outlook
                 AddAddresses(msg.To, [To])
                 AddAddresses(msg.CC, CC)
                 AddAddresses(msg.Bcc, BCC)
+                ' Written as a header: Mono's mail writer leaves ReplyToList out of the file.
+                Dim lstReplyTo As New List(Of String)
                 For Each r As Recipient In ReplyRecipients
-                    If r.Address.Length > 0 Then msg.ReplyToList.Add(r.Address)
+                    If r.Address.Length > 0 Then lstReplyTo.Add(r.Address)
                 Next
+                If lstReplyTo.Count > 0 Then msg.Headers.Add("Reply-To", String.Join(", ", lstReplyTo))
                 msg.Subject = Subject
                 msg.IsBodyHtml = (BodyFormat = OlBodyFormat.olFormatHTML)
                 msg.Body = If(msg.IsBodyHtml, HTMLBody, Body)
