@@ -195,4 +195,32 @@ Namespace Global.System.Data.OleDb
 
     End Class
 
+    ''' <summary>
+    ''' The OleDb provider factory. On Mono, DbProviderFactories.GetFactory("System.Data.OleDb") keeps
+    ''' answering with System.Data's own factory (an app.config entry for that name is not taken), so a
+    ''' caller that needs this one names OleDbFactory.Instance.
+    ''' </summary>
+    Public NotInheritable Class OleDbFactory
+        Inherits DbProviderFactory
+
+        Public Shared ReadOnly Instance As New OleDbFactory
+
+        Public Overrides Function CreateConnection() As DbConnection
+            Return New OleDbConnection
+        End Function
+
+        Public Overrides Function CreateCommand() As DbCommand
+            Return New OleDbCommand
+        End Function
+
+        Public Overrides Function CreateParameter() As DbParameter
+            Return New OleDbParameter
+        End Function
+
+        Public Overrides Function CreateDataAdapter() As DbDataAdapter
+            Return New OleDbDataAdapter
+        End Function
+
+    End Class
+
 End Namespace
