@@ -252,14 +252,14 @@ Public Class clsDataMgr
         Dim actions() As clsDataSQLTools.DataActionEnum = Nothing
         If Me.MyCnn Is Nothing OrElse Me.MyDataTable Is Nothing Then Throw New Exception("Keine Connection oder keine Daten!")
         If dr IsNot Nothing Then
-            Dim objKey As Object = If(dr.RowState = DataRowState.Deleted, dr(Me.MyPrimKeyFldName, DataRowVersion.Original), dr(Me.MyPrimKeyFldName))
-            strFilter = "[" & Me.MyPrimKeyFldName & "] = " & DataViewFilterValue(objKey)
             Select Case dr.RowState
                 Case DataRowState.Added : actions = {clsDataSQLTools.DataActionEnum.Insert}
                 Case DataRowState.Modified : actions = {clsDataSQLTools.DataActionEnum.Update}
                 Case DataRowState.Deleted : actions = {clsDataSQLTools.DataActionEnum.Delete}
                 Case Else : Return True
             End Select
+            Dim objKey As Object = If(dr.RowState = DataRowState.Deleted, dr(Me.MyPrimKeyFldName, DataRowVersion.Original), dr(Me.MyPrimKeyFldName))
+            strFilter = "[" & Me.MyPrimKeyFldName & "] = " & DataViewFilterValue(objKey)
         End If
         _blnSavingRow = True
         Try

@@ -201,7 +201,7 @@ Partial Public Class clsDataSQLTools
     ''' objFldNamesAndValuesForCrit hält Name/Wert-Paare oder Name/Wert/Operator-Tripel (erkannt daran, dass jedes dritte Element ein Vergleichsoperator ist).
     ''' </summary>
     ''' <param name="blnMoreCritOperatorsGiven">OUT: True bei Tripeln</param>
-    ''' <param name="blnUsePrimKeyCrit">OUT: True, wenn ein Primary-Key-Feld angegeben ist</param>
+    ''' <param name="blnUsePrimKeyCrit">OUT: True, wenn ein Primary-Key-Feld mit Wert angegeben ist (dann gibt es den Parameter @PrimKeyFldCritVal)</param>
     ''' <param name="intFldNamesAndValuesCritCount">OUT: Anzahl der Feld-Kriterien</param>
     ''' <param name="blnUseMoreCrit">OUT: True, wenn strMoreCrit angegeben ist</param>
     ''' <param name="blnError">OUT: True bei Fehler (dann Rückgabe "")</param>
@@ -214,11 +214,13 @@ Partial Public Class clsDataSQLTools
                                            Optional ByVal strCritOnNullPrimKeyVal As String = "1=2", Optional ByVal blnWithWHERE As Boolean = False) As String
         Dim lstCrit As New List(Of String)
         Try
-            blnUsePrimKeyCrit = Not String.IsNullOrEmpty(strPrimKeyFldName)
-            If blnUsePrimKeyCrit Then
+            ' A key field with a null value matches nothing: strCritOnNullPrimKeyVal, and no key parameter.
+            blnUsePrimKeyCrit = False
+            If Not String.IsNullOrEmpty(strPrimKeyFldName) Then
                 If objPrimKeyVal Is Nothing OrElse objPrimKeyVal Is DBNull.Value Then
                     lstCrit.Add(strCritOnNullPrimKeyVal)
                 Else
+                    blnUsePrimKeyCrit = True
                     lstCrit.Add("[" & strPrimKeyFldName & "] = " & strPrimKeyValParamName)
                 End If
             End If
