@@ -75,8 +75,8 @@ Namespace SqlServerStandIn
         Public Sub Init(saPassword As String)
             Using c As SqliteConnection = OpenMaster()
                 Exec(c, "PRAGMA journal_mode=WAL;")
-                Exec(c, "CREATE TABLE IF NOT EXISTS __ss_databases (name TEXT COLLATE NOCASE PRIMARY KEY, database_id INTEGER, create_date TEXT, recovery_model INTEGER, collation_name TEXT)")
-                Exec(c, "CREATE TABLE IF NOT EXISTS __ss_logins (principal_id INTEGER PRIMARY KEY, name TEXT COLLATE NOCASE UNIQUE, pwd_hash TEXT, type TEXT, default_database TEXT, create_date TEXT, is_disabled INTEGER DEFAULT 0)")
+                Exec(c, "CREATE TABLE IF NOT EXISTS __ss_databases (name TEXT COLLATE NOCASE PRIMARY KEY, database_id INTEGER, create_date datetime, recovery_model INTEGER, collation_name TEXT)")
+                Exec(c, "CREATE TABLE IF NOT EXISTS __ss_logins (principal_id INTEGER PRIMARY KEY, name TEXT COLLATE NOCASE UNIQUE, pwd_hash TEXT, type TEXT, default_database TEXT, create_date datetime, is_disabled INTEGER DEFAULT 0)")
                 Exec(c, "CREATE TABLE IF NOT EXISTS __ss_role_members (role_id INTEGER, member_id INTEGER)")
                 If Scalar(c, "SELECT COUNT(*) FROM __ss_databases") IsNot Nothing AndAlso CLng(Scalar(c, "SELECT COUNT(*) FROM __ss_databases")) = 0 Then
                     Exec(c, "INSERT INTO __ss_databases VALUES ('master', 1, @a0, 3, 'Latin1_General_CI_AS')", Now())
@@ -100,7 +100,7 @@ Namespace SqlServerStandIn
                 Exec(c, "PRAGMA journal_mode=WAL;")
                 Exec(c, "CREATE TABLE IF NOT EXISTS __ss_identity (tbl TEXT COLLATE NOCASE, col TEXT COLLATE NOCASE, seed INTEGER, incr INTEGER, sqltype TEXT)")
                 Exec(c, "CREATE TABLE IF NOT EXISTS __ss_fkeys (fk_name TEXT COLLATE NOCASE, ord INTEGER, tbl TEXT COLLATE NOCASE, col TEXT COLLATE NOCASE, reftbl TEXT COLLATE NOCASE, refcol TEXT COLLATE NOCASE, on_delete INTEGER, on_update INTEGER, is_disabled INTEGER, is_not_trusted INTEGER)")
-                Exec(c, "CREATE TABLE IF NOT EXISTS __ss_users (principal_id INTEGER PRIMARY KEY, name TEXT COLLATE NOCASE UNIQUE, login TEXT COLLATE NOCASE, type TEXT, create_date TEXT)")
+                Exec(c, "CREATE TABLE IF NOT EXISTS __ss_users (principal_id INTEGER PRIMARY KEY, name TEXT COLLATE NOCASE UNIQUE, login TEXT COLLATE NOCASE, type TEXT, create_date datetime)")
                 Exec(c, "CREATE TABLE IF NOT EXISTS __ss_user_roles (role_id INTEGER, member_id INTEGER)")
                 If CLng(Scalar(c, "SELECT COUNT(*) FROM __ss_users")) = 0 Then
                     Exec(c, "INSERT INTO __ss_users VALUES (1, 'dbo', 'sa', 'S', @a0)", Now())

@@ -265,7 +265,7 @@ Namespace SqlServerStandIn
                         Exit While
                     ElseIf c.IsWord("GO") Then
                         Exit While
-                    ElseIf c.IsWord(StartWords) AndAlso EndsStatement(first, st.Toks(st.Toks.Count - 1), c, seenSelect, seenValues) Then
+                    ElseIf c.IsWord(StartWords) AndAlso EndsStatement(st.Toks, c, If(pos + 1 < toks.Count, toks(pos + 1), Nothing), seenSelect, seenValues) Then
                         Exit While
                     End If
                     If c.IsWord("SELECT") Then seenSelect = True
@@ -277,30 +277,34 @@ Namespace SqlServerStandIn
             Return st
         End Function
 
-        Private Shared Function EndsStatement(first As String, prev As Tok, k As Tok, seenSelect As Boolean, seenValues As Boolean) As Boolean
+        Private Shared Function EndsStatement(st As List(Of Tok), k As Tok, nxt As Tok, seenSelect As Boolean, seenValues As Boolean) As Boolean
+            Dim first As String = st(0).Name.ToUpperInvariant()
+            Dim prev As Tok = st(st.Count - 1)
+            Dim second As Tok = If(st.Count > 1, st(1), Nothing)
             If prev.IsOp("(") Then Return False
             If first = "GRANT" OrElse first = "REVOKE" OrElse first = "DENY" Then Return False
             Select Case k.Name.ToUpperInvariant()
                 Case "SELECT"
-                    If prev.IsWord("UNION", "ALL", "EXCEPT", "INTERSECT", "AS") Then Return False
+                    If prev.IsWord("UNION", "ALL", "EXCEPT", "INTERSECT", "AS", "FOR") Then Return False
                     If first = "INSERT" AndAlso Not seenSelect AndAlso Not seenValues Then Return False
-                    If first = "DECLARE" OrElse first = "CREATE" OrElse first = "ALTER" Then Return False
                     If first = "WITH" AndAlso Not seenSelect Then Return False
                     Return True
                 Case "SET"
-                    If first = "UPDATE" OrElse first = "ALTER" OrElse first = "CREATE" OrElse first = "MERGE" Then Return False
+                    If first = "UPDATE" OrElse first = "MERGE" Then Return False
+                    If first = "ALTER" AndAlso second IsNot Nothing AndAlso second.IsWord("DATABASE", "LOGIN", "USER") Then Return False
                     If prev.IsWord("DELETE", "UPDATE") Then Return False
                     Return True
                 Case "INSERT", "UPDATE", "DELETE"
-                    If first = "CREATE" OrElse first = "ALTER" OrElse first = "MERGE" Then Return False
-                    If prev.IsWord("ON") Then Return False
+                    If first = "MERGE" OrElse prev.IsWord("ON") Then Return False
                     Return True
                 Case "EXEC", "EXECUTE"
                     Return first <> "INSERT"
                 Case "IF"
-                    Return Not (first = "DROP" OrElse first = "CREATE")
+                    Return Not prev.IsWord("TABLE", "VIEW", "INDEX", "DATABASE", "LOGIN", "USER", "CONSTRAINT", "COLUMN", "PROCEDURE", "SCHEMA")
                 Case "DROP", "ALTER"
-                    Return first <> "ALTER"
+                    ' ALTER TABLE t DROP COLUMN c / ALTER COLUMN c stay in the ALTER statement
+                    If first = "ALTER" AndAlso Not (nxt IsNot Nothing AndAlso nxt.IsWord("TABLE", "INDEX", "DATABASE", "LOGIN", "USER", "ROLE", "SERVER", "VIEW", "AUTHORIZATION", "SCHEMA")) Then Return False
+                    Return True
                 Case Else
                     Return True
             End Select
@@ -493,7 +497,7 @@ Namespace SqlServerStandIn
                         If sr IsNot Nothing AndAlso schema.Columns.Contains("IsHidden") AndAlso TypeOf sr("IsHidden") Is Boolean AndAlso CBool(sr("IsHidden")) Then Continue For
                         Dim c As New ColumnInfo With {.Name = r.GetName(i)}
                         ' an expression without alias has no column name in SQL Server
-                        If sr IsNot Nothing AndAlso schema.Columns.Contains("IsAliased") AndAlso sr("IsExpression").Equals(True) AndAlso sr("IsAliased").Equals(False) Then c.Name = ""
+                        If sr IsNot Nothing AndAlso Convert.ToString(sr("BaseTableName")) = "" AndAlso Not HasAlias(sql, c.Name) Then c.Name = ""
                         Dim decl As String = ""
                         Try
                             decl = r.GetDataTypeName(i)
@@ -539,6 +543,14 @@ Namespace SqlServerStandIn
             _lastRowCount = res.Rows.Count
             res.BrowseInfo = _browse
             Return res
+        End Function
+
+        ''' <summary>Whether the query names the result column (an alias, or a plain column of a subquery or view).</summary>
+        Private Shared Function HasAlias(sql As String, name As String) As Boolean
+            If name = "" Then Return True
+            If Char.IsDigit(name(0)) Then Return False
+            If Not System.Text.RegularExpressions.Regex.IsMatch(name, "^[\w#$ ]+$") Then Return False
+            Return System.Text.RegularExpressions.Regex.IsMatch(sql, "(^|[\s\.\[""])" & System.Text.RegularExpressions.Regex.Escape(name) & "($|[\s\]"",])", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         End Function
 
         Private Shared Sub InferType(c As ColumnInfo, rows As List(Of Object()), k As Integer)

@@ -402,19 +402,19 @@ Namespace SqlServerStandIn
                     Case "OBJECT_ID" : repl = "(SELECT rowid FROM sqlite_master WHERE name = ss_objname(" & inner(0) & ") COLLATE NOCASE AND type IN ('table','view'))"
                     Case "OBJECT_NAME" : repl = "(SELECT name FROM sqlite_master WHERE rowid = (" & inner(0) & "))"
                     Case "COL_NAME" : repl = "(SELECT name FROM pragma_table_info((SELECT name FROM sqlite_master WHERE rowid = (" & inner(0) & "))) WHERE cid + 1 = (" & inner(1) & "))"
-                    Case "SERVERPROPERTY" : repl = Tok.Literal(ServerProperty(args(0)(0).Name)).Text
-                    Case "CONNECTIONPROPERTY" : repl = If(args(0)(0).Name.Equals("net_transport", StringComparison.OrdinalIgnoreCase), "'TCP'", If(args(0)(0).Name.Equals("protocol_type", StringComparison.OrdinalIgnoreCase), "'TSQL'", "NULL"))
+                    Case "SERVERPROPERTY" : repl = Tok.Literal(ServerProperty(ArgValue(args(0)))).Text
+                    Case "CONNECTIONPROPERTY" : repl = If(ArgValue(args(0)).Equals("net_transport", StringComparison.OrdinalIgnoreCase), "'TCP'", If(ArgValue(args(0)).Equals("protocol_type", StringComparison.OrdinalIgnoreCase), "'TSQL'", "NULL"))
                     Case "DB_NAME" : repl = Tok.StrLit(CurrentDatabase).Text
-                    Case "DB_ID" : repl = Tok.Literal(DatabaseId(If(args.Count = 0, CurrentDatabase, args(0)(0).Name))).Text
+                    Case "DB_ID" : repl = Tok.Literal(DatabaseId(If(args.Count = 0, CurrentDatabase, ArgValue(args(0))))).Text
                     Case "SUSER_SNAME", "SUSER_NAME", "ORIGINAL_LOGIN" : repl = Tok.StrLit(Login.Name).Text
                     Case "USER_NAME", "CURRENT_USER" : repl = "'dbo'"
                     Case "HOST_NAME" : repl = Tok.StrLit(Environment.MachineName).Text
                     Case "APP_NAME" : repl = "''"
                     Case "IS_SRVROLEMEMBER"
-                        repl = Tok.Literal(IsServerRoleMember(args(0)(0).Name, If(args.Count > 1, args(1)(0).Name, Login.Name))).Text
+                        repl = Tok.Literal(IsServerRoleMember(ArgValue(args(0)), If(args.Count > 1, ArgValue(args(1)), Login.Name))).Text
                     Case "IS_MEMBER" : repl = Tok.Literal(If(CBool(IsServerRoleMember("sysadmin", Login.Name)), 1, 0)).Text
                     Case "SCOPE_IDENTITY" : repl = Tok.Literal(LastIdentity).Text
-                    Case "IDENT_CURRENT" : repl = Tok.Literal(IdentCurrent(args(0)(0).Name)).Text
+                    Case "IDENT_CURRENT" : repl = Tok.Literal(IdentCurrent(ArgValue(args(0)))).Text
                     Case "COLUMNPROPERTY"
                         repl = "(SELECT CASE WHEN EXISTS (SELECT 1 FROM __ss_identity WHERE tbl = (SELECT name FROM sqlite_master WHERE rowid = (" & inner(0) & ")) AND col = " & inner(1) & ") THEN 1 ELSE 0 END)"
                 End Select
@@ -427,6 +427,17 @@ Namespace SqlServerStandIn
                 End If
             End While
             Return res
+        End Function
+
+        ''' <summary>The value of a function argument the stand-in answers itself: a literal, a variable or an expression.</summary>
+        Private Function ArgValue(arg As List(Of Tok)) As String
+            If arg.Count = 1 AndAlso arg(0).Kind = TokKind.Str Then Return arg(0).Name
+            If arg.Count = 1 AndAlso arg(0).Kind = TokKind.Var Then
+                Dim v As Object = Nothing
+                If _vars.TryGetValue(arg(0).Name, v) AndAlso Not SqlFunctions.IsNull(v) Then Return Convert.ToString(v, CultureInfo.InvariantCulture)
+                Return ""
+            End If
+            Return Convert.ToString(QueryScalar("SELECT " & Translate(arg)), CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>SELECT TOP n -> LIMIT n at the end of that SELECT.</summary>
