@@ -196,14 +196,16 @@ Public Class frmExample : Inherits Form
 
     Private Sub ShowZip(sender As Object, e As EventArgs)
         Dim f As New frm7zipCmdLine
+        ' The form looks for 7za.exe below its folder and %ProgramFiles%; here Debian's 7za is taken.
+        If f.SevenZipExeFullPath = "" AndAlso File.Exists("/usr/bin/7za") Then f.SevenZipExeFullPath = "/usr/bin/7za"
         f.SrcFileFullPath = _DbPath
         f.Show()
     End Sub
 
     Private Sub ShowFileCopy(sender As Object, e As EventArgs)
         Dim f As New frmFileCopyJob
-        f.AddCopyJob(frmFileCopyJob.FileOrDirEnum.File, _DbPath, Path.Combine(_DataDir, "Example-Kopie.mdb"), "Datenbank sichern")
         f.Show()
+        f.AddCopyJob(frmFileCopyJob.FileOrDirEnum.File, _DbPath, Path.Combine(_DataDir, "Example-Kopie.mdb"), "Datenbank sichern")
     End Sub
 
 End Class
