@@ -46,7 +46,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1,14330")>  _
         Public Property SqlSrvName() As String
             Get
                 Return CType(Me("SqlSrvName"),String)
@@ -70,7 +70,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("1433")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
         Public Property SqlSrvPort() As String
             Get
                 Return CType(Me("SqlSrvPort"),String)
