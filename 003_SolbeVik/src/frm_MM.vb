@@ -120,6 +120,8 @@ Public Class frm_MM
 
             'Run Exports
             expDS = expDat.RunExport("IXLAROExport")
+            ' RunExport keeps an error it caught (such as the licence check's) and returns Nothing.
+            If expDS Is Nothing Then Throw clsErrHandler.LastException
             lngPartsCounter = 0
 
             ' An empty result list writes no file but still ends with "Export finished".
@@ -145,7 +147,7 @@ Public Class frm_MM
                     Case ExportFormatEnum.CSV
                         expDat.SaveExportDataSetAsCsvFiles(expDsPart, expToFileFullPath)
 
-                    Case ExportFormatEnum.XLSX
+                    Case ExportFormatEnum.Excel
                         expDat.SaveExportDataSetAsExcelFiles(expDsPart, expToFileFullPath)
 
                 End Select
@@ -293,7 +295,7 @@ Public Class frm_MM
             EnumToComboBox(Me.cboExportFormat, GetType(ExportFormatEnum))
             ' Set before the paths are filled in, so a format change event fired here finds an
             ' empty target path and rewrites nothing.
-            Me.cboExportFormat.SelectedValue = ExportFormatEnum.XML
+            Me.cboExportFormat.SelectedValue = CInt(ExportFormatEnum.XML)
 
             If My.Application.CommandLineArgs.Count > 0 Then
                 MyParser.ParseArguments(My.Application.CommandLineArgs)
@@ -357,7 +359,7 @@ Public Class frm_MM
         strSrcDBFilePath = dlgFileDialogs.DialogReturn
 
         'Setzen des source-db-Pfades in der initialen tbl-Action
-        SetExpDfnFileSrcDB(strExpDfnFileFullPath,, strSrcDBFilePath,, "$SteriBase$")
+        SetExpDfnFileSrcDB(strExpDfnFileFullPath, "", strSrcDBFilePath, "", "$SteriBase$", TeldaRix.clsDataSQLTools.DBSysEnum.MSAccess)
     End Sub
 
     Private Sub ctlSetInitTblCrit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ctlSetInitTblCrit.Click
@@ -419,7 +421,7 @@ Public Class frm_MM
             strMgmtInfo1 = "$EVAL:System.Guid.NewGuid()"
             strMgmtInfo2 = "$EVAL:System.DateTime.Now()"
             SetExpDfnFileMgmtInfo(strExpDFNFileFullPath, strZubSenderId, strZubSystemId, strZubEmpfaengerId, strZubSystemEmpfaengerId,
-                                  strVersion, strProcessName, strMgmtInfo1, strMgmtInfo2, ImportStatEnum.Neu)
+                                  strVersion, strProcessName, strMgmtInfo1, strMgmtInfo2, ImportStatEnum.ToBeImported)
 
         Catch ex As Exception
             DisplayError(ex)

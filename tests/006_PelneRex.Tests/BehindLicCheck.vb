@@ -14,9 +14,9 @@ Friend Module BehindLicCheck
         obj.GetType.GetField(strName, conFlags).SetValue(obj, value)
     End Sub
 
-    Private Sub CallPrivate(obj As Object, strName As String)
-        obj.GetType.GetMethod(strName, conFlags).Invoke(obj, Nothing)
-    End Sub
+    Private Function CallPrivate(obj As Object, strName As String) As Object
+        Return obj.GetType.GetMethod(strName, conFlags).Invoke(obj, Nothing)
+    End Function
 
     ''' <summary>The steps of clsDataImport.InitImport after CheckLic, on an open-able cnn_rcvr.</summary>
     Public Sub InitImport(imp As Global.PelneRex.clsDataImport)
@@ -50,8 +50,8 @@ Friend Module BehindLicCheck
             SetField(exp, "_DBSysID", intDBSysID)
             SetField(exp, "_DBNameOrPath", xnExp.SelectSingleNode("SrcDB/DBNameOrPath").InnerText)
             SetField(exp, "_cnnExpDB", TeldaRix.clsDataSQLTools.CreateCnn(intDBSysID, "", xnExp.SelectSingleNode("SrcDB/DBNameOrPath").InnerText, "", ""))
-            SetField(exp, "_DBNullValueKeyString", exp.GetDBNullValueKeyString())
-            exp.LoadGlobalFldRemoveList()
+            SetField(exp, "_DBNullValueKeyString", CallPrivate(exp, "GetDBNullValueKeyString"))
+            CallPrivate(exp, "LoadGlobalFldRemoveList")
             Dim ds As New DataSet(strDataSetName) With {.Locale = Globalization.CultureInfo.InvariantCulture}
             SetField(exp, "_ds_ret", ds)
             CallPrivate(exp, "CreateExportDataSet")
