@@ -198,7 +198,7 @@ Public Class ToolJobTests
     End Sub
 
     ''' <summary>A one-message SMTP server on 127.0.0.1 that keeps what the client sends.</summary>
-    Private NotInheritable Class SmtpSink
+    Friend NotInheritable Class SmtpSink
         Implements IDisposable
         Private ReadOnly _Listener As New TcpListener(IPAddress.Loopback, 0)
         Private ReadOnly _Task As Threading.Tasks.Task(Of String)

@@ -1,0 +1,251 @@
+Imports System.Data.Common
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+Imports SQLTools = TeldaRix.clsDataSQLTools
+
+' One short test a job group of 009's screens, each driven the way its caller drives it. A modal
+' dialog is answered from a timer that runs inside its message loop (Answer).
+Public Class ScreenJobTests
+
+    ''' <summary>Runs act on the first visible form of type T once a modal loop shows it.</summary>
+    Private Shared Sub Answer(Of T As Form)(act As Action(Of T))
+        Dim tmr As New Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 Dim f As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible)
+                                 If f Is Nothing Then Return
+                                 tmr.Stop()
+                                 tmr.Dispose()
+                                 act(f)
+                             End Sub
+        tmr.Start()
+    End Sub
+
+    ' Job 5: grid editor (edit and save a table, child manager on its own grid) and data viewer.
+    <Fact>
+    Public Sub GridEditorSavesAndViewerExportsToExcel()
+        Using cnn As DbConnection = ExampleDb.Create()
+            Dim f As New Global.TeldaRix.frmDataGridEditorBasic
+            f.DataMgr.Init(f, Global.TeldaRix.clsDataMgr.DataBndObjTypeEnum.DataGridViewControl, cnn, f.dgvMyGrid)
+            Assert.True(f.DataMgr.SetData("SELECT * FROM Kunden", , , "Kunden", "KundenID", , , Global.TeldaRix.clsEnums.PermValEnum.permVal_EditAddDelete))
+            f.DataMgr.BindAndFillDataGridView()
+            f.Show()
+            Assert.Equal(3, f.dgvMyGrid.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+            f.MyDataTable.Rows.Find(2)("Ort") = "Kiel"
+            f.btnSaveToDatabase.PerformClick()
+            Assert.Equal("Kiel", SQLTools.DLookup(cnn, "Kunden", "Ort", "KundenID", 2))
+
+            Dim fChild As New Form
+            Dim dgvChild As New DataGridView
+            fChild.Controls.Add(dgvChild)
+            Dim child As Global.TeldaRix.clsDataMgrUI = f.DataMgr.AddChildDataMgr(fChild, Global.TeldaRix.clsDataMgr.DataBndObjTypeEnum.DataGridViewControl, "Bestellungen", "KundenID", "KundenID", DGV:=dgvChild)
+            Assert.Same(fChild, child.MyForm)
+            Assert.Same(dgvChild, child.MyDataGridView)
+            Assert.Same(f, f.DataMgr.MyForm)
+            Assert.Same(f.dgvMyGrid, f.DataMgr.MyDataGridView)
+            Assert.Equal(3, child.MyDataTable.Rows.Count)
+            f.Close()
+
+            Dim v As New Global.TeldaRix.frmDataViewer
+            v.Cnn = cnn
+            v.SQLSelect = "SELECT KundenID, Name, Ort FROM Kunden ORDER BY KundenID"
+            v.ShowDataGrid(Global.TeldaRix.clsEnums.ShowFormMode.show)
+            Dim dt As DataTable = v.GetDataGridDataTable
+            Assert.Equal(3, v.DataGridViewControl.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+            ' The export button's path after its file dialog: clsExcel with the Excel stand-in.
+            Dim strXlsx As String = ExampleDb.NewTempPath(".xlsx")
+            Dim xl As New Global.TeldaRix.clsExcel
+            Assert.True(xl.ExportDataTable2Excel(dt, strXlsx, False, xl.GetExcelAppl))
+            v.Close()
+            Using wb As New ClosedXML.Excel.XLWorkbook(strXlsx)
+                Dim ws = wb.Worksheet(1)
+                Assert.Equal("Name", ws.Cell(1, 2).GetString)
+                Assert.Equal("Kiel", ws.Cell(3, 3).GetString)
+                Assert.Equal(3.0, ws.Cell(4, 1).GetDouble)
+            End Using
+        End Using
+    End Sub
+
+    ' Job 12: date dialog.
+    <Fact>
+    Public Sub DateDialogReturnsThePickedDate()
+        Answer(Of Global.TeldaRix.frmGetDateDlg)(Sub(f)
+                                                     f.dtmPicker1.Value = #5/7/2024 11:30:00 AM#
+                                                     f.btnOK.PerformClick()
+                                                 End Sub)
+        Dim blnCancelled As Boolean = True
+        Dim dtm As Date = New Global.TeldaRix.clsDateTime().GetDateTimeFromDlg(#5/1/2024#, "Liefertermin", , , , , , True, , blnCancelled)
+        Assert.False(blnCancelled)
+        Assert.Equal(#5/7/2024#, dtm)
+    End Sub
+
+    ' Job 13: XML editor (open, edit, save a file).
+    <Fact>
+    Public Sub XmlEditorOpensEditsAndSaves()
+        Dim strIn As String = ExampleDb.NewTempPath(".xml")
+        File.WriteAllText(strIn, "<?xml version=""1.0"" encoding=""utf-8""?><Kunden><Kunde Nr=""2"">Stern</Kunde><Ort>Hamburg</Ort></Kunden>")
+        Dim f As New Global.TeldaRix.frmXmlTreeViewEditor
+        f.XmlFileFullPathIn = strIn
+        f.XmlFileFullPathOut = ExampleDb.NewTempPath(".xml")
+        f.AllowEdits = True
+        f.Show()
+        Assert.True(f.ShowXmlInTreeView())
+        Dim nRoot As TreeNode = f.TV1.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Kunden")
+        Dim nOrtText As TreeNode = nRoot.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Ort").Nodes(0)
+        f.SetCurrentTreeNodeInEdit(nOrtText)
+        Assert.True(f.SetCurrentTreeNodeValue("Kiel"))
+        Assert.True(f.SaveTreeViewAsXml())
+        f.Close()
+        Dim xml As New Xml.XmlDocument
+        xml.Load(f.XmlFileFullPathOut)
+        Assert.Equal("<Kunden><Kunde Nr=""2"">Stern</Kunde><Ort>Kiel</Ort></Kunden>", xml.DocumentElement.OuterXml)
+    End Sub
+
+    ' Job 16: 7-Zip form with Debian's 7za.
+    <Fact>
+    Public Sub SevenZipFormZipsAndUnzips()
+        Dim strSrc As String = ExampleDb.NewTempPath(".txt")
+        File.WriteAllText(strSrc, "Lieferschein 4711")
+        Dim strOld As String = Environment.GetEnvironmentVariable("ProgramFiles")
+        If String.IsNullOrEmpty(strOld) Then Environment.SetEnvironmentVariable("ProgramFiles", Path.GetTempPath())
+        Dim f As New Global.TeldaRix.frm7zipCmdLine
+        Environment.SetEnvironmentVariable("ProgramFiles", strOld)
+        f.SevenZipExeFullPath = "/usr/bin/7za"
+        f.SrcFileFullPath = strSrc
+        f.ZipFileFullPath = ExampleDb.NewTempPath(".7z")
+        Dim intExit As Global.TeldaRix.frm7zipCmdLine.ExitCodes
+        Assert.True(f.ZipFile(True, intExit))
+        Assert.Equal(Global.TeldaRix.frm7zipCmdLine.ExitCodes.Success, intExit)
+        f.ExtractFolderFullPath = ExampleDb.NewTempPath("")
+        Assert.True(f.UnzipFile(True, intExit))
+        Assert.Equal("Lieferschein 4711", File.ReadAllText(Path.Combine(f.ExtractFolderFullPath, Path.GetFileName(strSrc))))
+        f.Close()
+    End Sub
+
+    ' Job 17: copy jobs for a file and a folder.
+    <Fact>
+    Public Sub FileCopyJobCopiesFileAndFolder()
+        Dim strDir As String = ExampleDb.NewTempPath("")
+        Directory.CreateDirectory(Path.Combine(strDir, "Sub"))
+        File.WriteAllText(Path.Combine(strDir, "Sub", "b.txt"), "b")
+        Dim strFile As String = Path.Combine(strDir, "a.txt")
+        File.WriteAllText(strFile, "a")
+        Dim strDest As String = ExampleDb.NewTempPath("")
+        Dim f As New Global.TeldaRix.frmFileCopyJob
+        f.Show()
+        f.AddCopyJob(Global.TeldaRix.frmFileCopyJob.FileOrDirEnum.File, strFile, Path.Combine(strDest, "a-Kopie.txt"))
+        f.AddCopyJob(Global.TeldaRix.frmFileCopyJob.FileOrDirEnum.Directory, Path.Combine(strDir, "Sub"), Path.Combine(strDest, "Sub"))
+        f.RunCopyJobs()
+        f.Close()
+        Assert.Equal("a", File.ReadAllText(Path.Combine(strDest, "a-Kopie.txt")))
+        Assert.Equal("b", File.ReadAllText(Path.Combine(strDest, "Sub", "b.txt")))
+    End Sub
+
+    ' Job 18: the mail form sends through SMTP.
+    <Fact>
+    Public Sub MailFormSendsBySmtp()
+        Using sink As New ToolJobTests.SmtpSink
+            Dim f As New Global.TeldaRix.frmMailSend
+            With f.FormData
+                .AdrTo = "kunde@example.org"
+                .Subject = "Aus dem Formular"
+                .Body = "Hallo"
+                .SMTPHost = "127.0.0.1"
+                .Port = sink.Port
+                .FromAdress = "beispiel@example.org"
+            End With
+            Assert.True(f.SendMail())
+            Assert.Contains("Subject: Aus dem Formular", sink.WaitForMessage())
+            f.Close()
+        End Using
+    End Sub
+
+    ' Job 20: the culture dialog (clsGlobalization) on OK and on cancel.
+    <Fact>
+    Public Sub CultureDialogGivesTheChosenCultureOrTheCancelValue()
+        Answer(Of Global.TeldaRix.frmGetValueFromDialog)(Sub(f) f.btnCancel.PerformClick())
+        Assert.Same(Globalization.CultureInfo.InvariantCulture, Global.TeldaRix.clsGlobalization.GetCultureInfoFromDlg(Globalization.CultureInfo.InvariantCulture))
+        Answer(Of Global.TeldaRix.frmGetValueFromDialog)(Sub(f)
+                                                             f.dgvValueList.CurrentCell = f.dgvValueList.Rows(1).Cells(1)
+                                                             f.btnOK.PerformClick()
+                                                         End Sub)
+        Assert.Equal("de", Global.TeldaRix.clsGlobalization.GetCultureInfoFromDlg(Globalization.CultureInfo.InvariantCulture).Name)
+    End Sub
+
+    ' Job 21: the dialogs, each answered as a user would.
+    <Fact>
+    Public Sub DialogsReturnTheUsersAnswer()
+        Dim fIb As New Global.TeldaRix.frmInputBox
+        Answer(Of Global.TeldaRix.frmInputBox)(Sub(f)
+                                                   f.txtInput.Text = "Neue Apotheke"
+                                                   f.btnOK.PerformClick()
+                                               End Sub)
+        fIb.ShowDialog()
+        Assert.True(fIb.DlgReturnOK)
+        Assert.Equal("Neue Apotheke", fIb.GetInputText)
+
+        Using cnn As DbConnection = ExampleDb.Create()
+            ' frmGetValueFromDialog through all three overloads: a table, a SELECT, an id/caption list.
+            Dim pick As Action(Of Global.TeldaRix.frmGetValueFromDialog) = Sub(f)
+                                                                                f.dgvValueList.CurrentCell = f.dgvValueList.Rows(1).Cells(1)
+                                                                                f.btnOK.PerformClick()
+                                                                            End Sub
+            Answer(pick)
+            Assert.Equal(2, CInt(Global.TeldaRix.clsToolsDiv.GetValueFromDialog(SQLTools.GetDataTable(cnn, "SELECT KundenID, Name FROM Kunden ORDER BY KundenID"))))
+            Answer(pick)
+            Assert.Equal(2, CInt(Global.TeldaRix.clsToolsDiv.GetValueFromDialog(cnn, "SELECT KundenID, Name FROM Kunden ORDER BY KundenID")))
+            Answer(pick)
+            Assert.Equal(20, CInt(Global.TeldaRix.clsToolsDiv.GetValueFromDialog(New Object() {10, "zehn", 20, "zwanzig", 30, "dreißig"})))
+        End Using
+
+        Dim fBtn As New Global.TeldaRix.frmGetValueFromDialogButtons
+        fBtn.SetButtonCaptions_0to4("Kunden", "Bestellungen")
+        Answer(Of Global.TeldaRix.frmGetValueFromDialogButtons)(Sub(f) f.btnChoose1.PerformClick())
+        fBtn.ShowDialog()
+        Assert.Equal(1, fBtn.ReturnID)
+
+        Answer(Of Global.TeldaRix.frmGetNumValueFromDialog)(Sub(f)
+                                                                f.ctlNumValue.Value = 12.5D
+                                                                f.btnOK.PerformClick()
+                                                            End Sub)
+        Assert.Equal(12.5D, Global.TeldaRix.clsToolsDiv.GetNumValueFromDialog("Rabatt:", "Rabatt", 1, 2D, 0D, 50D))
+
+        Answer(Of Global.TeldaRix.frmPwdDlg)(Sub(f)
+                                                 f.txtPwd.Text = "geheim"
+                                                 f.btnOK.PerformClick()
+                                             End Sub)
+        Assert.Equal("geheim", New Global.TeldaRix.clsToolsDiv().GetPwdFromDialog())
+
+        Dim lg As New Global.TeldaRix.clsLogin
+        Answer(Of Global.TeldaRix.frmLoginDlg)(Sub(f)
+                                                   f.ctlUsrName.Text = "sa"
+                                                   f.ctlPWD.Text = "Test-sa-1"
+                                                   ' Leaving the fields hands their text to the bound properties.
+                                                   f.ValidateChildren()
+                                                   f.ctlOK.PerformClick()
+                                               End Sub)
+        Assert.Equal(DialogResult.OK, lg.ShowLogInDlg("Anmeldung", "127.0.0.1,14330"))
+        Assert.Equal({"127.0.0.1,14330", "sa", "Test-sa-1"}, {lg.ServerAddress, lg.UsrName, lg.PWD})
+
+        Dim fPb As New Global.TeldaRix.frmProgressBar
+        fPb.Init1(0, 3, 1, "Kunden werden gelesen")
+        fPb.SetValue1(2, "Kunde 2 von 3")
+        Assert.Equal(2, fPb.pgb1.Value)
+        Assert.Equal("Kunde 2 von 3", fPb.lblValueInfoText1.Text)
+        fPb.Close()
+
+        Answer(Of Global.TeldaRix.frmDisplayText)(Sub(f) f.btnOK.PerformClick())
+        Assert.Equal(DialogResult.OK, New Global.TeldaRix.clsToolsDiv().DisplayText("Text", "Kopf", "Titel", Global.TeldaRix.clsEnums.ShowFormMode.showDialog))
+
+        ' frmErrorDisplay closes only after the OK-protection code is typed.
+        Dim strShownCode As String = ""
+        Answer(Of Global.TeldaRix.frmErrorDisplay)(Sub(f)
+                                                       strShownCode = f.OkProtectionCode
+                                                       f.txtOkProtectionCodeInp.Text = f.OkProtectionCode
+                                                       f.btnOK.PerformClick()
+                                                   End Sub)
+        Global.TeldaRix.clsErrHandler.DisplayError(New Exception("Datei gesperrt"), "", Global.TeldaRix.clsErrHandler.ExHandlingModeEnum.ShowMsg, Global.TeldaRix.clsEnums.OkProtectionLevelEnum.ThreeDigits)
+        Assert.Matches("^\d{3}$", strShownCode)
+    End Sub
+
+End Class
