@@ -56,4 +56,18 @@ Public Class CreatorAndToolsTests
         Assert.Equal("Auftrag_Pos" & vbCrLf, clsTools.ListDataSetRelationNames(NewParentChildDataSet()))
     End Sub
 
+    <Fact>
+    Public Sub ShowDataTableInGrid_ShowsTheTableInTheDataViewer()
+        Dim dt As DataTable = NewParentChildDataSet().Tables("Pos")
+        clsTools.ShowDataTableInGrid(dt)
+        Dim frm = Windows.Forms.Application.OpenForms.OfType(Of TeldaRix.frmDataViewer).Single
+        Try
+            Assert.Equal("Pos", frm.Text)
+            Assert.Same(dt, frm.GetDataGridDataTable)
+            Assert.True(frm.Visible)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
 End Class

@@ -51,6 +51,24 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub ExportSteps_WriteOneExcelFilePerTable()
+        Using db As New TestDb, box As New MsgBoxCatcher
+            Dim exp As New clsDataExport
+            exp.LoadExpDfnXml(NewExpDfn(db))
+            Dim ds As DataSet = BehindLicCheck.RunExport(exp)(0)
+            Dim strXlsx As String = Path.Combine(db.Dir, "xl", "exp.xlsx")
+            exp.SaveExportDataSetAsExcelFiles(ds, strXlsx)
+            Using wb As New ClosedXML.Excel.XLWorkbook(strXlsx)
+                Dim ws = wb.Worksheets.First
+                Assert.Equal("ArtName", ws.Cell(1, 3).GetString)
+                Assert.Equal("Klemme", ws.Cell(3, 3).GetString)
+            End Using
+            Assert.True(File.Exists(Path.Combine(db.Dir, "xl", "exp-MgmtInfo.xlsx")))
+            Assert.Empty(box.Texts)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExpDfnFileSetters_ChangeTheDefinitionFile()
         Using db As New TestDb
             Dim strDfn As String = NewExpDfn(db)

@@ -40,6 +40,51 @@ Public Class InboxTests
         End Using
     End Sub
 
+    Private Function CallPrivate(frm As frmInboxMgr, strName As String, ParamArray args As Object()) As Object
+        Return GetType(frmInboxMgr).GetMethod(strName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, args)
+    End Function
+
+    <Fact>
+    Public Sub InboxMgr_Step2StepsMoveTheFileToDoneAndWriteTheLog()
+        ' Step 2 after its licence check: move to the process folder, import from there, archive, log.
+        Using db As New TestDb, box As New MsgBoxCatcher, frm As New frmInboxMgr
+            Dim strInbox As String = Path.Combine(db.Dir, "Inbox")
+            NewInboxFile(db, "a.xml", "E1", "2026-12-01T08:00:00")
+            frm.cnn = db.Cnn
+            frm.DBSysID = TeldaRix.clsDataSQLTools.DBSysEnum.MSAccess
+            frm.InboxDir = strInbox
+
+            Dim args As Object() = {"a.xml", ""}
+            Assert.True(CBool(CallPrivate(frm, "MoveInboxFileToProcessDir", args)))
+            Dim strProcessFile As String = CStr(args(1))
+            Assert.Equal(Path.Combine(strInbox, "!InProcess", "a.xml"), strProcessFile)
+
+            Dim imp As New clsDataImport With {.DBSysID = frm.DBSysID, .cnn_rcvr = db.Cnn, .MyExtSysID = 1, .MyExtApplID = 1, .ScrDataXmlFileFullPath = strProcessFile}
+            BehindLicCheck.InitImport(imp)
+            imp.PrepareImport(False)
+            Assert.True(imp.SaveToDB())
+
+            args = {"a.xml", imp.dtImpLog, ""}
+            Assert.True(CBool(CallPrivate(frm, "MoveProcessDirFileToDone", args)))
+            Assert.Equal(Path.Combine(strInbox, "Done", "a.xml"), CStr(args(2)))
+            Assert.True(CBool(CallPrivate(frm, "SaveActionLog", imp.dtImpLog, imp.dtMgmtInfo.Copy)))
+            Dim strLog As String = Directory.GetFiles(Path.Combine(strInbox, "Log")).Single
+            Assert.EndsWith("-Artikel-e2.xml", strLog)
+            Assert.Equal(2, Xml.Linq.XDocument.Load(strLog).Root.Elements("ActionLog").Count)
+
+            frm.CreateInboxFilesTable()
+            Assert.Equal(0, frm.InboxFilesTable.Rows.Count)
+            Assert.Empty(box.Texts)
+
+            ' A log with a failed row sends the next file of that name to the error folder.
+            File.Copy(Path.Combine(strInbox, "Done", "a.xml"), Path.Combine(strInbox, "!InProcess", "a.xml"))
+            imp.dtImpLog.Rows(0)("SuccessInfo") = clsDataImport.ActionLogSuccessInfoEnum.FailedByException
+            args = {"a.xml", imp.dtImpLog, ""}
+            Assert.True(CBool(CallPrivate(frm, "MoveProcessDirFileToDone", args)))
+            Assert.Equal(Path.Combine(strInbox, "Error", "a.xml"), CStr(args(2)))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub InboxCollector_MovesFilesIntoTheInboxAndRenamesOnClash()
         Using db As New TestDb
