@@ -94,6 +94,17 @@ Public Class ImportTests
             Assert.Equal(2, CInt(rows(0)("ExtSysID")))
             ' The lookup table of the context takes new records, so the import may go on.
             Assert.True(imp.CheckAllDTransValMissingDone())
+
+            ' The mapping editor over the missing values (step 1 opens it when values are missing).
+            imp.ShowDTransValEditor()
+            Dim frm As frmDTransVal = Windows.Forms.Application.OpenForms.OfType(Of frmDTransVal).Single
+            Try
+                Assert.Equal(2, frm.DataMgr.MyDataTable.Rows.Count)
+                Assert.Equal("!DTransValMissing!~1~501", frm.dgvMyGrid.Rows(0).Cells("IntID").Value)
+                Assert.NotNull(frm.dgvMyGrid.Columns("LookupIntVal"))
+            Finally
+                frm.Close()
+            End Try
             Assert.Empty(box.Texts)
         End Using
     End Sub
