@@ -55,7 +55,8 @@ Namespace Global.System.Data.OleDb
                             Continue While
                         End If
                     Case "&"c
-                        sb.Append("||")
+                        ' Jet's & takes a NULL side as "": marked here, its operands are wrapped below.
+                        sb.Append(ChrW(1))
                         i += 1
                         Continue While
                     Case "+"c
@@ -101,7 +102,99 @@ Namespace Global.System.Data.OleDb
                 sb.Append(c)
                 i += 1
             End While
-            Return RewriteStatement(sb.ToString)
+            Return RewriteStatement(JoinAmpersands(sb.ToString))
+        End Function
+
+        ''' <summary>a &amp; b becomes IFNULL(a,'') || IFNULL(b,''), as Jet joins a NULL as empty text.</summary>
+        Private Shared Function JoinAmpersands(strSql As String) As String
+            Dim k As Integer = strSql.IndexOf(ChrW(1))
+            While k >= 0
+                Dim iLeftEnd As Integer = k - 1
+                While iLeftEnd >= 0 AndAlso Char.IsWhiteSpace(strSql(iLeftEnd))
+                    iLeftEnd -= 1
+                End While
+                Dim iLeft As Integer = OperandStart(strSql, iLeftEnd)
+                Dim iRight As Integer = k + 1
+                While iRight < strSql.Length AndAlso Char.IsWhiteSpace(strSql(iRight))
+                    iRight += 1
+                End While
+                Dim iRightEnd As Integer = OperandEnd(strSql, iRight)
+                strSql = strSql.Substring(0, iLeft) & "IFNULL(" & strSql.Substring(iLeft, iLeftEnd - iLeft + 1) & ",'') || IFNULL(" &
+                         strSql.Substring(iRight, iRightEnd - iRight + 1) & ",'')" & strSql.Substring(iRightEnd + 1)
+                k = strSql.IndexOf(ChrW(1))
+            End While
+            Return strSql
+        End Function
+
+        ''' <summary>Start of the operand that ends at iEnd: a string, a [name], a (group) or call, a dotted name.</summary>
+        Private Shared Function OperandStart(s As String, iEnd As Integer) As Integer
+            Dim i As Integer = iEnd
+            Do
+                If i < 0 Then Return 0
+                Select Case s(i)
+                    Case "'"c
+                        i = s.LastIndexOf("'"c, i - 1)
+                        While i > 0 AndAlso s(i - 1) = "'"c
+                            i = s.LastIndexOf("'"c, i - 2)
+                        End While
+                        Return i
+                    Case "]"c
+                        i = s.LastIndexOf("["c, i)
+                    Case ")"c
+                        Dim intDepth As Integer = 0
+                        Do
+                            If s(i) = ")"c Then intDepth += 1
+                            If s(i) = "("c Then intDepth -= 1
+                            If intDepth = 0 Then Exit Do
+                            i -= 1
+                        Loop
+                    Case Else
+                        While i > 0 AndAlso (Char.IsLetterOrDigit(s(i - 1)) OrElse s(i - 1) = "_"c OrElse s(i - 1) = "@"c)
+                            i -= 1
+                        End While
+                End Select
+                ' A call's name, or the table before a dot, belongs to the operand too.
+                If i > 0 AndAlso (s(i - 1) = "."c OrElse (s(i) = "("c AndAlso (Char.IsLetterOrDigit(s(i - 1)) OrElse s(i - 1) = "_"c))) Then
+                    i -= If(s(i - 1) = "."c, 2, 1)
+                Else
+                    Return i
+                End If
+            Loop
+        End Function
+
+        ''' <summary>End of the operand that starts at iStart (the mirror of OperandStart).</summary>
+        Private Shared Function OperandEnd(s As String, iStart As Integer) As Integer
+            Dim i As Integer = iStart
+            Do
+                If i >= s.Length Then Return s.Length - 1
+                Select Case s(i)
+                    Case "'"c
+                        i = s.IndexOf("'"c, i + 1)
+                        While i >= 0 AndAlso i + 1 < s.Length AndAlso s(i + 1) = "'"c
+                            i = s.IndexOf("'"c, i + 2)
+                        End While
+                        Return If(i < 0, s.Length - 1, i)
+                    Case "["c
+                        i = s.IndexOf("]"c, i)
+                    Case "("c
+                        Dim intDepth As Integer = 0
+                        Do
+                            If s(i) = "("c Then intDepth += 1
+                            If s(i) = ")"c Then intDepth -= 1
+                            If intDepth = 0 Then Exit Do
+                            i += 1
+                        Loop
+                    Case Else
+                        While i + 1 < s.Length AndAlso (Char.IsLetterOrDigit(s(i + 1)) OrElse s(i + 1) = "_"c)
+                            i += 1
+                        End While
+                End Select
+                If i + 1 < s.Length AndAlso (s(i + 1) = "."c OrElse s(i + 1) = "("c) Then
+                    i += If(s(i + 1) = "."c, 2, 1)
+                Else
+                    Return i
+                End If
+            Loop
         End Function
 
         ''' <summary>SELECT TOP n and DELETE FROM (derived table) are Jet forms that SQLite writes otherwise.</summary>
