@@ -1,5 +1,6 @@
 Imports System.Collections.ObjectModel
 Imports System.IO
+Imports System.Windows.Forms
 Imports System.Xml.Linq
 Imports Mono.Data.Sqlite
 Imports Xunit
@@ -56,6 +57,21 @@ Public Class SolbeVikTests
             Assert.False(frm.cbxXMLWriteMode.Enabled)
             frm.cboExportFormat.SelectedValue = CInt(Global.PelneRex.clsDataExport.ExportFormatEnum.Excel)
             Assert.Equal("/out/exp.xlsx", frm.txtExpToFullPath.Text)
+            frm.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DroppedFile_GoesIntoThePathBox()
+        Using frm As New SolbeVik.frm_MM
+            frm.Show()
+            Dim data As New DataObject(DataFormats.FileDrop, New String() {"/data/dfn.xml", "/data/other.xml"})
+            Dim e As New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy Or DragDropEffects.Move, DragDropEffects.None)
+            Dim f = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            GetType(SolbeVik.frm_MM).GetMethod("PathControl_DragEnter", f).Invoke(frm, {frm.txtExpDfnFileFullPath, e})
+            Assert.Equal(DragDropEffects.Copy, e.Effect)
+            GetType(SolbeVik.frm_MM).GetMethod("PathControl_DragDrop", f).Invoke(frm, {frm.txtExpDfnFileFullPath, e})
+            Assert.Equal("/data/dfn.xml", frm.txtExpDfnFileFullPath.Text)
             frm.Close()
         End Using
     End Sub
