@@ -7,8 +7,9 @@ Public Class clsGlobalization
 
         ci = Globalization.CultureInfo.InvariantCulture
         ' Each row holds the two-letter language name and a display text ending in the culture
-        ' name, e.g. "(en-US)".
-        dt.Rows.Add(ci.TwoLetterISOLanguageName, ci.DisplayName & " (" & ci.Name & ")")
+        ' name, e.g. "(en-US)". The invariant culture's two-letter name "iv" names no culture, so
+        ' its row holds its own empty name.
+        dt.Rows.Add(ci.Name, ci.DisplayName & " (" & ci.Name & ")")
 
         ci = New Globalization.CultureInfo("de-DE")
         dt.Rows.Add(ci.TwoLetterISOLanguageName, ci.DisplayName & " (" & ci.Name & ")")

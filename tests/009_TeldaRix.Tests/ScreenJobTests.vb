@@ -9,16 +9,30 @@ Imports SQLTools = TeldaRix.clsDataSQLTools
 Public Class ScreenJobTests
 
     ''' <summary>Runs act on the first visible form of type T once a modal loop shows it.</summary>
-    Private Shared Sub Answer(Of T As Form)(act As Action(Of T))
+    Private Shared Sub Answer(Of T As Form)(act As Action(Of T), Optional strTypeName As String = "")
         Dim tmr As New Timer With {.Interval = 100}
         AddHandler tmr.Tick, Sub()
-                                 Dim f As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible)
+                                 Dim f As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Visible AndAlso (strTypeName = "" OrElse x.GetType.Name = strTypeName))
                                  If f Is Nothing Then Return
                                  tmr.Stop()
                                  tmr.Dispose()
                                  act(f)
                              End Sub
         tmr.Start()
+    End Sub
+
+    ''' <summary>Types strPath as file name into the next file dialog (Mono's own form) and saves.</summary>
+    Private Shared Sub AnswerFileDialog(strPath As String, Optional andThen As Action = Nothing)
+        Answer(Of Form)(Sub(f)
+                            f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = strPath
+                            If andThen IsNot Nothing Then andThen()
+                            f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Save").PerformClick()
+                        End Sub, "DialogForm")
+    End Sub
+
+    ''' <summary>Picks the first row (the invariant culture) in the culture dialog of the exports.</summary>
+    Private Shared Sub AnswerCultureDialog()
+        Answer(Of Global.TeldaRix.frmGetValueFromDialog)(Sub(f) f.btnOK.PerformClick())
     End Sub
 
     ' Job 5: grid editor (edit and save a table, child manager on its own grid) and data viewer.
@@ -50,12 +64,20 @@ Public Class ScreenJobTests
             v.Cnn = cnn
             v.SQLSelect = "SELECT KundenID, Name, Ort FROM Kunden ORDER BY KundenID"
             v.ShowDataGrid(Global.TeldaRix.clsEnums.ShowFormMode.show)
-            Dim dt As DataTable = v.GetDataGridDataTable
             Assert.Equal(3, v.DataGridViewControl.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
-            ' The export button's path after its file dialog: clsExcel with the Excel stand-in.
+            ' The export buttons, each with its file dialog (clsFileDialogs) and the culture dialog.
+            Dim strXml As String = ExampleDb.NewTempPath(".xml")
+            AnswerFileDialog(strXml, AddressOf AnswerCultureDialog)
+            v.btnExportAsXML.PerformClick()
+            Assert.Contains("<Name>Stern-Apotheke</Name>", File.ReadAllText(strXml))
+            Dim strCsv As String = ExampleDb.NewTempPath(".csv")
+            AnswerFileDialog(strCsv, AddressOf AnswerCultureDialog)
+            v.btnExportAsCSV.PerformClick()
+            Assert.Equal("2;""Stern-Apotheke"";""Kiel""", File.ReadAllLines(strCsv)(2))
+            ' Excel is the stand-in (stubs/Excel), found by CreateObject beside this assembly.
             Dim strXlsx As String = ExampleDb.NewTempPath(".xlsx")
-            Dim xl As New Global.TeldaRix.clsExcel
-            Assert.True(xl.ExportDataTable2Excel(dt, strXlsx, False, xl.GetExcelAppl))
+            AnswerFileDialog(strXlsx)
+            v.btnExportAsExcel.PerformClick()
             v.Close()
             Using wb As New ClosedXML.Excel.XLWorkbook(strXlsx)
                 Dim ws = wb.Worksheet(1)
