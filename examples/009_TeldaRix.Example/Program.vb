@@ -176,10 +176,13 @@ Public Class frmExample : Inherits Form
     End Sub
 
     Private Sub ShowError(sender As Object, e As EventArgs)
+        Dim cmd As DbCommand = _Cnn.CreateCommand
+        cmd.CommandText = "SELECT * FROM GibtEsNicht"
         Try
-            clsDataSQLTools.ExecuteSqlText(_Cnn, "SELECT * FROM GibtEsNicht")
+            clsDataSQLTools.CommandExecuteScalar(cmd)
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "Abfrage einer fehlenden Tabelle", clsErrHandler.ExHandlingModeEnum.ShowMsg, clsEnums.OkProtectionLevelEnum.FilesProtected)
+            _Cnn.Close()
+            clsErrHandler.DisplayError(ex, "Abfrage einer fehlenden Tabelle", clsErrHandler.ExHandlingModeEnum.ShowMsg, clsEnums.OkProtectionLevelEnum.ThreeDigits)
         End Try
     End Sub
 
