@@ -1,0 +1,106 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports Mono.Data.Sqlite
+
+''' <summary>
+''' The sample Access database (a SQLite file built from the part's db/WeldaTec.sql) and the SQL
+''' Server stand-in, started on a free port with its own data folder.
+''' </summary>
+Public Class TestDatabases
+    Implements IDisposable
+
+    Public Const SaPassword As String = "Test-Pwd1"
+
+    Public ReadOnly Property Port As Integer
+    Public ReadOnly Property WorkDir As String
+    Private ReadOnly _StandIn As Process
+
+    Public Sub New(Optional blnWithSqlServer As Boolean = False)
+        WorkDir = Path.Combine(Path.GetTempPath(), "WeldaTecTests_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Path.Combine(WorkDir, "sqldata"))
+        If Not blnWithSqlServer Then Return
+
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+
+        Dim exe As String = Path.Combine(RepoRoot, "stubs", "SqlServer", "bin", "Debug", "net48", "SqlServerStandIn.exe")
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """ --port " & Port & " --data """ & Path.Combine(WorkDir, "sqldata") & """ --sa-password " & SaPassword)
+        psi.UseShellExecute = False
+        _StandIn = Process.Start(psi)
+        For i As Integer = 1 To 100
+            Try
+                Using client As New TcpClient("127.0.0.1", Port)
+                    Exit For
+                End Using
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    Public Shared ReadOnly Property RepoRoot As String
+        Get
+            Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+            While Not File.Exists(Path.Combine(dir, "ProofsAndAlgorithms.sln"))
+                dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
+            End While
+            Return dir
+        End Get
+    End Property
+
+    Public Function SqlConnectionString(strDatabase As String) As String
+        Return "Server=127.0.0.1," & Port & ";User Id=sa;Password=" & SaPassword & ";Database=" & strDatabase & ";"
+    End Function
+
+    ''' <summary>
+    ''' Builds an Access database file from the shipped schema and runs the given statements on it.
+    ''' </summary>
+    Public Function CreateAccessDB(strFileName As String, ParamArray arrSql() As String) As String
+        Dim strPath As String = Path.Combine(WorkDir, strFileName)
+        Using cnn As New SqliteConnection("Data Source=" & strPath)
+            cnn.Open()
+            Using cmd As SqliteCommand = cnn.CreateCommand
+                cmd.CommandText = File.ReadAllText(Path.Combine(RepoRoot, "008_WeldaTec", "db", "WeldaTec.sql")) & vbLf & String.Join(";" & vbLf, arrSql)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Return strPath
+    End Function
+
+    Public Shared Function AccessScalar(strPath As String, strSql As String) As Object
+        Using cnn As New SqliteConnection("Data Source=" & strPath)
+            cnn.Open()
+            Using cmd As SqliteCommand = cnn.CreateCommand
+                cmd.CommandText = strSql
+                Return cmd.ExecuteScalar
+            End Using
+        End Using
+    End Function
+
+    Public Function SqlScalar(strDatabase As String, strSql As String) As Object
+        Using cnn As New SqlConnection(SqlConnectionString(strDatabase))
+            cnn.Open()
+            Using cmd As SqlCommand = cnn.CreateCommand
+                cmd.CommandText = strSql
+                Return cmd.ExecuteScalar
+            End Using
+        End Using
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If _StandIn IsNot Nothing Then
+            SqlConnection.ClearAllPools()
+            If Not _StandIn.HasExited Then _StandIn.Kill()
+            _StandIn.WaitForExit()
+        End If
+        Try
+            Directory.Delete(WorkDir, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+
+End Class
