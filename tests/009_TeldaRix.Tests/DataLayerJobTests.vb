@@ -178,3 +178,33 @@ Public Class DataLayerJobTests
     End Sub
 
 End Class
+
+' Job 8: clsCOMcnn's SQL-Server-only helpers against the SQL Server stand-in.
+Public Class ComCnnSqlServerJobTests
+    Implements IClassFixture(Of SqlServerStandInProcess)
+
+    Private ReadOnly _srv As SqlServerStandInProcess
+
+    Public Sub New(srv As SqlServerStandInProcess)
+        _srv = srv
+    End Sub
+
+    <Fact>
+    Public Sub ComConnectionHelpersOnSqlServer()
+        Dim strDB As String = "K" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        SQLTools.ExecuteSqlText(_srv.CreateCnn("master"), "CREATE DATABASE [" & strDB & "]")
+        Dim c As New Global.TeldaRix.clsCOMcnn
+        c.CreateCnnByParameters(SQLTools.DBSysEnum.MSSQLServer, "127.0.0.1", strDB, "sa", SqlServerStandInProcess.SaPassword, False, "$UseDft$", _srv.Port)
+        c.ExecuteNonQuerySqlSrv("CREATE TABLE dbo.Kunden (KundenID int IDENTITY(1,1) NOT NULL PRIMARY KEY, Name nvarchar(50), Ort nvarchar(50))", blnReThrowEx:=True)
+        Assert.Equal(2, c.ExecuteNonQuerySqlSrv("INSERT INTO dbo.Kunden (Name, Ort) VALUES (N'Stern-Apotheke', N'Hamburg'), (N'Linden-Apotheke', N'München')", True, blnReThrowEx:=True))
+        Assert.Equal("München", c.LookupValueSqlSrv("Ort", "dbo.Kunden", "KundenID = 2"))
+        Assert.Equal(2, c.CountRecSqlSrv("dbo.Kunden"))
+        Assert.True(c.RecordExistsSqlSrv("dbo.Kunden", "Name = N'Stern-Apotheke'"))
+        Dim objName As Object = Nothing
+        Assert.True(c.GetRecAsCOMDict("SELECT Name, Ort FROM dbo.Kunden WHERE KundenID = 1", blnReThrowEx:=True).GetStringObjValue("Name", objName))
+        Assert.Equal("Stern-Apotheke", objName)
+        Assert.True(c.DeleteRecordOnPrimKeySqlSrv("dbo.Kunden", "KundenID", 1))
+        Assert.Equal(1, c.CountRecSqlSrv("dbo.Kunden"))
+    End Sub
+
+End Class

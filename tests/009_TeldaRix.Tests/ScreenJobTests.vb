@@ -192,6 +192,21 @@ Public Class ScreenJobTests
                                                              f.btnOK.PerformClick()
                                                          End Sub)
         Assert.Equal("de", Global.TeldaRix.clsGlobalization.GetCultureInfoFromDlg(Globalization.CultureInfo.InvariantCulture).Name)
+
+        ' clsWinFrm finds a control inside a panel; clsListControl selects and reads a bound value.
+        Using cnn As DbConnection = ExampleDb.Create(), f As New Form, pnl As New Panel, cbo As New ComboBox With {.Name = "cboKunde"}
+            pnl.Controls.Add(cbo)
+            f.Controls.Add(pnl)
+            Dim dt As DataTable = SQLTools.GetDataTable(cnn, "SELECT KundenID, Name FROM Kunden ORDER BY KundenID")
+            cbo.DataSource = dt
+            cbo.DisplayMember = "Name"
+            cbo.ValueMember = "KundenID"
+            f.Show()
+            Assert.Same(cbo, Global.TeldaRix.clsWinFrm.FindControlOnContainerControl(f, "cboKunde"))
+            Assert.True(Global.TeldaRix.clsListControl.SetComboBoxSelectedValue(cbo, "3", dt.Columns("KundenID").DataType))
+            Assert.Equal("Linden-Apotheke", cbo.Text)
+            Assert.Equal(3, CInt(Global.TeldaRix.clsListControl.GetValue(cbo)))
+        End Using
     End Sub
 
     ' Job 21: the dialogs, each answered as a user would.

@@ -182,6 +182,9 @@ Public Class ToolJobTests
         Assert.Equal(2, dtEnum.Rows.Count)
         Assert.Equal("B", Global.TeldaRix.clsToolsDiv.TranslateValue(2, 1, "A", 2, "B"))
         Assert.True(Global.TeldaRix.clsToolsDiv.IsAnyValueFromList("Kiel", "Ulm", "Kiel"))
+        Dim strOut As String = ExampleDb.NewTempPath(".txt")
+        Assert.Equal(0, Global.TeldaRix.clsDiagnostics.StartProcess("/bin/sh", "-c ""echo 4711 > '" & strOut & "'""", , 0))
+        Assert.Equal("4711", File.ReadAllText(strOut).Trim)
     End Sub
 
     ' Job 22: the error handler's modes.
