@@ -90,7 +90,7 @@ Public Class frmExample : Inherits Form
     Private Sub ShowDataGridEditor(sender As Object, e As EventArgs)
         Dim f As New frmDataGridEditorBasic
         f.DataMgr.Init(f, clsDataMgr.DataBndObjTypeEnum.DataGridViewControl, _Cnn, f.dgvMyGrid)
-        f.DataMgr.SetData("SELECT * FROM Kunden", , , "Kunden", "KundenID")
+        f.DataMgr.SetData("SELECT * FROM Kunden", , , "Kunden", "KundenID", , , clsEnums.PermValEnum.permVal_EditAddDelete)
         f.DataMgr.BindAndFillDataGridView()
         f.Text = "Kunden bearbeiten"
         f.Show()
