@@ -70,11 +70,9 @@ Partial Public Class clsDataSQLTools
         Dim ProvFactName As String = GetPvdrFactNameOnDBSysID(intDBSysID)
         ' The factory is returned ByRef so the caller can create commands and parameters from the
         ' same provider as the connection.
-        ' Access connections are created directly: under Mono the registered OleDb factory cannot
-        ' be loaded, and the OleDb classes compiled into this library stand in for it. The
-        ' factory is then Nothing.
-        If intDBSysID = DBSysEnum.MSAccess Then Ret_PvdrFact = Nothing : Return New OleDb.OleDbConnection
-        Ret_PvdrFact = DbProviderFactories.GetFactory(ProvFactName)
+        ' Access takes the OleDb factory by its type: under Mono the one registered under the
+        ' name cannot be loaded.
+        Ret_PvdrFact = If(intDBSysID = DBSysEnum.MSAccess, OleDb.OleDbFactory.Instance, DbProviderFactories.GetFactory(ProvFactName))
         Return Ret_PvdrFact.CreateConnection
     End Function
 
