@@ -45,7 +45,7 @@ Public Class frmLogins
         cnnSql.ChangeDatabase("WAESB")
         ' This filter (active, UsrID > 0, a SnLog start inside the window) is repeated in the
         ' other two user queries; keep all three in step.
-        Dim strSQL = "SELECT  Usr.UsrShort FROM Usr WHERE UsrActive=1 AND UsrID>0 AND EXISTS(SELECT * FROM SnLog WHERE SnLog.UsrID=Usr.UsrID AND SnLog.Start>" & clsDataSQLTools.CreateSQLDate(Date.Today.AddDays(conUsrLogHistDays), clsDataSQLTools.DBSysEnum.MSAccessJet, False) & ") ORDER BY UsrID;"
+        Dim strSQL = "SELECT  Usr.UsrShort FROM Usr WHERE UsrActive=1 AND UsrID>0 AND EXISTS(SELECT * FROM SnLog WHERE SnLog.UsrID=Usr.UsrID AND SnLog.Start>" & clsDataSQLTools.CreateSQLDate(Date.Today.AddDays(conUsrLogHistDays), clsDataSQLTools.DBSysEnum.MSSQLServer, False) & ") ORDER BY UsrID;"
         Dim tblActUsrList = clsDataSQLTools.GetDataTableByReader(cnnSql, strSQL, "", "", "Usr", Nothing, CType(-1, LoadOption), False, "")
         clsDataSQLTools.CloseCnnIfOpenedBefore(cnnSql, CnnEnum, False)
         clsListControl.SetDataSource(cboSqlSrvLoginName, tblActUsrList, "0", "0", Nothing, -1)
@@ -74,7 +74,7 @@ Public Class frmLogins
         ' Password is a placeholder column. A row keeps '00-00-00' unless a login was created for
         ' it, so the saved list shows which users got none.
         strSQL = "SELECT Usr.UsrID, Usr.UsrShort, '00-00-00' AS Password, UsrName, SqlSrvUserName FROM Usr 
-                WHERE UsrActive=1 AND UsrID>0 AND EXISTS(SELECT * FROM SnLog WHERE SnLog.UsrID=Usr.UsrID AND SnLog.Start>" & clsDataSQLTools.CreateSQLDate(Date.Today.AddDays(conUsrLogHistDays), clsDataSQLTools.DBSysEnum.MSAccessJet, False) & ") ORDER BY UsrID;"
+                WHERE UsrActive=1 AND UsrID>0 AND EXISTS(SELECT * FROM SnLog WHERE SnLog.UsrID=Usr.UsrID AND SnLog.Start>" & clsDataSQLTools.CreateSQLDate(Date.Today.AddDays(conUsrLogHistDays), clsDataSQLTools.DBSysEnum.MSSQLServer, False) & ") ORDER BY UsrID;"
         Dim tblActUsrList = clsDataSQLTools.GetDataTableByReader(cnnSql, strSQL, "", "", "Usr", Nothing, CType(-1, LoadOption), False, "")
         ' Needed so the generated password can be written into each row.
         tblActUsrList.Columns("Password").ReadOnly = False
@@ -233,7 +233,7 @@ Public Class frmLogins
         cnnSql.Open()
         cnnSql.ChangeDatabase("WAESB")
         strSQL = "SELECT UsrID, UsrShort, UsrName FROM Usr 
-                    WHERE UsrActive=1 AND UsrID>0 AND EXISTS(SELECT * FROM SnLog WHERE SnLog.UsrID=Usr.UsrID AND SnLog.Start>" & clsDataSQLTools.CreateSQLDate(Date.Today.AddDays(conUsrLogHistDays), clsDataSQLTools.DBSysEnum.MSAccessJet, False) & ") ORDER BY UsrShort"
+                    WHERE UsrActive=1 AND UsrID>0 AND EXISTS(SELECT * FROM SnLog WHERE SnLog.UsrID=Usr.UsrID AND SnLog.Start>" & clsDataSQLTools.CreateSQLDate(Date.Today.AddDays(conUsrLogHistDays), clsDataSQLTools.DBSysEnum.MSSQLServer, False) & ") ORDER BY UsrShort"
         Dim tblActUsrList = clsDataSQLTools.GetDataTableByReader(cnnSql, strSQL, "", "", "", Nothing, CType(-1, LoadOption), False, "")
         cnnSql.Close()
         Dim dvActUsrList As New frmDataViewer
