@@ -44,76 +44,58 @@ Namespace My
             End Get
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1,14330")>  _
-        Public Property SqlSrvName() As String
+        Public ReadOnly Property SqlSrvName() As String
             Get
                 Return CType(Me("SqlSrvName"),String)
             End Get
-            Set
-                Me("SqlSrvName") = value
-            End Set
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("")>  _
-        Public Property AccessDBFullPath() As String
+        Public ReadOnly Property AccessDBFullPath() As String
             Get
                 Return CType(Me("AccessDBFullPath"),String)
             End Get
-            Set
-                Me("AccessDBFullPath") = value
-            End Set
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("")>  _
-        Public Property SqlSrvPort() As String
+        Public ReadOnly Property SqlSrvPort() As String
             Get
                 Return CType(Me("SqlSrvPort"),String)
             End Get
-            Set
-                Me("SqlSrvPort") = value
-            End Set
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
-        Public Property SqlSrvTrustedConnection() As Boolean
+        Public ReadOnly Property SqlSrvTrustedConnection() As Boolean
             Get
                 Return CType(Me("SqlSrvTrustedConnection"),Boolean)
             End Get
-            Set
-                Me("SqlSrvTrustedConnection") = value
-            End Set
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("1000")>  _
-        Public Property BlkCpyBatchSize() As String
+        Public ReadOnly Property BlkCpyBatchSize() As String
             Get
                 Return CType(Me("BlkCpyBatchSize"),String)
             End Get
-            Set
-                Me("BlkCpyBatchSize") = value
-            End Set
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("300")>  _
-        Public Property BlkCpyTimeout() As String
+        Public ReadOnly Property BlkCpyTimeout() As String
             Get
                 Return CType(Me("BlkCpyTimeout"),String)
             End Get
-            Set
-                Me("BlkCpyTimeout") = value
-            End Set
         End Property
     End Class
 End Namespace
