@@ -27,6 +27,7 @@ Public Class TransferTests
 
             Dim frm As New frm_MM
             frm.Show()
+            Dim boxes As New MessageBoxWatch(frm)
             frm.cboSqlSrvName.Text = "127.0.0.1," & dbs.Port.ToString
             frm.txtSqlSrvPort.Text = ""
             frm.txtSqlSrvUser.Text = "sa"
@@ -46,6 +47,7 @@ Public Class TransferTests
             ' The second run finds the rows of the first and must empty the database first.
             For intRun As Integer = 1 To 2
                 frm.DoTransfer(frm_MM.TransferModeEnum.InitTransfer)
+                Assert.Empty(boxes.Texts)
                 For Each strTable As String In arrTables
                     Assert.Equal(CLng(TestDatabases.AccessScalar(strAccPath, "SELECT COUNT(*) FROM " & strTable)),
                                  CLng(dbs.SqlScalar("WAESB", "SELECT COUNT(*) FROM dbo." & strTable)))
@@ -58,6 +60,7 @@ Public Class TransferTests
             Assert.Equal(0, CInt(dbs.SqlScalar("WAESB", "SELECT COUNT(*) FROM dbo.Usr WHERE SqlSrvUserName IS NOT NULL")))
             ' The transfer log lies beside the Access file.
             Assert.NotEmpty(Directory.GetFiles(dbs.WorkDir, "WAESB.mdb~*.SQLTransferLog.xml"))
+            boxes.Dispose()
             frm.Close()
         End Using
     End Sub
