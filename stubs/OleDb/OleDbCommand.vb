@@ -128,7 +128,7 @@ Namespace Global.System.Data.OleDb
 
         Public Overrides Function ExecuteScalar() As Object
             Using cmd As SqliteCommand = CreateInner()
-                Return cmd.ExecuteScalar()
+                Return OleDbDataReader.AsJetValue(cmd.ExecuteScalar())
             End Using
         End Function
 
@@ -468,7 +468,11 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Overrides Function GetSchemaTable() As DataTable
-            Return _Rdr.GetSchemaTable()
+            Dim dt As DataTable = _Rdr.GetSchemaTable()
+            For Each dr As DataRow In dt.Rows
+                If dr("DataType") Is GetType(Long) Then dr("DataType") = GetType(Integer)
+            Next
+            Return dt
         End Function
 
         Public Overrides Function GetName(ordinal As Integer) As String
@@ -484,15 +488,26 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Overrides Function GetFieldType(ordinal As Integer) As Type
-            Return _Rdr.GetFieldType(ordinal)
+            Dim t As Type = _Rdr.GetFieldType(ordinal)
+            Return If(t Is GetType(Long), GetType(Integer), t)
         End Function
 
         Public Overrides Function GetValue(ordinal As Integer) As Object
-            Return _Rdr.GetValue(ordinal)
+            Return AsJetValue(_Rdr.GetValue(ordinal))
         End Function
 
         Public Overrides Function GetValues(values() As Object) As Integer
-            Return _Rdr.GetValues(values)
+            Dim n As Integer = _Rdr.GetValues(values)
+            For k As Integer = 0 To n - 1
+                values(k) = AsJetValue(values(k))
+            Next
+            Return n
+        End Function
+
+        ''' <summary>Jet's whole numbers are Long (Int32): SQLite's 64-bit integers come back as Int32.</summary>
+        Friend Shared Function AsJetValue(value As Object) As Object
+            If TypeOf value Is Long AndAlso CLng(value) >= Integer.MinValue AndAlso CLng(value) <= Integer.MaxValue Then Return CInt(value)
+            Return value
         End Function
 
         Public Overrides Function IsDBNull(ordinal As Integer) As Boolean
@@ -544,11 +559,11 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Overrides Function GetInt32(ordinal As Integer) As Integer
-            Return _Rdr.GetInt32(ordinal)
+            Return Convert.ToInt32(_Rdr.GetValue(ordinal))
         End Function
 
         Public Overrides Function GetInt64(ordinal As Integer) As Long
-            Return _Rdr.GetInt64(ordinal)
+            Return Convert.ToInt64(_Rdr.GetValue(ordinal))
         End Function
 
         Public Overrides Function GetString(ordinal As Integer) As String
