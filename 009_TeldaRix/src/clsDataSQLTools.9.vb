@@ -697,6 +697,8 @@ Partial Public Class clsDataSQLTools
                                                  Optional ByVal intPermVal As clsEnums.PermValEnum = clsEnums.PermValEnum.permVal_ReadOnly,
                                                  Optional ByVal strTitle As String = "") As frmDataGridEditorBasic
         Try
+            ' A caller's own OleDb connection type is not this library's: open the Access file through CreateCnn.
+            If GetDBSystemIDFromConnectionType(cnn) <> DBSysEnum.MSAccess Then cnn = CreateCnn(DBSysEnum.MSAccess, cnn.ConnectionString)
             Dim frm As New frmDataGridEditorBasic
             frm.Text = If(String.IsNullOrEmpty(strTitle), strTblName, strTitle)
             frm.lblTopLeft.Text = strTblName

@@ -56,4 +56,21 @@ Public Class AccessToolsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TableEditor_OpensTheTableOfThePartsOwnAccessConnection()
+        Using dbs As New TestDatabases
+            Dim strPath As String = dbs.CreateAccessDB("WAESB.mdb", "INSERT INTO Usr VALUES (1, 'AB', 'Anna', 1, NULL), (2, 'CD', 'Carl', 1, NULL)")
+
+            Dim frm As TeldaRix.frmDataGridEditorBasic = New TeldaRix.clsDataSQLTools().OpenTableEditorBasicAccessDB(OpenAccessDB(strPath), "Usr", "UsrShort='CD'", "",
+                TeldaRix.clsEnums.PermValEnum.DataAdding + TeldaRix.clsEnums.PermValEnum.DataChanging + TeldaRix.clsEnums.PermValEnum.DataDeleting + TeldaRix.clsEnums.PermValEnum.DataView, "Tabelle Usr bearbeiten")
+            Try
+                Assert.NotNull(frm)
+                Assert.Equal(1, frm.DataMgr.MyDataTable.Rows.Count)
+                Assert.Equal("Carl", CStr(frm.DataMgr.MyDataTable.Rows(0)("UsrName")))
+            Finally
+                If frm IsNot Nothing Then frm.Close()
+            End Try
+        End Using
+    End Sub
+
 End Class
