@@ -434,7 +434,7 @@ Partial Public Class frm_MM
         Dim dtblInstance As DataTable = Nothing
 
         Me.Cursor = Cursors.WaitCursor
-        dtblInstance = GetSQLSrvInstancesTbl()
+        dtblInstance = New clsDataSQLTools().GetSQLSrvInstancesTbl()
         Me.Cursor = Cursors.Default
 
         'Enumerate
@@ -463,23 +463,6 @@ Partial Public Class frm_MM
         End If
 
     End Sub
-
-    Public Function GetSQLSrvInstancesTbl() As DataTable
-
-        Dim dtblSources As DataTable = Nothing
-
-        Try
-            ' Discovery depends on the SQL Server Browser service answering on the network, so the
-            ' result may be incomplete or differ from call to call.
-            Dim sqlServers As System.Data.Sql.SqlDataSourceEnumerator = System.Data.Sql.SqlDataSourceEnumerator.Instance
-            dtblSources = sqlServers.GetDataSources
-            Return dtblSources
-        Catch ex As Exception
-            MsgBox(ex.Message)
-            Return Nothing
-        End Try
-
-    End Function
 
     Private Sub txtAccDBFullPath_Validated(sender As Object, e As EventArgs) Handles txtAccDBFullPath.Validated
         Dim strDBFullPath As String = txtAccDBFullPath.Text
