@@ -1,46 +1,30 @@
 Imports System.Data.SqlClient
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports Mono.Data.Sqlite
 
 ''' <summary>
 ''' The sample Access database (a SQLite file built from the part's db/WeldaTec.sql) and the SQL
-''' Server stand-in, started on a free port with its own data folder.
+''' Server stand-in (SqlServerStandInProcess of the 009 tests), started on a free port with its own data folder.
 ''' </summary>
 Public Class TestDatabases
     Implements IDisposable
 
-    Public Const SaPassword As String = "Test-Pwd1"
+    Public Const SaPassword As String = SqlServerStandInProcess.SaPassword
 
-    Public ReadOnly Property Port As Integer
     Public ReadOnly Property WorkDir As String
-    Private ReadOnly _StandIn As Process
+    Private ReadOnly _StandIn As SqlServerStandInProcess
 
     Public Sub New(Optional blnWithSqlServer As Boolean = False)
         WorkDir = Path.Combine(Path.GetTempPath(), "WeldaTecTests_" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(Path.Combine(WorkDir, "sqldata"))
-        If Not blnWithSqlServer Then Return
-
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Port = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-
-        Dim exe As String = Path.Combine(RepoRoot, "stubs", "SqlServer", "bin", "Debug", "net48", "SqlServerStandIn.exe")
-        Dim psi As New ProcessStartInfo("mono", """" & exe & """ --port " & Port & " --data """ & Path.Combine(WorkDir, "sqldata") & """ --sa-password " & SaPassword)
-        psi.UseShellExecute = False
-        _StandIn = Process.Start(psi)
-        For i As Integer = 1 To 100
-            Try
-                Using client As New TcpClient("127.0.0.1", Port)
-                    Exit For
-                End Using
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        Directory.CreateDirectory(WorkDir)
+        If blnWithSqlServer Then _StandIn = New SqlServerStandInProcess
     End Sub
+
+    Public ReadOnly Property Port As Integer
+        Get
+            Return _StandIn.Port
+        End Get
+    End Property
 
     Public Shared ReadOnly Property RepoRoot As String
         Get
@@ -92,11 +76,7 @@ Public Class TestDatabases
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If _StandIn IsNot Nothing Then
-            SqlConnection.ClearAllPools()
-            If Not _StandIn.HasExited Then _StandIn.Kill()
-            _StandIn.WaitForExit()
-        End If
+        If _StandIn IsNot Nothing Then _StandIn.Dispose()
         Try
             Directory.Delete(WorkDir, True)
         Catch ex As IOException
