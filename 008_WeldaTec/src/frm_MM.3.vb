@@ -464,6 +464,23 @@ Partial Public Class frm_MM
 
     End Sub
 
+    Public Function GetSQLSrvInstancesTbl() As DataTable
+
+        Dim dtblSources As DataTable = Nothing
+
+        Try
+            ' Discovery depends on the SQL Server Browser service answering on the network, so the
+            ' result may be incomplete or differ from call to call.
+            Dim sqlServers As System.Data.Sql.SqlDataSourceEnumerator = System.Data.Sql.SqlDataSourceEnumerator.Instance
+            dtblSources = sqlServers.GetDataSources
+            Return dtblSources
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Return Nothing
+        End Try
+
+    End Function
+
     Private Sub txtAccDBFullPath_Validated(sender As Object, e As EventArgs) Handles txtAccDBFullPath.Validated
         Dim strDBFullPath As String = txtAccDBFullPath.Text
 
