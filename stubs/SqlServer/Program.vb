@@ -6,8 +6,9 @@
 ' "master" holds the catalog of databases and logins. T-SQL is handed on to SQLite with only
 ' what the parts' own SQL needs (see SqlTranslator.vb).
 '
-' Start: mono SqlServerStandIn.exe --port N --data DIR [--sa-password PWD]
+' Start: mono SqlServerStandIn.exe --port N --data DIR [--sa-password PWD] [--browser-port U]
 '   --sa-password sets the password of the login "sa" (created on the first start).
+'   --browser-port answers the instance search (SSRP, SqlBrowser.vb) on UDP port U.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
@@ -20,12 +21,14 @@ Namespace SqlServerStandIn
             Dim port As Integer = 0
             Dim dataDir As String = ""
             Dim saPwd As String = Nothing
+            Dim browserPort As Integer = 0
             Dim i As Integer = 0
             While i < args.Length
                 Select Case args(i).ToLowerInvariant()
                     Case "--port" : i += 1 : port = Integer.Parse(args(i))
                     Case "--data" : i += 1 : dataDir = args(i)
                     Case "--sa-password" : i += 1 : saPwd = args(i)
+                    Case "--browser-port" : i += 1 : browserPort = Integer.Parse(args(i))
                     Case "--log" : ServerLog.Enabled = True
                     Case Else
                         Console.Error.WriteLine("unknown option: " & args(i))
@@ -34,7 +37,7 @@ Namespace SqlServerStandIn
                 i += 1
             End While
             If port <= 0 OrElse dataDir = "" Then
-                Console.Error.WriteLine("usage: SqlServerStandIn.exe --port N --data DIR [--sa-password PWD] [--log]")
+                Console.Error.WriteLine("usage: SqlServerStandIn.exe --port N --data DIR [--sa-password PWD] [--browser-port U] [--log]")
                 Return 2
             End If
 
@@ -42,6 +45,12 @@ Namespace SqlServerStandIn
             Dim catalog As New ServerCatalog(IO.Path.GetFullPath(dataDir))
             catalog.Init(saPwd)
 
+            If browserPort > 0 Then
+                Dim browser As New Thread(AddressOf New SqlBrowser(browserPort, port).Run)
+                browser.IsBackground = True
+                browser.Start()
+                Console.WriteLine("SQL Server Browser (SSRP) on 127.0.0.1 UDP " & browserPort)
+            End If
             Dim listener As New TcpListener(IPAddress.Loopback, port)
             listener.Start()
             Console.WriteLine("SQL Server stand-in listening on 127.0.0.1," & port & ", data " & catalog.DataDir)
