@@ -7,13 +7,14 @@ Imports SQLTools = TeldaRix.clsDataSQLTools
 
 ''' <summary>
 ''' Starts the SQL Server stand-in (stubs/SqlServer, built with the solution) under mono on a free
-''' port with an empty data folder, and stops it.
+''' port with an empty data folder and its instance search (SSRP) on a free UDP port, and stops it.
 ''' </summary>
 Public Class SqlServerStandInProcess
     Implements IDisposable
 
     Public Const SaPassword As String = "Test-sa-1"
     Public ReadOnly Port As Integer
+    Public ReadOnly BrowserPort As Integer
     Public ReadOnly DataDir As String
     Private ReadOnly _proc As Process
 
@@ -27,8 +28,11 @@ Public Class SqlServerStandInProcess
         l.Start()
         Port = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
+        Using u As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            BrowserPort = CType(u.Client.LocalEndPoint, IPEndPoint).Port
+        End Using
         DataDir = Path.Combine(Path.GetTempPath(), "SqlStandIn-" & Guid.NewGuid().ToString("N"))
-        _proc = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & Port & " --data """ & DataDir & """ --sa-password " & SaPassword) With {.UseShellExecute = False})
+        _proc = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & Port & " --data """ & DataDir & """ --sa-password " & SaPassword & " --browser-port " & BrowserPort) With {.UseShellExecute = False})
         Dim until As Date = Date.Now.AddSeconds(30)
         Do
             Try
