@@ -585,7 +585,7 @@ Public Class clsMath
             ' For values of at least 1, the period index equals the count of integer digits, so 3
             ' + intDigitsIfLen3 significant digits remain. For 12.3456 the index is 2, which
             ' leaves 1 decimal and gives 12.3. With more integer digits than that sum the count
-            ' turns negative, Math.Round throws, and the catch returns Nothing.
+            ' turns negative and the value is rounded to tens, hundreds, ...: 1234.5678 gives 1230.
             If (dblABSNumVal >= 1) Then
                 intIndexOfPeriod = strNumValStringView.IndexOf(".")
                 NumDigitsToRound = 3 + intDigitsIfLen3 - intIndexOfPeriod
@@ -609,6 +609,7 @@ Public Class clsMath
                 NumDigitsToRound = Math.Max(NumDigitsToRound, vMinDigits)
             End If
 
+            If NumDigitsToRound < 0 Then Return Math.Round(dblNumVal / 10 ^ -NumDigitsToRound, MidpointRounding.AwayFromZero) * 10 ^ -NumDigitsToRound
             Return Math.Round(dblNumVal, NumDigitsToRound, MidpointRounding.AwayFromZero)
         Catch ex As Exception
             clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)

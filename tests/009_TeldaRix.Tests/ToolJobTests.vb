@@ -56,6 +56,11 @@ Public Class ToolJobTests
         Assert.Equal({2, 3}, New Global.TeldaRix.clsMath().GetIntersection_Int32({1, 2, 3}, {2, 3, 4}))
     End Sub
 
+    <Fact>
+    Public Sub RoundValRel_MoreWholeDigitsThanSignificantOnesRoundsToTens()
+        Assert.Equal(1230.0, Global.TeldaRix.clsMath.RoundValRel(1234.5678))
+    End Sub
+
     ' Job 12: date formats (the dialog: ScreenJobTests).
     <Fact>
     Public Sub DateTimeFormatStrings()
