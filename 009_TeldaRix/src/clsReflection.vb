@@ -216,7 +216,7 @@ Public Class clsReflection
             ' A new instance is created with the parameterless constructor on every call.
             ' CallByName then picks the overload again by name from the converted arguments, not
             ' from objMethodInfo.
-            objClass = Activator.CreateInstance(System.Type.GetType(objMethodInfo.DeclaringType.FullName))
+            objClass = Activator.CreateInstance(objMethodInfo.DeclaringType)
             CallMethodByName = CallByName(objClass, strMethodName, CallType.Method, arrArgs)
 
         Catch ex As Exception

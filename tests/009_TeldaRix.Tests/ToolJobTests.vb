@@ -192,6 +192,18 @@ Public Class ToolJobTests
         Assert.Equal("4711", File.ReadAllText(strOut).Trim)
     End Sub
 
+    ''' <summary>A class of the caller's own assembly for CallMethodByName.</summary>
+    Public Class Doubler
+        Public Function Twice(intVal As Integer) As Integer
+            Return 2 * intVal
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub CallMethodByName_OnAClassOfTheCallersAssembly()
+        Assert.Equal(42, Global.TeldaRix.clsReflection.CallMethodByName("$CALLING$", GetType(Doubler).FullName, "Twice", "$AutoDetect$", "21"))
+    End Sub
+
     ' Job 22: the error handler's modes.
     <Fact>
     Public Sub ErrHandlerRethrowsOrStores()
