@@ -144,6 +144,11 @@ Public Class DataLayerJobTests
             rs.Fields("Name").Value = "Neue Apotheke"
             rs.Update()
             Assert.Equal(1, SQLTools.CountRec(cnn, "Kunden", "Name = 'Neue Apotheke'"))
+            ' AddNew then CancelUpdate drops the new row and goes back to the record before.
+            rs.AddNew()
+            rs.Fields("Name").Value = "Verworfen"
+            rs.CancelUpdate()
+            Assert.Equal("Neue Apotheke", rs.Fields("Name").Value)
 
             rs.FindFirst("KundenID = 3")
             rs.Delete()

@@ -288,8 +288,13 @@ Runtime.InteropServices.ComVisible(True)> _
     End Sub 'Update
 
     Public Sub CancelUpdate()
-        ' Reverts the row to its last accepted values.
-        _CurDataRow.RejectChanges()
+        ' Reverts the row to its last accepted values. A row from AddNew is dropped and the record
+        ' that was current before comes back.
+        If _CurDataRow.RowState = DataRowState.Detached Then
+            AbsolutePosition = _AbsolutePosition
+        Else
+            _CurDataRow.RejectChanges()
+        End If
         _InEdit = False
     End Sub
 
