@@ -55,6 +55,14 @@ Public Class clsDBStructureInfo
                                                        ") ist nicht implementiert.")
             End Select
 
+            '****** The filter criterias, applied to the fetched relations below (for Access, because OleDb don't support paramters for OleDbSchemaTable-FilterOperator = '=')
+            If Not String.IsNullOrEmpty(strFK_TABLE_NAME) Then strSQLCrit = AppendSQLCrit(strSQLCrit, "FK_TABLE_NAME='" & strFK_TABLE_NAME & "'", sqlANDorOREnum.sqlAND, False, True)
+            If Not String.IsNullOrEmpty(strPK_COLUMN_NAME) Then strSQLCrit = AppendSQLCrit(strSQLCrit, "PK_COLUMN_NAME='" & strPK_COLUMN_NAME & "'", sqlANDorOREnum.sqlAND, False, True)
+            If Not String.IsNullOrEmpty(strFK_COLUMN_NAME) Then strSQLCrit = AppendSQLCrit(strSQLCrit, "FK_COLUMN_NAME='" & strFK_COLUMN_NAME & "'", sqlANDorOREnum.sqlAND, False, True)
+            ' strMoreCrit is inserted as it stands and must be a DataColumn expression
+            ' over the relation table's columns.
+            If Not String.IsNullOrEmpty(strMoreCrit) Then strSQLCrit = AppendSQLCrit(strSQLCrit, strMoreCrit, sqlANDorOREnum.sqlAND, True, True)
+
             Select Case enuDBSys
                 Case DBSysEnum.MSAccess
                     ' Only slot 2 of the Foreign_Keys restrictions, the primary-key table name, is
@@ -78,14 +86,6 @@ Public Class clsDBStructureInfo
                     tmpRelationsTbl.Columns.Add("DELETE_RULE", GetType(Short)).SetOrdinal(tmpRelationsTbl.Columns("DELETE_RULE_desc").Ordinal)
                     tmpRelationsTbl.Columns("UPDATE_RULE_desc").SetOrdinal(tmpRelationsTbl.Columns.Count - 1)
                     tmpRelationsTbl.Columns("DELETE_RULE_desc").SetOrdinal(tmpRelationsTbl.Columns.Count - 1)
-
-                    '****** Add the filter criterias for Access, because OleDb don't support paramters for OleDbSchemaTable-FilterOperator = '=' 
-                    If Not String.IsNullOrEmpty(strFK_TABLE_NAME) Then strSQLCrit = AppendSQLCrit(strSQLCrit, "FK_TABLE_NAME='" & strFK_TABLE_NAME & "'", sqlANDorOREnum.sqlAND, False, True)
-                    If Not String.IsNullOrEmpty(strPK_COLUMN_NAME) Then strSQLCrit = AppendSQLCrit(strSQLCrit, "PK_COLUMN_NAME='" & strPK_COLUMN_NAME & "'", sqlANDorOREnum.sqlAND, False, True)
-                    If Not String.IsNullOrEmpty(strFK_COLUMN_NAME) Then strSQLCrit = AppendSQLCrit(strSQLCrit, "FK_COLUMN_NAME='" & strFK_COLUMN_NAME & "'", sqlANDorOREnum.sqlAND, False, True)
-                    ' strMoreCrit is inserted as it stands and must be a DataColumn expression
-                    ' over the schema table's columns.
-                    If Not String.IsNullOrEmpty(strMoreCrit) Then strSQLCrit = AppendSQLCrit(strSQLCrit, strMoreCrit, sqlANDorOREnum.sqlAND, True, True)
 
                     '****** Exclude all System-tbls
                     strSQLCrit = AppendSQLCrit(strSQLCrit, "PK_TABLE_NAME NOT LIKE 'MSys*'", sqlANDorOREnum.sqlAND, True, True)
@@ -126,7 +126,10 @@ Public Class clsDBStructureInfo
                     sbResultDataReader = cndcmd.ExecuteReader
                     tmpRelationsTbl.Load(sbResultDataReader)
                     CloseCnnIfOpenedBefore(sqlCnn, objCnnOpenRet, False)
-                    Return tmpRelationsTbl
+                    ' The criteria filter the loaded rows, as for Access; the PK table name is one of them here.
+                    If Not String.IsNullOrEmpty(strPK_TABLE_NAME) Then strSQLCrit = AppendSQLCrit(strSQLCrit, "PK_TABLE_NAME='" & strPK_TABLE_NAME & "'", sqlANDorOREnum.sqlAND, False, True)
+                    tmpRelationsTbl.DefaultView.RowFilter = strSQLCrit
+                    Return tmpRelationsTbl.DefaultView.ToTable
                 Case Else
                     Throw New NotImplementedException("Das übergebenen DB-System (" &
                              enuDBSys.ToString & ") ist nich nicht implementiert!")

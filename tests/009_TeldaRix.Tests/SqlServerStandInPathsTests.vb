@@ -119,4 +119,14 @@ Public Class SqlServerStandInPathsTests
         Assert.Equal(351, SQLTools.DLookup(cnn, "SELECT ArtID FROM Artikel WHERE Name = 'danach'"))
     End Sub
 
+    <Fact>
+    Public Sub GetDBRelationsTbl_TakesOnlyTheRelationsOfItsFilters()
+        Dim cnn As DbConnection = NewDatabase()
+        SQLTools.ExecuteSqlText(cnn, "CREATE TABLE dbo.Lager (LagerID int NOT NULL PRIMARY KEY); CREATE TABLE dbo.Bestand (BestandID int NOT NULL PRIMARY KEY, ArtID int NOT NULL, LagerID int NOT NULL, " &
+                                     "CONSTRAINT FK_Bestand_Artikel FOREIGN KEY (ArtID) REFERENCES dbo.Artikel (ArtID), CONSTRAINT FK_Bestand_Lager FOREIGN KEY (LagerID) REFERENCES dbo.Lager (LagerID))")
+        Dim relations As Func(Of DataTable, String()) = Function(dt) dt.Rows.Cast(Of DataRow).Select(Function(r) r("FK_TABLE_NAME").ToString() & "." & r("FK_COLUMN_NAME").ToString() & ">" & r("PK_TABLE_NAME").ToString()).ToArray()
+        Assert.Equal({"Bestand.LagerID>Lager"}, relations(Global.TeldaRix.clsDBStructureInfo.GetDBRelationsTbl(cnn, "Lager")))
+        Assert.Equal({"Bestand.ArtID>Artikel"}, relations(Global.TeldaRix.clsDBStructureInfo.GetDBRelationsTbl(cnn, "", "Bestand", "", "ArtID")))
+    End Sub
+
 End Class
