@@ -14,6 +14,9 @@ Namespace SqlServerStandIn
             Dim srv As String = If(CurrentDatabase.Equals("master", StringComparison.OrdinalIgnoreCase), "main", AttachDatabase("master"))
             Dim db As String = "'" & CurrentDatabase.Replace("'", "''") & "'"
             Dim isText As String = "(ss_typeinfo(decl, 'name') LIKE '%char%')"
+            ' A column default in SQL Server's form: ('text'), ((5)), (getdate()), (newid())
+            Dim dfltExpr As String = "CASE WHEN trim(dflt, '( )') LIKE '''%' THEN '(' || trim(dflt, '( )') || ')' WHEN dflt LIKE '%strftime(%localtime%' THEN '(getdate())' " &
+                "WHEN dflt LIKE '%strftime(%' THEN '(getutcdate())' WHEN dflt LIKE '%ss_newid()%' THEN '(newid())' ELSE '((' || replace(trim(dflt, '( )'), ' ', '') || '))' END"
             Dim views As New List(Of String) From {
                 "__ss_cols AS SELECT m.rowid AS object_id, m.name AS table_name, m.type AS table_type, p.name AS name, p.cid + 1 AS column_id, " &
                     "COALESCE((SELECT i.sqltype FROM main.__ss_identity i WHERE i.tbl = m.name AND i.col = p.name), p.type) AS decl, " &
@@ -78,7 +81,7 @@ Namespace SqlServerStandIn
                 "sys_database_role_members AS SELECT role_id AS role_principal_id, member_id AS member_principal_id FROM main.__ss_user_roles",
                 "INFORMATION_SCHEMA_TABLES AS SELECT " & db & " AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, m.name COLLATE NOCASE AS TABLE_NAME, CASE m.type WHEN 'view' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM main.sqlite_master m WHERE " & UserTables,
                 "INFORMATION_SCHEMA_COLUMNS AS SELECT " & db & " AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, table_name COLLATE NOCASE AS TABLE_NAME, name COLLATE NOCASE AS COLUMN_NAME, column_id AS ORDINAL_POSITION, " &
-                    "dflt AS COLUMN_DEFAULT, CASE WHEN nn = 1 OR pk > 0 THEN 'NO' ELSE 'YES' END AS IS_NULLABLE, ss_typeinfo(decl, 'name') AS DATA_TYPE, ss_typeinfo(decl, 'chars') AS CHARACTER_MAXIMUM_LENGTH, " &
+                    dfltExpr & " AS COLUMN_DEFAULT, CASE WHEN nn = 1 OR pk > 0 THEN 'NO' ELSE 'YES' END AS IS_NULLABLE, ss_typeinfo(decl, 'name') AS DATA_TYPE, ss_typeinfo(decl, 'chars') AS CHARACTER_MAXIMUM_LENGTH, " &
                     "CASE WHEN ss_typeinfo(decl, 'name') IN ('decimal','numeric','int','bigint','smallint','tinyint','float','real','money','smallmoney') THEN ss_typeinfo(decl, 'precision') END AS NUMERIC_PRECISION, " &
                     "CASE WHEN ss_typeinfo(decl, 'name') IN ('decimal','numeric','int','bigint','smallint','tinyint','money','smallmoney') THEN ss_typeinfo(decl, 'scale') END AS NUMERIC_SCALE, " &
                     "CASE WHEN ss_typeinfo(decl, 'name') = 'datetime' THEN 3 END AS DATETIME_PRECISION, CASE WHEN " & isText & " THEN 'Latin1_General_CI_AS' END AS COLLATION_NAME FROM __ss_cols",

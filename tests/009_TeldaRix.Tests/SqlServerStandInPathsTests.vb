@@ -129,4 +129,13 @@ Public Class SqlServerStandInPathsTests
         Assert.Equal({"Bestand.ArtID>Artikel"}, relations(Global.TeldaRix.clsDBStructureInfo.GetDBRelationsTbl(cnn, "", "Bestand", "", "ArtID")))
     End Sub
 
+    <Fact>
+    Public Sub GetDataTable_SetColumnProperties_TakesTheColumnDefaults()
+        Dim cnn As DbConnection = NewDatabase()
+        SQLTools.ExecuteSqlText(cnn, "CREATE TABLE dbo.Kunde (KundeID int NOT NULL PRIMARY KEY, Ort nvarchar(50) NULL DEFAULT 'Hof', Rabatt int NULL DEFAULT 5, Aktiv bit NOT NULL DEFAULT (1))")
+        Dim dt As DataTable = SQLTools.GetDataTable(cnn, "Kunde", "", "", "Kunde", Nothing, Nothing, Nothing, True, True)
+        Dim dr As DataRow = dt.NewRow()
+        Assert.Equal({"Hof", "5", "True"}, {dr("Ort").ToString(), dr("Rabatt").ToString(), dr("Aktiv").ToString()})
+    End Sub
+
 End Class
