@@ -58,7 +58,9 @@ Public Class ToolJobTests
 
     <Fact>
     Public Sub RoundValRel_MoreWholeDigitsThanSignificantOnesRoundsToTens()
-        Assert.Equal(1230.0, Global.TeldaRix.clsMath.RoundValRel(1234.5678))
+        Using New MsgBoxCatcher
+            Assert.Equal(1230.0, Global.TeldaRix.clsMath.RoundValRel(1234.5678))
+        End Using
     End Sub
 
     ' Job 12: date formats (the dialog: ScreenJobTests).
@@ -201,7 +203,9 @@ Public Class ToolJobTests
 
     <Fact>
     Public Sub CallMethodByName_OnAClassOfTheCallersAssembly()
-        Assert.Equal(42, Global.TeldaRix.clsReflection.CallMethodByName("$CALLING$", GetType(Doubler).FullName, "Twice", "$AutoDetect$", "21"))
+        Using New MsgBoxCatcher
+            Assert.Equal(42, Global.TeldaRix.clsReflection.CallMethodByName("$CALLING$", GetType(Doubler).FullName, "Twice", "$AutoDetect$", "21"))
+        End Using
     End Sub
 
     ' Job 22: the error handler's modes.
