@@ -16,9 +16,9 @@ Public Class clsImpDfnCreator
     Private _DBSysID As TeldaRix.clsDataSQLTools.DBSysEnum
     Private _cnn As System.Data.Common.DbConnection = Nothing
     Private _xmlDocImpDfn As XmlDocument = Nothing
-    Private _strPrimaryDataTableList As String
+    Private _strPrimaryDataTableList As String = ""
     Private _PrimaryTableList As New List(Of String)
-    Private _strLookupTableExclusionList As String
+    Private _strLookupTableExclusionList As String = ""
     Private _LookupTableExclusionList As New List(Of String)
     Private _AllTableNamesList As List(Of String)
     'save table names in order of data processing

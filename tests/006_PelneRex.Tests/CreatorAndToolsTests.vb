@@ -7,11 +7,11 @@ Public Class CreatorAndToolsTests
     <Fact>
     Public Sub CreateImportDfnTemplate_DescribesThePrimaryTableAndItsContext()
         Using db As New TestDb, box As New MsgBoxCatcher
+            db.Execute("CREATE TABLE Hersteller (HerstID INTEGER PRIMARY KEY, HerstName VARCHAR(50)); ALTER TABLE Artikel ADD COLUMN HerstID INT REFERENCES Hersteller (HerstID)")
             Dim cr As New clsImpDfnCreator
             cr.Cnn = db.Cnn
             cr.DBSysID = TeldaRix.clsDataSQLTools.DBSysEnum.MSAccess
             cr.PrimaryDataTableList = "Artikel"
-            cr.LookupTableExclusionList = ""
             Dim strFile As String = IO.Path.Combine(db.Dir, "tpl.xml")
             Dim doc As XmlDocument = cr.CreateImportDfnTemplate(strFile)
 
@@ -27,6 +27,8 @@ Public Class CreatorAndToolsTests
             Assert.Equal(CInt(clsDataImport.FldDataModeEnum.DTransValOrOriginal).ToString, nKey.SelectSingleNode("Upd/DataMode").InnerText)
             Assert.Equal(CInt(clsDataImport.FldDataModeEnum.OrigVal).ToString, nTbl.SelectSingleNode("FldList/Fld[FldName='ArtName']/Ins/DataMode").InnerText)
             Assert.Equal("Artikel", doc.SelectSingleNode("/ImpDfn/InsUpdHandling/DTransContextSettings/Context[ContextID='1']/LookupTblName").InnerText)
+            Assert.Equal("0", doc.SelectSingleNode("/ImpDfn/InsUpdHandling/Tbl[TblName='Hersteller']/TblType").InnerText)
+            Assert.Equal("Hersteller;Artikel", doc.SelectSingleNode("/ImpDfn/InsUpdHandling/DataTablesProcOrder").InnerText)
             Assert.Empty(box.Texts)
         End Using
     End Sub
