@@ -771,7 +771,7 @@ Public Class frmInboxMgr
         If DTransContextID <> Nothing Then
             cnt = clsDTrans.DeleteDTransValOnNotExistingContextRecords(_cnn, DTransContextID, ExtSysID)
         Else
-            cnt = clsDTrans.DeleteDTransValOnNotExistingContextRecords(_cnn, , ExtSysID)
+            cnt = clsDTrans.DeleteDTransValOnNotExistingContextRecords(_cnn, ExtSysID)
         End If
         MsgBox(cnt.ToString & " Einträge gefunden und gelöscht!")
     End Sub

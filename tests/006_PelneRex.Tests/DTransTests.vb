@@ -65,6 +65,17 @@ Public Class DTransTests
             Assert.Equal(1, dt.Rows.Count)
             Assert.Equal("K1", dt.Rows(0)(0))
             Assert.Empty(box.Texts)
+
+            ' The inbox manager's button with no context and no system chosen (its dialogs closed).
+            db.Execute("INSERT INTO DTransVal (ExtApplID, ExtSysID, ContextID, ExtID, IntID) VALUES (2, 2, 1, 'K8', '998')")
+            Using frm As New frmInboxMgr
+                frm.cnn = db.Cnn
+                frm.Show()
+                frm.TabControl1.SelectedTab = frm.tpTools
+                frm.btnDeleteDTransValOnNotExistRecords.PerformClick()
+            End Using
+            Assert.Contains("1 Einträge gefunden und gelöscht!", box.AllText)
+            Assert.Equal("K1", db.Query("SELECT ExtID FROM DTransVal").Rows.Cast(Of DataRow).Single()(0))
         End Using
     End Sub
 
