@@ -1,6 +1,10 @@
 ' Part of the SQL Server stand-in: one login session. Splits a T-SQL batch into statements, runs
 ' each on the SQLite file of the current database and keeps the session's state (database,
 ' SET options, identity, row count, transaction, variables, a pending bulk load).
+' RESTORE DATABASE reads the stand-in's own backup format (SQL Server's backup files cannot be
+' had): the file named by FROM DISK is a T-SQL script with batches split at GO lines, as the
+' parts' Create_<DB> scripts are; the restore (re)creates the database (REPLACE drops one that
+' exists) and runs the script in it. BACKUP is refused.
 Imports System.Data
 Imports System.Globalization
 Imports Mono.Data.Sqlite
@@ -396,11 +400,36 @@ Namespace SqlServerStandIn
                 Case "THROW"
                     Dim args As List(Of List(Of Tok)) = SplitArgs(toks, 0, toks.Count)
                     Throw New SqlError(CInt(QueryScalar("SELECT " & Translate(args(0).Skip(1).ToList()))), Convert.ToString(QueryScalar("SELECT " & Translate(args(1)))))
-                Case "RESTORE", "BACKUP"
-                    Throw New SqlError(3201, first & " DATABASE works on SQL Server's own backup files; the stand-in cannot " & first.ToLowerInvariant() & " '" & If(toks.Count > 2, toks(2).Name, "") & "'.")
+                Case "RESTORE" : Return ExecRestore(toks)
+                Case "BACKUP"
+                    Throw New SqlError(3201, "BACKUP DATABASE writes SQL Server's own backup files; the stand-in cannot back up '" & If(toks.Count > 2, toks(2).Name, "") & "'.")
                 Case Else
                     Throw New SqlError(102, "Incorrect syntax near '" & toks(0).Text & "' (statement not supported by the stand-in).", 15)
             End Select
+        End Function
+
+        ''' <summary>RESTORE DATABASE x FROM DISK = file [WITH REPLACE, ...]: the file is a T-SQL script (batches
+        ''' split at GO) that is run in the new database x, in a session of its own.</summary>
+        Private Function ExecRestore(toks As List(Of Tok)) As StatementResult
+            Dim name As String = toks(2).Name
+            Dim d As Integer = toks.FindIndex(Function(x) x.IsWord("DISK"))
+            Dim file As String = If(toks(d + 2).Kind = TokKind.Var, Convert.ToString(_vars(toks(d + 2).Name)), toks(d + 2).Name)
+            If Not IO.File.Exists(file) Then Throw New SqlError(3201, "Cannot open backup device '" & file & "'. Operating system error 2(The system cannot find the file specified.).")
+            If _catalog.DatabaseExists(name) Then
+                If Not toks.Any(Function(x) x.IsWord("REPLACE")) Then Throw New SqlError(3154, "The database '" & name & "' exists; RESTORE overwrites it only WITH REPLACE.")
+                _catalog.DropDatabase(name)
+            End If
+            _catalog.CreateDatabase(name)
+            Dim script As New SqlSession(_catalog, Login, Spid)
+            Try
+                script.UseDatabase(name)
+                For Each r In script.ExecuteBatch(IO.File.ReadAllText(file), Nothing)
+                    If r.ErrorNumber <> 0 Then Throw New SqlError(3013, "RESTORE DATABASE is terminating abnormally: " & r.ErrorMessage)
+                Next
+            Finally
+                script.Close()
+            End Try
+            Return NoResult()
         End Function
 
 #End Region

@@ -55,6 +55,17 @@ Public Class TestDatabases
         Return strPath
     End Function
 
+    ''' <summary>frm_MM shown with the stand-in's server and the sa login typed in, as a user fills them.</summary>
+    Public Function ShowMainForm() As frm_MM
+        Dim frm As New frm_MM
+        frm.Show()
+        frm.cboSqlSrvName.Text = "127.0.0.1," & Port.ToString
+        frm.txtSqlSrvPort.Text = ""
+        frm.txtSqlSrvUser.Text = "sa"
+        frm.txtSqlSrvPassword.Text = SaPassword
+        Return frm
+    End Function
+
     Public Shared Function AccessScalar(strPath As String, strSql As String) As Object
         Using cnn As New SqliteConnection("Data Source=" & strPath)
             cnn.Open()

@@ -25,13 +25,8 @@ Public Class TransferTests
         Using dbs As New TestDatabases(True)
             Dim strAccPath As String = dbs.CreateAccessDB("WAESB.mdb", arrSampleRows)
 
-            Dim frm As New frm_MM
-            frm.Show()
+            Dim frm As frm_MM = dbs.ShowMainForm()
             Dim boxes As New MessageBoxWatch(frm)
-            frm.cboSqlSrvName.Text = "127.0.0.1," & dbs.Port.ToString
-            frm.txtSqlSrvPort.Text = ""
-            frm.txtSqlSrvUser.Text = "sa"
-            frm.txtSqlSrvPassword.Text = TestDatabases.SaPassword
             frm.cboBlkCpyBatchSize.Text = "1000"
             frm.cboBlkCpyTimeout.Text = "30"
 
