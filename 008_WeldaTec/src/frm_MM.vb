@@ -95,7 +95,7 @@ Partial Public Class frm_MM
         Dim strInitDirectory As String = _LastOpenFileInitDir
         ' "$ERROR$" is handled like an empty path. The dialog then starts in the last folder, or
         ' else in the executable's folder.
-        If clsToolsDiv.IsAnyValueFromList(txtAccDBFullPath.Text, {"", "$ERROR$"}) Then
+        If clsToolsDiv.IsAnyValueFromList((txtAccDBFullPath.Text), {"", "$ERROR$"}) Then
             If Not String.IsNullOrEmpty(_LastOpenFileInitDir) Then
                 strInitDirectory = _LastOpenFileInitDir
             Else

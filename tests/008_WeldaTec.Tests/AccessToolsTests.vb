@@ -1,4 +1,5 @@
 Imports System.Data.Common
+Imports System.Windows.Forms
 Imports Xunit
 
 ''' <summary>
@@ -69,6 +70,38 @@ Public Class AccessToolsTests
                 Assert.Equal("Carl", CStr(frm.DataMgr.MyDataTable.Rows(0)("UsrName")))
             Finally
                 If frm IsNot Nothing Then frm.Close()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectAccDBPath_TakesTheFileChosenInTheDialog()
+        Using dbs As New TestDatabases
+            Dim strPath As String = dbs.CreateAccessDB("WAESB.mdb")
+            Dim frm As New frm_MM
+            frm.Show()
+            Dim boxes As New MessageBoxWatch(frm)
+            ' Mono's open dialog (its own form): the file name typed into its name box, then "Open".
+            Dim tmr As New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler tmr.Tick, Sub()
+                                     Dim f As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType.Name = "DialogForm")
+                                     If f Is Nothing Then Return
+                                     tmr.Stop()
+                                     f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = strPath
+                                     f.Controls.OfType(Of Button).Single(Function(b) b.Text = "Open").PerformClick()
+                                 End Sub
+            tmr.Start()
+            Try
+                frm.btnSelectAccDBPath.PerformClick()
+                Assert.Empty(boxes.Texts)
+                Assert.Equal(strPath, frm.txtAccDBFullPath.Text)
+                Assert.EndsWith(" MB", frm.lblAccDBInfoShow.Text.Split({vbCrLf}, StringSplitOptions.None)(0))
+            Finally
+                tmr.Dispose()
+                boxes.Dispose()
+                frm.Close()
+                ' The handler keeps the folder beside the running program (here the test host).
+                IO.File.Delete(IO.Path.Combine(IO.Path.GetDirectoryName(Application.ExecutablePath), "_LastOpenFileInitDir.txt"))
             End Try
         End Using
     End Sub
