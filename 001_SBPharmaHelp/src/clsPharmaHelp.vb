@@ -231,10 +231,10 @@ Public Class clsPharmaHelp
 
         Try
             Dim strDate As String = Xnode.InnerText.Replace("T", " ")
-            Dim intI As Integer = strDate.IndexOf("+")
+            Dim intI As Integer = strDate.IndexOfAny(New Char() {"+"c, "-"c}, 10)
 
-            ' Without a "+" in the text, IndexOf gives -1 and Substring throws. The element is
-            ' then emptied and ErrorString is set.
+            ' Without a "+" or "-" offset after the date part, IndexOfAny gives -1 and Substring
+            ' throws. The element is then emptied and ErrorString is set.
             CorrectDate = strDate.Substring(0, intI)
         Catch exc As Exception
             mErrorString = exc.Message
