@@ -42,8 +42,7 @@ Public Class clsEnvironmet
     Public Function GetOSBitVersion() As OSBitVersion
         Dim strPROCESSOR_ARCHITECTURE As String = ""
         Try
-            Dim regKey As Microsoft.Win32.RegistryKey
-            regKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Environment", False)
+            Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Environment", False)
             ' If the key is missing, regKey is Nothing and this call throws; the Catch then
             ' returns osBitUndefined.
             strPROCESSOR_ARCHITECTURE = regKey.GetValue("PROCESSOR_ARCHITECTURE")
@@ -57,6 +56,7 @@ Public Class clsEnvironmet
             Else
                 Return OSBitVersion.osBitUndefined
             End If
+            End Using
         Catch ex As Exception
             Return OSBitVersion.osBitUndefined
         End Try
