@@ -77,6 +77,7 @@ Public Class Form1
                         End If
                     End If
                 Loop
+                regKey.Close()
                 lblProgressInfo.Text = "SteriBase ist beendet"
             Catch ex As Exception
             End Try
@@ -94,7 +95,7 @@ Public Class Form1
             ' 0-kein Proxy", "1-Automatisch aus IE", "2-Manuell
             Select Case Integer.Parse(cboProxyMode.Text.Substring(0, 1))
                 Case 0
-                    webProxyObj = WebRequest.GetSystemWebProxy()
+                    webProxyObj = Nothing
                 Case 1
                     webProxyObj = WebRequest.GetSystemWebProxy
                 Case 2
@@ -126,10 +127,12 @@ Public Class Form1
             Try
                 regKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(conApplRegMainPath)
                 strInstalledRelease = regKey.GetValue("CurProgVer", "0.00.000").ToString()
+                regKey.Close()
                 regKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(conApplRegMainPath)
                 If regKey.GetValue("CurProgVer", "0.00.000").ToString().CompareTo(strInstalledRelease) > 0 Then
                     strInstalledRelease = regKey.GetValue("CurProgVer", "0.00.000").ToString()
                 End If
+                regKey.Close()
                 If strInstalledRelease.CompareTo(strMinInstalledRelease) < 0 Then
                     If MsgBox("Die aktuell (über die Win-Registry ermittelbare) installierte Version " & strInstalledRelease &
                               " entspricht nicht der minimal erforderlichen Version für dieses Patch (" & strMinInstalledRelease & ")!" & vbNewLine &
@@ -295,7 +298,7 @@ Public Class Form1
                 procInfo.Arguments = strArguments
                 proc.StartInfo = procInfo
                 proc.Start()
-                If strExecuteMode.IndexOf("+Wait") >= 0 Then proc.WaitForExit()
+                If strExecuteMode.IndexOf("+Wait", StringComparison.OrdinalIgnoreCase) >= 0 Then proc.WaitForExit()
                 Return True
             Else
                 MsgBox("Ungültiger Wert für -Action- (" & strAction & ")")
@@ -315,7 +318,7 @@ Public Class Form1
         Dim blnWait As Boolean = True
         Try
             If strExecuteMode.Length > 0 Then
-                If (strExecuteMode.IndexOf("+Wait") >= 0) Then blnWait = True Else blnWait = False
+                If (strExecuteMode.IndexOf("+Wait", StringComparison.OrdinalIgnoreCase) >= 0) Then blnWait = True Else blnWait = False
                 Dim style As AppWinStyle
                 If (strExecuteMode.IndexOf("+Hide") >= 0) Then style = AppWinStyle.Hide Else style = AppWinStyle.NormalFocus
                 If File.Exists(strFileFullPath) Then
