@@ -662,7 +662,7 @@ Public Class clsDTrans
             xmlDoc = New Xml.XmlDocument
             xmlDoc.LoadXml(strXMLText)
 
-            xmlEle = CType(xmlDoc.DocumentElement.SelectSingleNode("Import/ImpDfn/Theme[Name='OrderImport']/PostImportProcessTblNameList"), System.Xml.XmlElement)
+            xmlEle = CType(xmlDoc.DocumentElement.SelectSingleNode("Import/ImpDfn/Theme[Name='" & strTheme & "']/PostImportProcessTblNameList"), System.Xml.XmlElement)
 
 
             If Not (xmlEle Is Nothing) Then
@@ -704,7 +704,7 @@ Public Class clsDTrans
             xmlDoc = New Xml.XmlDocument
             xmlDoc.LoadXml(strXMLText)
 
-            xmlEle = CType(xmlDoc.DocumentElement.SelectSingleNode("Import/ImpDfn/Theme[Name='OrderImport']/CompleteZubDetOnTSDetFldNameList"), System.Xml.XmlElement)
+            xmlEle = CType(xmlDoc.DocumentElement.SelectSingleNode("Import/ImpDfn/Theme[Name='" & strTheme & "']/CompleteZubDetOnTSDetFldNameList"), System.Xml.XmlElement)
 
 
             If Not (xmlEle Is Nothing) Then
@@ -913,6 +913,7 @@ Public Class clsDTrans
 
         Catch ex As Exception
             Call clsErrHandler.DisplayError(ex)
+            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, CnnOji)
             Return -1
         End Try
     End Function
