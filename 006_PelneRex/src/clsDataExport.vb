@@ -131,7 +131,7 @@ Public Class clsDataExport
             Return strCrit
         Catch ex As Exception
             TeldaRix.clsErrHandler.DisplayError(ex, , clsErrHandler.ExHandlingModeEnum.StoreMsgAndException)
-            Return False
+            Return Nothing
         End Try
     End Function
 
@@ -431,9 +431,10 @@ Public Class clsDataExport
             ' PseudoTbls
             CreatePseudoTblAddList()
             ' PseudoTbls
-            TeldaRix.clsDataSQLTools.CloseCnnIfOpenedBefore(_cnnExpDB, intCnnOpenRet)
         Catch ex As Exception
             TeldaRix.clsErrHandler.DisplayError(ex, , clsErrHandler.ExHandlingModeEnum.StoreMsgAndException)
+        Finally
+            TeldaRix.clsDataSQLTools.CloseCnnIfOpenedBefore(_cnnExpDB, intCnnOpenRet)
         End Try
     End Sub
 
@@ -506,6 +507,7 @@ Public Class clsDataExport
                     strPrimKeyFldName = dtMappingExp.PrimaryKey(0).ColumnName
                 Else
                     MsgBox("Für die Tabelle " & tblname & " konnte aus der Definition der DataTable nicht das Feld für den PrimKey abgeleitet werden!" & vbNewLine & "Reverse Mapping nicht möglich!!!")
+                    Continue For
                 End If
                 Dim dtDTransValExpRec As DataTable = GetDTransValRecordsForExportTable(dtMappingExp, strPrimKeyFldName, _ReceiverExtSysID)
                 ' Each table's records are merged into the one shared DTransVal table that is
@@ -972,7 +974,7 @@ Public Class clsDataExport
             If dtChild Is Nothing Then                                                              ' ChildTbl ist noch nicht im DS, deshalb zunächst selektieren
                 strFldNameSelect = GetTblFldNameSelect(GetTblInfoNode(strChildTblName))
                 strSelect = "SELECT " & strFldNameSelect & " FROM " & strChildTblName
-                dtChild = GetDataTable(cnn, strChildTblName, strChildTblCrit, , strChildTblName, ds, , , True, True, True)
+                dtChild = GetDataTable(cnn, strSelect, strChildTblCrit, , strChildTblName, ds, , , True, True, True)
             End If
             If dtChild.Columns.Contains(strChildFldName) Then
                 intPos = dtChild.Columns(strChildFldName).Ordinal ' Pos des Feldes in der DT
@@ -1613,7 +1615,7 @@ Public Class clsDataExport
         Dim strTmpOutput As String
         Try
             Dim strDir As String = System.IO.Path.GetDirectoryName(strCsvFileFullPath)
-            If Not System.IO.Directory.Exists(strDir) Then
+            If Not String.IsNullOrEmpty(strDir) AndAlso Not System.IO.Directory.Exists(strDir) Then
                 System.IO.Directory.CreateDirectory(strDir)
             End If
 
@@ -1650,7 +1652,7 @@ Public Class clsDataExport
         Dim objAppl As Object = Nothing
         Try
             Dim strDir As String = System.IO.Path.GetDirectoryName(strExcelFileFullPath)
-            If Not System.IO.Directory.Exists(strDir) Then
+            If Not String.IsNullOrEmpty(strDir) AndAlso Not System.IO.Directory.Exists(strDir) Then
                 System.IO.Directory.CreateDirectory(strDir)
             End If
             Dim dt As DataTable = Nothing
@@ -1698,13 +1700,14 @@ Public Class clsDataExport
 
     ''' <summary>
     ''' Adds the trimmed FldName entries of GlobalFldRemoveList to the field list. Without that
-    ''' element the list stays as it is.
+    ''' element the list stays empty.
     ''' </summary>
     Friend Sub LoadGlobalFldRemoveList()
         Dim nFldRemoveList As XmlElement = Nothing
         Dim nFld As XmlElement = Nothing
 
-        nFldRemoveList = CType(_ExpDfnXmlDoc.DocumentElement.SelectSingleNode("Export/GlobalFldRemoveList"), XmlElement)
+        _GlobalFldRemoveList.Clear()
+        nFldRemoveList = CType(_ExpNode.SelectSingleNode("GlobalFldRemoveList"), XmlElement)
         If nFldRemoveList IsNot Nothing Then
             For Each nFld In nFldRemoveList.SelectNodes("FldName")
                 _GlobalFldRemoveList.Add(nFld.InnerText.Trim)
