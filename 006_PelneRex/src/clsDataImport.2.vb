@@ -151,7 +151,7 @@ Partial Public Class clsDataImport
             Next
         Catch ex As Exception
             ' Rows logged before an error stay in the log.
-            clsErrHandler.DisplayError(ex)
+            Throw
         End Try
     End Sub
 
