@@ -254,9 +254,12 @@ Partial Public Class clsDataImport
                                 Continue For
                             End If
                         Catch excInsert As Exception
-                            ' Insert errors are only displayed. The loop continues, and SaveToDB
-                            ' can still finish with status ImportSuccess.
+                            ' Insert errors are displayed and logged, and the child rows are removed.
+                            ' The loop continues, and SaveToDB can still finish with status ImportSuccess.
                             DisplayError(excInsert)
+                            AddInsUpdLogRec(strTblName, strIDValueSndr, objInsertedId, DataActionEnum.Insert, ActionLogSuccessInfoEnum.FailedByException, objInsertRecFldNamesValues)
+                            Dim lstChldRowsExc As New List(Of DataRow)
+                            DeletChildRowsOnDataSetRelation(dr, lstChldRowsExc, False)
                         End Try
                         'end of insert branch
 
@@ -303,9 +306,10 @@ Partial Public Class clsDataImport
                                 Throw New Exception("Error beim UPDATE to Table" & strTblName & "ID:" & dr(strPrimKeyFldNam).ToString())
                             End If
                         Catch exc As Exception
-                            ' Update errors are only displayed, the same as insert errors.
+                            ' Update errors are displayed and logged, the same as insert errors.
                             ' Processing goes on with the next row.
                             DisplayError(exc)
+                            AddInsUpdLogRec(strTblName, strIDValueSndr, objPrimKeyVal, DataActionEnum.Update, ActionLogSuccessInfoEnum.FailedByException, objInsertRecFldNamesValues)
                         End Try
 
                     End If
