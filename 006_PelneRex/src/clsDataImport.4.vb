@@ -185,7 +185,7 @@ Partial Public Class clsDataImport
                     ' Equals on boxed values compares both type and value. An Int32 5 does not
                     ' equal an Int64 5, so a configured type that differs from the column type
                     ' counts as a change. DBNull against DBNull is equal and is skipped.
-                    If oFldValue.Equals(drRecForUpd.Item(strFldName)) Then
+                    If drRecForUpd IsNot Nothing AndAlso oFldValue.Equals(drRecForUpd.Item(strFldName)) Then
                         '*** Neuer Wert ist gleich wie bisheriger Wert - Also: keinen Update ausführen ***
                         Continue For
                     End If
