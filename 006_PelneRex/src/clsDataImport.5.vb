@@ -421,7 +421,7 @@ Partial Public Class clsDataImport
             RaiseEvent TranslateSenderDataRowStarted(TblName, currentSenderPrimKey_Raw)
 
             ' The event handlers receive the value before the temp-ID prefix is removed.
-            If (currentSenderPrimKey_Raw.StartsWith(CreateTmpIDValueStr(CType(PrimKeyDtransContextID, DTransContextEnum), "", True))) Then
+            If (currentSenderPrimKey_Raw IsNot Nothing AndAlso currentSenderPrimKey_Raw.StartsWith(CreateTmpIDValueStr(CType(PrimKeyDtransContextID, DTransContextEnum), "", True))) Then
                 ' With a count of 3, index 2 is everything after the second "~", including any
                 ' later tildes, e.g. "a~b~c~d" gives "c~d". A value that matches the prefix
                 ' but has fewer than two tildes raises here, and the row fails.
@@ -441,7 +441,7 @@ Partial Public Class clsDataImport
 
             ' if translated PrimKey to Receiver Value is missing, try to find a similar Record to associate the new raw PrimKey Value with an existing on rec level
             ' loop through PrimKeyColFindDBExistRecBy in Def File
-            If (intTranslateColumnModeID = TranslateColumnModeEnum.PrimKeyColOnly) AndAlso (PrimKeyTranslatedColAsString.Equals(_DTransValMissingRetKeyStr, StringComparison.Ordinal) AndAlso currentSenderPrimKey_Raw.Equals(_FldMissingInRawDataIndicatorKeyValue, StringComparison.Ordinal) = False) Then
+            If (intTranslateColumnModeID = TranslateColumnModeEnum.PrimKeyColOnly) AndAlso (PrimKeyTranslatedColAsString.Equals(_DTransValMissingRetKeyStr, StringComparison.Ordinal) AndAlso currentSenderPrimKey_Raw.StartsWith(_FldMissingInRawDataIndicatorKeyValue, StringComparison.Ordinal) = False) Then
 
                 Dim FindDbExistRecBy As String = GetTblFindDbExistRecBy(nTblParam)
 
@@ -621,7 +621,7 @@ Partial Public Class clsDataImport
                         If (DTransCol.Unique = True) Then
                             ' The temp-ID prefix is only stripped on unique columns, which are
                             ' the only ones that can receive it.
-                            If (txt.StartsWith(CreateTmpIDValueStr(DTransContextID, "", True))) Then
+                            If (txt IsNot Nothing AndAlso txt.StartsWith(CreateTmpIDValueStr(DTransContextID, "", True))) Then
                                 txt = txt.Split({"~"c}, 3)(2)
                             End If
                         End If
@@ -686,7 +686,7 @@ Partial Public Class clsDataImport
 
                             ' leave value as is when Unique and equal
 
-                            If (DTransCol.Unique = True) AndAlso txtRcvrVal.Equals(txt, StringComparison.OrdinalIgnoreCase) Then
+                            If (DTransCol.Unique = True) AndAlso String.Equals(txtRcvrVal, txt, StringComparison.OrdinalIgnoreCase) Then
                                 ' nothing to do!
                             ElseIf (DTransCol.Unique = True) Then
                                 If (blnRecLevelPrimKeyExists = True) Then
