@@ -64,6 +64,7 @@ Partial Public Class clsDataImport
             TblName2PrimKeyColNameListDictionary.Add(_MgmtInfoTblName, "ExportID")
 
             Dim strFilePathFullName As String = ""
+            Dim StampedDocList As New List(Of Tuple(Of XmlDocument, String))
 
             For Each strFilePathFullName In FilesPathList
 
@@ -137,11 +138,11 @@ Partial Public Class clsDataImport
                     ' When no merged file path is given, the stamp is empty. The MergedTo node
                     ' still exists and still blocks a further merge.
                     nodeMergedTo_New.InnerText = strMergedFileFullPath
-                    ' The stamp is written into the source file on disk, so a later merge of this
-                    ' file is refused at the MergedTo check. Files handled earlier in the loop
-                    ' keep their stamp even when a later file or the homogeneity check throws.
+                    ' The stamp is written into the source file on disk after the merge has
+                    ' completed, so a later merge of this file is refused at the MergedTo check.
+                    ' No file is stamped when a later file or the homogeneity check throws.
                     doc.DocumentElement.SelectSingleNode(_MgmtInfoTblName).AppendChild(nodeMergedTo_New)
-                    doc.Save(strFilePathFullName)
+                    StampedDocList.Add(Tuple.Create(doc, strFilePathFullName))
                 End If
 
                 ' Clearing the tables lets the next ReadXml infer the next file's schema from
@@ -163,6 +164,10 @@ Partial Public Class clsDataImport
                 CreateDirectory(System.IO.Path.GetDirectoryName(strMergedFileFullPath))
                 ds_merged.WriteXml(strMergedFileFullPath)
             End If
+
+            For Each StampedDoc As Tuple(Of XmlDocument, String) In StampedDocList
+                StampedDoc.Item1.Save(StampedDoc.Item2)
+            Next
 
             Return ds_merged
 
@@ -583,7 +588,7 @@ Partial Public Class clsDataImport
                     cntApplied += 1
 
                 Catch ex As Exception
-                    cntApplied += 1
+                    intCntErr += 1
                     DisplayError(ex)
                 End Try
 
