@@ -48,11 +48,11 @@ Partial Public Class clsDataImport
         ' Contexts not meant for the missing-values dialog are skipped but still report success.
         Return True
       End If
-      ' The duplicate check filters on ExtApplID, ExtSysID, ExtID and IntID but not on
-      ' ContextID.
+      ' The duplicate check filters on ExtApplID, ExtSysID, ContextID, ExtID and IntID.
       Dim drs() As DataRow _
           = _dtDTransValMissing.Select("ExtApplID=" & ExtApplID _
                                     & " AND ExtSysID=" & ExtSysID _
+                                    & " AND ContextID=" & CInt(intContextID).ToString _
                                     & " AND ExtID=" & clsDataSQLTools.CreateSQLText(strExtID, "NULL") _
                                     & " AND IntID=" & clsDataSQLTools.CreateSQLText(strIntID, "NULL"))
       ' An already recorded value is reported as success, so repeated calls for the same value
@@ -278,7 +278,7 @@ Partial Public Class clsDataImport
           If col.Equals(dt.PrimaryKey(0)) Then
             r.Item(col.Ordinal) = strPkValue
           ElseIf col.AllowDBNull = False Then
-            If col.DefaultValue Is Nothing Then
+            If col.DefaultValue Is Nothing OrElse col.DefaultValue Is DBNull.Value Then
               Try
                 Dim strDummyVal As String = ""
                 Select Case System.Type.GetTypeCode(col.DataType)
