@@ -820,7 +820,9 @@ Public Class clsImpDfnCreator
             End Select
         Next
 
-        xmlDocImpDfn.Save("T:\impDfnTpl-Edit.xml")
+        If Not String.IsNullOrEmpty(xmlDocImpDfn.BaseURI) Then
+            xmlDocImpDfn.Save(New Uri(xmlDocImpDfn.BaseURI).LocalPath)
+        End If
     End Sub
 
 End Class
