@@ -82,7 +82,7 @@ Public Class clsInboxCollector
         Dim strArr() As String = strInboxesToCollectFromList.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
 
         For Each strInboxDir As String In strArr
-            If Not Me.InboxesToCollectFrom.Contains(strInboxDir) Then
+            If Not Me.InboxesToCollectFrom.Contains(strInboxDir.Trim) Then
                 Me.InboxesToCollectFrom.Add(strInboxDir.Trim)
             End If
         Next
@@ -105,6 +105,7 @@ Public Class clsInboxCollector
     ''' </summary>
     Public Sub StartCollectByTimer()
         If Me._TimerIntervall_ms <> 0 Then
+            Me.StoppTimer()
             Me._tmr = New System.Windows.Forms.Timer()
             Me._tmr.Interval = Me._TimerIntervall_ms
             Me._tmr.Start()
