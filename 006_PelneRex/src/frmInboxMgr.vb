@@ -138,7 +138,7 @@ Public Class frmInboxMgr
         End Get
         Set(value As Integer)
             _SenderExtSysIDFilterDft = value
-            RaisePropertyChanged("SenderExtSysIDOnly")
+            RaisePropertyChanged(NameOf(SenderExtSysIDFilterDft))
         End Set
     End Property
 
@@ -321,7 +321,10 @@ Public Class frmInboxMgr
         _SenderExtSysIDTable.Rows.InsertAt(rowNewEmpty, 0)
     End Sub
 
+    Private _InboxCollectTimerBtnText As String = ""
+
     Private Sub Init()
+        _InboxCollectTimerBtnText = btnInboxCollectTimer.Text
         clsDataGrid.ApplyDefaultCellStyle(dgvInboxFiles, CType(1, clsDataGrid.DataGridViewCellStyleEnum), "", -1.0F)
 
         ' Items must be filled before SetBindings, so the SelectedValue binding can find the
@@ -396,6 +399,9 @@ Public Class frmInboxMgr
 
         ' The file must still be in the rebuilt list. It is looked up by file name alone.
         Dim row As DataRow = _InboxFilesTable.Rows.Find(strFileName)
+        If row Is Nothing Then
+            Return False
+        End If
         intSenderExtSysID = CInt(row("SenderExtSysID"))
         OldestExportDate = CDate(row("ExportDate"))
         OldestExportDateByStat = OldestExportDate
@@ -804,11 +810,12 @@ Public Class frmInboxMgr
         End If
         ' 0 minutes only stops the timer. Other values are converted to ms, e.g. 2.5 min → 150000.
         If dblTimerMinutes = 0 Then
+            btnInboxCollectTimer.Text = _InboxCollectTimerBtnText
             btnInboxCollectTimer.BackColor = Color.Transparent
         Else
             InboxCollector.TimerIntervall_ms = CInt(dblTimerMinutes * 60 * 1000)
             InboxCollector.StartCollectByTimer()
-            btnInboxCollectTimer.Text &= vbCrLf & dblTimerMinutes.ToString & " min."
+            btnInboxCollectTimer.Text = _InboxCollectTimerBtnText & vbCrLf & dblTimerMinutes.ToString & " min."
             btnInboxCollectTimer.BackColor = Color.Thistle
         End If
     End Sub
