@@ -115,9 +115,9 @@ Public Class frmShowDataSetMSGrid
                 If dgvr.Cells(_strCurChildFKColName).Value.Equals(tmpPK_Value) Then
                     dgvr.Cells(_strCurChildFKColName).Style.BackColor = Color.Orange
                 Else
-                    ' Takes the colour from the row's first cell, which removes the orange set by
-                    ' an earlier master row.
-                    dgvr.Cells(_strCurChildFKColName).Style.BackColor = dgvr.Cells(0).Style.BackColor
+                    ' Clears the cell's own colour so it inherits the row's, which removes the
+                    ' orange set by an earlier master row.
+                    dgvr.Cells(_strCurChildFKColName).Style.BackColor = Color.Empty
                 End If
             End If
         Next
