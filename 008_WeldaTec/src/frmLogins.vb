@@ -65,6 +65,7 @@ Public Class frmLogins
         _MainForm.CreateSqlCnn(True)
         cnnSql = _MainForm.cnnSql
         cnnSql.Open()
+        Try
         cnnSql.ChangeDatabase("WAESB")
         Dim cmd As SqlCommand = cnnSql.CreateCommand
 
@@ -78,9 +79,10 @@ Public Class frmLogins
         Dim tblActUsrList = clsDataSQLTools.GetDataTableByReader(cnnSql, strSQL, "", "", "Usr", Nothing, CType(-1, LoadOption), False, "")
         ' Needed so the generated password can be written into each row.
         tblActUsrList.Columns("Password").ReadOnly = False
-        ' The default is the number of users found. Cancel or a non-numeric entry makes
-        ' Integer.Parse throw.
-        Dim strCnt As String = CStr(Integer.Parse(InputBox("Max Anzahl Logins anlegen...", "Optional", tblActUsrList.Rows.Count)))
+        ' The default is the number of users found. Cancel or a non-numeric entry counts as
+        ' zero.
+        Dim intParsedCnt As Integer
+        Dim strCnt As String = If(Integer.TryParse(InputBox("Max Anzahl Logins anlegen...", "Optional", tblActUsrList.Rows.Count), intParsedCnt), CStr(intParsedCnt), "0")
         Dim intCntMax As Integer = clsNullAndNothing.NullStrOrNothing2Value(strCnt, 0)
         Dim intCount As Integer
         ' Zero or less ends here, before any login is created or any list is saved.
@@ -146,7 +148,9 @@ Public Class frmLogins
         frmDataViewer.Show()
         System.Diagnostics.Process.Start("notepad.exe", strFullFilePath)
 
+        Finally
         cnnSql.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -192,6 +196,8 @@ Public Class frmLogins
                 End If
             Next
         Catch ex As Exception
+            intErrCnt += 1
+            strErrInfo &= ex.Message & vbNewLine
             clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
         Finally
             clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, CnnEnum, False)
