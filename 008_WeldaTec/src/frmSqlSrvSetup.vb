@@ -120,6 +120,7 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
                 ' entry is trimmed, quoted and separated by one space.
                 tmpUserAccArr = txtSQLSYSADMINACCOUNTS.Text.Replace(",", ";").Split(";"c)
                 For Each itm As String In tmpUserAccArr
+                    If itm.Trim = "" Then Continue For
                     strSQLSYSADMINACCOUNTS &= clsString.QuoteString(itm.Trim, DQ) & Space(1)
                 Next
                 strSQLSYSADMINACCOUNTS = strSQLSYSADMINACCOUNTS.Trim
@@ -136,7 +137,7 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
             strSetupExtractDir = ""
             Dim ret As Boolean
             ' strSetupExtractDir is filled ByRef by the extraction. A False return already means
-            ' the package was not unpacked, and no message is shown for it.
+            ' the package was not unpacked, and the extraction has already shown the message.
             ret = ExtractSetupPackageAndCopyConfigIni(strSetupExtractDir)
             If Not ret Then Return False
 
@@ -144,14 +145,14 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
             strSetupConfigIniPath = Path.Combine(strSetupExtractDir, conSqlSrvSetupIniFileName)
 
             'Einstellen einzelner Werte in der auf Benutzerdaten angepassten ini-Datei
-            Call SetSqlSrvConfigIniValues(strSetupConfigIniPath,
+            If Not SetSqlSrvConfigIniValues(strSetupConfigIniPath,
                              clsString.QuoteString(strINSTALLSQLDATADIR, DQ),
                              clsString.QuoteString(strSQLUSERDBDIR, DQ),
                              clsString.QuoteString(strSQLBACKUPDIR, DQ),
                              clsString.QuoteString(strSQLTEMPDBDIR, DQ),
                              strSQLSYSADMINACCOUNTS,
                              strADDCURRENTUSERASSQLADMIN
-                        )
+                        ) Then Return False
 
             ' The sa password goes to the installer as a command-line argument and is never
             ' written into the ini file.
@@ -224,11 +225,16 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
             Me.lblInfoMsg.Refresh()
             Application.DoEvents()
 
-            ' There is no timeout, and the exit code is not read. True means only that the process
-            ' has ended.
+            ' There is no timeout. True means that the process has ended with exit code 0, or 3010
+            ' (done, restart needed).
             proc.WaitForExit()
             sw_total.Stop()
             Application.DoEvents()
+
+            If proc.ExitCode <> 0 AndAlso proc.ExitCode <> 3010 Then
+                lblInfoMsg.Text = "Installation fehlgeschlagen." & vbCrLf & "Exitcode: " & proc.ExitCode.ToString
+                Return False
+            End If
 
             ' "hh\:mm\:ss" shows only the hours part of the elapsed time, so a run of 1 h 2 min 3
             ' s reads 01:02:03.
@@ -246,7 +252,7 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
     ''' <summary>
     ''' Checks that the ini template and the package exist. The package is copied into
     ''' %TEMP%\SqlSrvSetup and unpacked to its extract subfolder, and the template is copied beside
-    ''' SETUP.EXE. All failures return False without a message.
+    ''' SETUP.EXE. All failures are shown and return False.
     ''' </summary>
     Public Function ExtractSetupPackageAndCopyConfigIni(ByRef strRet_ExtractDir As String) As Boolean
         Dim strSetupPackageExeFullPath As String
@@ -307,10 +313,15 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
                 Throw New Exception("Timeout von " & (iExtractTimeOut / 1000).ToString & "s beim Entpacken des Setup-Packages überschritten.")
             End If
         Catch ex As Exception
+            Call clsErrHandler.DisplayError(ex, "")
             Return False
         Finally
             If blnTempCopy Then
-                File.Delete(strSetupPackageExeFullPath)
+                Try
+                    File.Delete(strSetupPackageExeFullPath)
+                Catch exDel As IOException
+                Catch exDel As UnauthorizedAccessException
+                End Try
             End If
 
         End Try
