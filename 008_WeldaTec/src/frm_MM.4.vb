@@ -463,9 +463,12 @@ ALTER LOGIN [WAESBSys] ENABLE;"
                     Application.DoEvents()
                     Dim RecordsAffected As Integer
                     Dim CnnOpenedBefore As CnnOpenRetEnum = OpenCnn(accDBFileConnect)
-                    RecordsAffected = cmd.ExecuteNonQuery
-                    accDBFileConnect.Close()
-                    CloseCnnIfOpenedBefore(accDBFileConnect, CnnOpenedBefore)
+                    Try
+                        RecordsAffected = cmd.ExecuteNonQuery
+                    Finally
+                        accDBFileConnect.Close()
+                        CloseCnnIfOpenedBefore(accDBFileConnect, CnnOpenedBefore)
+                    End Try
 
                     Me.UseWaitCursor = False
                     ' Shows the affected row count. Statements that affect no rows in that sense
@@ -482,6 +485,7 @@ ALTER LOGIN [WAESBSys] ENABLE;"
         Finally
             ' Resets the wait cursor even when a tool throws.
             Me.UseWaitCursor = False
+            Me.Cursor = Cursors.Default
 
         End Try
     End Sub
