@@ -169,7 +169,11 @@ Partial Public Class frm_MM
 
         ' The leading "0" lets an empty port box parse as 0, which keeps the port out of the
         ' server entry, so "" becomes 0 and "1433" becomes "01433", which is 1433.
-        _SqlSrvPort = Integer.Parse("0" + txtSqlSrvPort.Text)
+        If Not Integer.TryParse("0" + txtSqlSrvPort.Text.Trim, _SqlSrvPort) Then
+            MsgBox("Bitte einen gültigen Port angeben!")
+            _cnnSql = Nothing
+            Exit Sub
+        End If
         _SqlSrvDatabase = cboSqlSrvDatabase.Text
 
         _SqlSrvUser = txtSqlSrvUser.Text
@@ -193,8 +197,10 @@ Partial Public Class frm_MM
         If _SqlSrvTrustedConnection Then
             strCnnString += "Trusted_Connection=True;"
         Else
-            strCnnString += "User Id=" + _SqlSrvUser + ";" +
-                "Password=" + _SqlSrvPassword + ";"
+            Dim cnnBld As New SqlConnectionStringBuilder
+            cnnBld.UserID = _SqlSrvUser
+            cnnBld.Password = _SqlSrvPassword
+            strCnnString += cnnBld.ConnectionString + ";"
         End If
 
         ' With blnIgnoreDatabase set, the connection always targets master, whatever database is
