@@ -79,9 +79,11 @@ Public Class clsHTML
                 .Append("</head>") _
                 .Append("<body>")
 
-        strHtml.Append("<font face=""" & strFontName & """ size=""2""></font>")
+        strHtml.Append("<font face=""" & strFontName & """ size=""2"">")
 
         strHtml.Append(strBodyContent)
+
+        strHtml.Append("</font>")
 
         strHtml.Append("</body>") _
               .Append("</html>")
