@@ -83,9 +83,9 @@ Runtime.InteropServices.ComVisible(True)> _
             ' _MaxRowIdx drops from 4 to 3.
             If _RowDeleted = True Then
                 _dt.Rows.Remove(_CurDataRow)
+                _MaxRowIdx -= 1
                 If value >= Me._AbsolutePosition Then
                     value -= 1
-                    _MaxRowIdx -= 1
                 End If
                 _RowDeleted = False
             End If
@@ -198,6 +198,7 @@ Runtime.InteropServices.ComVisible(True)> _
     ''' Collection keys are the column names.
     ''' </summary>
     Private Sub CreateFieldsCollection()
+        _Fields = New Collection
         Dim DAOFld As DAOField
         For Each Col As DataColumn In _dt.Columns
             DAOFld = New DAOField
@@ -229,6 +230,11 @@ Runtime.InteropServices.ComVisible(True)> _
     Public Sub AddNew()
         If Not _Updatable Then Throw New Exception("This recordset was not opened as Dynaset -> Updating to database is not possible!")
         Dim dr As DataRow
+        If _RowDeleted Then
+            _dt.Rows.Remove(_CurDataRow)
+            _MaxRowIdx -= 1
+            _RowDeleted = False
+        End If
         dr = _dt.NewRow()
         _CurDataRow = dr
         SetFieldsValues()
@@ -348,6 +354,7 @@ Runtime.InteropServices.ComVisible(True)> _
 
     Public Sub Close()
         _InEdit = False
+        _RowDeleted = False
         ' After Close the fields and table are released, so the instance cannot be used for
         ' further navigation.
         _Fields = Nothing
@@ -378,6 +385,7 @@ Runtime.InteropServices.ComVisible(True)> _
         _NoMatch = True
         Dim drows() As DataRow
         drows = _dt.Select(strCrit)
+        Array.Sort(drows, Function(a As DataRow, b As DataRow) _dt.Rows.IndexOf(a).CompareTo(_dt.Rows.IndexOf(b)))
         If drows.Length > 0 Then
             _NoMatch = False
             ' Select returns rows, so IndexOf maps the match back to its table position. When
@@ -392,6 +400,7 @@ Runtime.InteropServices.ComVisible(True)> _
         _NoMatch = True
         Dim drows() As DataRow
         drows = _dt.Select(strCrit)
+        Array.Sort(drows, Function(a As DataRow, b As DataRow) _dt.Rows.IndexOf(a).CompareTo(_dt.Rows.IndexOf(b)))
         If drows.Length > 0 Then
             _NoMatch = False
             AbsolutePosition = _dt.Rows.IndexOf(drows(drows.Length - 1))
@@ -413,6 +422,7 @@ Runtime.InteropServices.ComVisible(True)> _
         Dim intRowCnt As Integer = drows.Length
         Dim idxCandidate As Integer = -1
         If intRowCnt > 0 Then
+            Array.Sort(drows, Function(a As DataRow, b As DataRow) _dt.Rows.IndexOf(a).CompareTo(_dt.Rows.IndexOf(b)))
 
             ' No match when there is no current row or the last matching row is not after the
             ' current one. With blnFindFirstAgainIfNoMatch it moves to the first match and reports
@@ -454,6 +464,7 @@ Runtime.InteropServices.ComVisible(True)> _
         If _MaxRowIdx.Equals(-1) Then Exit Sub
         Dim drows() As DataRow
         drows = _dt.Select(strCrit)
+        Array.Sort(drows, Function(a As DataRow, b As DataRow) _dt.Rows.IndexOf(a).CompareTo(_dt.Rows.IndexOf(b)))
         Dim intRowCnt As Integer = drows.Length
         Dim idxCandidate As Integer = -1
 
@@ -511,6 +522,9 @@ Runtime.InteropServices.ComVisible(True)> _
         ' The filtered and sorted view is copied into a new table, so the new recordset does not
         ' share rows with this one. Empty Filter and Sort keep all rows in their current order.
         Dim dt As DataTable = _dvOpenRS.ToTable(_strTblName)
+        If _dt.PrimaryKey.Length > 0 Then
+            dt.PrimaryKey = Array.ConvertAll(_dt.PrimaryKey, Function(c As DataColumn) dt.Columns(c.ColumnName))
+        End If
         rs.SetDataTable(dt, intOpenType, _strTblName, _strPrimKeyFldNames)
         Return rs
     End Function 'OpenRecordset
