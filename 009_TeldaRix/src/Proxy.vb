@@ -35,12 +35,12 @@ Public Class Proxy
         Dim p As IWebProxy = New WebProxy
         Select Case Me.ProxyMode
             Case clsWebClient.ProxyModeEnum.noProxy
-                p = WebRequest.GetSystemWebProxy
+                p = New WebProxy
             Case clsWebClient.ProxyModeEnum.useSettingsFromIE
                 p = WebRequest.GetSystemWebProxy
             Case clsWebClient.ProxyModeEnum.useGivenParameters
                 Dim net As WebProxy
-                ' Unlike CreateProxyObj, a port of 0 here means the address is used alone.
+                ' As in CreateProxyObj, a port of 0 means the address is used alone.
                 If Me.ProxyParameters.Port > 0 Then
                     net = New WebProxy(Me.ProxyParameters.Address, Me.ProxyParameters.Port)
                 Else
