@@ -348,6 +348,7 @@ Public Class clsCOMDataTable
         For Each dc As DataColumn In _dt.Columns
             tmpList = tmpList & dc.ColumnName & strSepChar
         Next
+        If _dt.Columns.Count = 0 Then Return tmpList
         Return tmpList.Substring(0, tmpList.Length - strSepChar.Length)
     End Function
 
@@ -526,10 +527,11 @@ Public Class clsCOMDataTable
     Public Sub LoadDataTableFromXmlFile(strXmlFileFullPath As String, Optional strTblNameOrIndex As String = "0")
         Dim ds As New DataSet
         ds.ReadXml(strXmlFileFullPath)
+        curRow = Nothing
         If IsNumeric(strTblNameOrIndex) Then
-            _dt = ds.Tables(Integer.Parse(strTblNameOrIndex))
+            dt = ds.Tables(Integer.Parse(strTblNameOrIndex))
         Else
-            _dt = ds.Tables(strTblNameOrIndex)
+            dt = ds.Tables(strTblNameOrIndex)
         End If
     End Sub
 
