@@ -197,8 +197,11 @@ Public Class clsCOMcnn
                 ' closes it again, so the setting reaches later commands only when the connection
                 ' was already open.
                 Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn()
-                Cmd.ExecuteNonQuery()
-                CloseCnnIfOpenedBefore(CnnOpenRet)
+                Try
+                    Cmd.ExecuteNonQuery()
+                Finally
+                    CloseCnnIfOpenedBefore(CnnOpenRet)
+                End Try
             End Using
         Catch ex As Exception
             DisplayError(ex, "", ExHandlingModeEnum.Display, OkProtectionLevelEnum.None, "", "Error-Display", True)
@@ -263,7 +266,7 @@ Public Class clsCOMcnn
         End Try
     End Function
     Public Function DeleteRecordOnPrimKeySqlSrv(ByVal strTblName As String, ByVal strPKColName As String, _
-                                          ByVal objPKValue As Object, Optional ByVal strRet_ExceptionString As String = "") As Boolean
+                                          ByVal objPKValue As Object, Optional ByRef strRet_ExceptionString As String = "") As Boolean
         Dim CnnOpenRet As CnnOpenRetEnum
         Try
             Dim strSQL As String
@@ -444,8 +447,11 @@ Public Class clsCOMcnn
                 .CommandText = strSQL
                 Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn()
                 Dim intRet As Integer
-                intRet = CInt(.ExecuteScalar)
-                CloseCnnIfOpenedBefore(CnnOpenRet)
+                Try
+                    intRet = CInt(.ExecuteScalar)
+                Finally
+                    CloseCnnIfOpenedBefore(CnnOpenRet)
+                End Try
                 Return intRet
             End With
         Catch ex As Exception
@@ -479,9 +485,12 @@ Public Class clsCOMcnn
             .CommandTimeout = _CmdTimeOut
             .CommandText = strSQL
             Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn()
-            ' There is no Try in this function, so errors go straight to the caller.
-            RecordExistsSqlSrv = (.ExecuteScalar = 1)
-            CloseCnnIfOpenedBefore(CnnOpenRet)
+            ' There is no Catch in this function, so errors go straight to the caller.
+            Try
+                RecordExistsSqlSrv = (.ExecuteScalar = 1)
+            Finally
+                CloseCnnIfOpenedBefore(CnnOpenRet)
+            End Try
         End With
     End Function
 #End Region
