@@ -30,7 +30,7 @@ Public Class clsCSV
                                  Optional ByVal strLimitToThisFldIdxAndFldNameList As String = "" _
                                  ) As Boolean
 
-        Dim CsvParser As Microsoft.VisualBasic.FileIO.TextFieldParser
+        Dim CsvParser As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
         Dim encText As System.Text.Encoding
 
         Dim DataFieldArr() As String
@@ -118,6 +118,7 @@ Public Class clsCSV
                             FieldNameArr = CsvParser.ReadFields 'this is a String-array
                             Call TrimFldNamesForXML(FieldNameArr)
                             DataFieldArr = CsvParser.ReadFields 'DatenArray Holen
+                            If DataFieldArr Is Nothing Then Exit Do
                         Else
                             DataFieldArr = CsvParser.ReadFields 'DatenArray Holen
                             ' Without a header line, names Fld1..FldN come from the field count of
@@ -166,6 +167,8 @@ Public Class clsCSV
         Catch ex As Exception
             clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.DisplayMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
+        Finally
+            If CsvParser IsNot Nothing Then CsvParser.Close()
         End Try
     End Function
 
