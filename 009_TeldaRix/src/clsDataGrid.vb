@@ -697,6 +697,7 @@ Public Class clsDataGrid
 			End If
 
 			intMaxGridRowIdxIncB = dgv.RowCount - 1
+			blnSuccess = False
 			If rowRelative Is Nothing Then rowRelative = dgv.CurrentRow
 
 			' The search moves forward from rowRelative, or from CurrentRow when that is Nothing,
@@ -740,6 +741,7 @@ Public Class clsDataGrid
 				Return Nothing
 			End If
 
+			blnSuccess = False
 			If rowRelative Is Nothing Then rowRelative = dgv.CurrentRow
 
 			' The search moves backward toward row 0 and skips hidden rows. Other selected rows
@@ -779,8 +781,11 @@ Public Class clsDataGrid
 			Try
 				Dim currencyM As CurrencyManager = BindCtx(dgv.DataSource)
 				currencyM.SuspendBinding()
-				r.Visible = False
-				currencyM.ResumeBinding()
+				Try
+					r.Visible = False
+				Finally
+					currencyM.ResumeBinding()
+				End Try
 				blnSuccess = True
 			Catch exp As Exception
 				Call clsErrHandler.DisplayError(exp)
