@@ -32,7 +32,9 @@ Partial Public Class clsDataSQLTools
       End If
       If strSrcTableName.Length = 0 Then strSrcTableName = dt.TableName
       Dim enuCnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-      Dim dbSystem As DBSysEnum = GetDBSystemIDFromConnectionType(cnn)
+      Dim dbSystem As DBSysEnum
+      Try
+      dbSystem = GetDBSystemIDFromConnectionType(cnn)
 
       Select Case dbSystem
         Case DBSysEnum.MSAccess
@@ -67,13 +69,18 @@ Partial Public Class clsDataSQLTools
           Dim objSqlDataReader As System.Data.SqlClient.SqlDataReader = objCmd.ExecuteReader
           ' The whole schema is loaded into memory before the connection is handed back, so the
           ' column loop needs no open reader.
-          objColumSchemaDataTable.Load(objSqlDataReader)
-          objSqlDataReader.Close()
+          Try
+            objColumSchemaDataTable.Load(objSqlDataReader)
+          Finally
+            objSqlDataReader.Close()
+          End Try
           objSqlDataReader = Nothing
         Case Else
           Throw New Exception("Connection-Type not implemented: " & cnn.GetType.Name)
       End Select
+      Finally
       CloseCnnIfOpenedBefore(cnn, enuCnnOpenRet, False)
+      End Try
 
       Dim objCol As DataColumn = Nothing
 
@@ -345,6 +352,7 @@ Partial Public Class clsDataSQLTools
       'end of parsing was not successfull:
       Return IIf(objRetOnError Is Nothing AndAlso blnNothing2DBNullValue = True, DBNull.Value, objRetOnError)
     Catch ex As Exception
+      blnRetInfo_ParseFailed = True
       Dim ex2 As Exception = ex
       Call clsErrHandler.DisplayError(ex2)
       Return IIf(objRetOnError Is Nothing AndAlso blnNothing2DBNullValue = True, DBNull.Value, objRetOnError)
