@@ -336,7 +336,7 @@ Partial Public Class clsDataSQLTools
     ''' <returns>New DataTable with the record by Primary Key Column; Nothing in case of an error</returns>
     ''' <remarks>The new DataTable is named like the table name</remarks>
     Public Overloads Shared Function GetRecAsDataTableByReader(ByVal cnn As DbConnection, ByVal strTblName As String, ByVal strPrimKeyFldName As String, ByVal objPrimKeyIDVal As Object, Optional ByVal strFldList As String = "*") As DataTable
-        Dim rdr As DbDataReader
+        Dim rdr As DbDataReader = Nothing
         Dim cmd As DbCommand
         Dim intCnnOpenRet As CnnOpenRetEnum
         ' Das muss der Name im DataSet sein (Klasse DataTable)
@@ -373,6 +373,7 @@ Partial Public Class clsDataSQLTools
             clsErrHandler.DisplayError(ex, , clsErrHandler.ExHandlingModeEnum.DisplayErr)
             Return Nothing
         Finally
+            If Not rdr Is Nothing AndAlso Not rdr.IsClosed Then rdr.Close()
             CloseCnnIfOpenedBefore(cnn, intCnnOpenRet, False)
         End Try
     End Function
@@ -455,7 +456,7 @@ Partial Public Class clsDataSQLTools
                 intDataActionExecOrder = {DataActionEnum.Delete, DataActionEnum.Insert, DataActionEnum.Update}
             End If
 
-            If dt.PrimaryKey Is Nothing Then
+            If (dt.PrimaryKey Is Nothing OrElse dt.PrimaryKey.Length = 0) AndAlso String.IsNullOrEmpty(strPrimKeyFldName) Then
                 Throw New Exception("Die übergebene DataTable hat keinen PrimaryKey! Ein PrimaryKey ist für diese Funktion zwingende Voraussetzung!")
             ElseIf dt.PrimaryKey.Length > 1 Then
                 ' Only a single-column key is accepted, because every row is addressed through one
@@ -520,7 +521,7 @@ Partial Public Class clsDataSQLTools
                                             drOldDeletedRow.AcceptChanges()
                                         Else
                                             blnError = True
-                                            lstDelKeyVal.Add(drOldDeletedRow(strPrimKeyFldName))
+                                            lstDelKeyVal.Add(drOldDeletedRow(strPrimKeyFldName, DataRowVersion.Original))
 
                                             drOldDeletedRow.RowError = "Delete to Database failed!"
                                             ' RejectChanges restores the row in dt with its
@@ -638,11 +639,11 @@ Partial Public Class clsDataSQLTools
 
             Next intExecIndx
 
-            CloseCnnIfOpenedBefore(cnn, intCnnOpenRet, False)
-
         Catch ex As Exception
             blnError = True
             clsErrHandler.DisplayError(ex)
+        Finally
+            CloseCnnIfOpenedBefore(cnn, intCnnOpenRet, False)
         End Try
     End Sub
 
