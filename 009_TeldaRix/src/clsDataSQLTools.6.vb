@@ -345,7 +345,9 @@ Partial Public Class clsDataSQLTools
             ' OpenCnn reports whether it opened the connection. CloseCnnIfOpenedBefore uses that
             ' result so a connection the caller had open stays open.
             Dim connOpRet As CnnOpenRetEnum = OpenCnn(cnn)
-            Dim ret As Integer = cmd.ExecuteNonQuery()
+            Dim ret As Integer
+            Try
+            ret = cmd.ExecuteNonQuery()
             ' ExecuteNonQuery gives -1 when no row count is reported, for example under SET
             ' NOCOUNT ON. For SQL Server the count is then read with @@ROWCOUNT on the same
             ' command. For other systems -1 is returned as is.
@@ -355,7 +357,9 @@ Partial Public Class clsDataSQLTools
                     ret = CInt(cmd.ExecuteScalar)
                 End If
             End If
-            CloseCnnIfOpenedBefore(cnn, connOpRet, False)
+            Finally
+                CloseCnnIfOpenedBefore(cnn, connOpRet, False)
+            End Try
             Return ret 'Gibt die Anzahl der geänderten Datensätze zurück- oder -1
         Catch ex As Exception
             ' The table name is added to the message because many tables share this method.
@@ -705,6 +709,8 @@ Partial Public Class clsDataSQLTools
             cmd.Parameters.Add(prmPrimkeyToSyncToAdd)
 
             connOpRet = OpenCnn(cnn)
+            reader = Nothing
+            Try
             reader = cmd.ExecuteReader()
 
             ' When no record matches, nothing changes and 0 is returned.
@@ -743,8 +749,10 @@ Partial Public Class clsDataSQLTools
             End If
             ' The reader is closed before the connection. A connection cannot be closed for reuse
             ' while its reader is still open.
-            reader.Close()
-            CloseCnnIfOpenedBefore(cnn, connOpRet, False)
+            Finally
+                If reader IsNot Nothing Then reader.Close()
+                CloseCnnIfOpenedBefore(cnn, connOpRet, False)
+            End Try
 
             ' AcceptChanges also commits any changes the row held before the sync. It runs only if
             ' a cell changed and the row belongs to a table.
@@ -796,7 +804,7 @@ Partial Public Class clsDataSQLTools
                         ' Access supports only @@IDENTITY for this.
                         strIdentitySelect = "SELECT @@IDENTITY"
                     Case DBSysEnum.MSSQLServer
-                        strIdentitySelect = "SELECT SCOPE_IDENTITY()"
+                        strIdentitySelect = "SELECT @@IDENTITY"
                     Case Else
                         strIdentitySelect = ""
                         Throw New Exception("Bitte übergeben Sie für die Function 'GetDBLastIdentity' den Identity-Select." & vbNewLine &
