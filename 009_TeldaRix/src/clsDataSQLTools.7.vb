@@ -59,6 +59,7 @@ Partial Public Class clsDataSQLTools
             ' The returned state lets CloseCnnIfOpenedBefore close the connection only when it was
             ' opened here.
             Dim cnnOpenRetEnum = OpenCnn(cnn)
+            Try
 
             dt_Child = GetDataTable(cnn, sSql_Child, "", "", strChildTblName, Nothing, Nothing, Nothing, True, True, True, Nothing, False, False)
 
@@ -145,9 +146,10 @@ Partial Public Class clsDataSQLTools
                 dtChildTblTemp.Clear()
             Next
 
-            CloseCnnIfOpenedBefore(cnn, cnnOpenRetEnum, False)
-
             Return dt_Child
+            Finally
+                CloseCnnIfOpenedBefore(cnn, cnnOpenRetEnum, False)
+            End Try
         Catch ex As Exception
             clsErrHandler.DisplayError(ex)
             Return Nothing
@@ -840,19 +842,21 @@ Partial Public Class clsDataSQLTools
                     intRet = intVal.ToString.Length
                 Case TypeCode.Int64
                     intRet = Int64.MinValue.ToString.Length
-                Case TypeCode.Byte, TypeCode.SByte
-                    Dim byteVal As Byte = 0
+                Case TypeCode.Byte
+                    Dim byteVal As Byte = Byte.MaxValue
                     intRet = byteVal.ToString.Length
+                Case TypeCode.SByte
+                    intRet = SByte.MinValue.ToString.Length
 
                 Case TypeCode.UInt32
-                    intRet = UInt32.MinValue.ToString.Length
+                    intRet = UInt32.MaxValue.ToString.Length
 
                 Case TypeCode.UInt16
-                    Dim ui16Val As UInt16 = 0
+                    Dim ui16Val As UInt16 = UInt16.MaxValue
                     intRet = ui16Val.ToString.Length
 
                 Case TypeCode.UInt64
-                    intRet = UInt64.MinValue.ToString.Length
+                    intRet = UInt64.MaxValue.ToString.Length
 
                 Case TypeCode.Boolean
                     intRet = 4
