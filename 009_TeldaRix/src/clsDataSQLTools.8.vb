@@ -248,7 +248,11 @@ Partial Public Class clsDataSQLTools
                 Else
                     ' The culture decides the text. Example: the Double 1.5 gives "1.5" with
                     ' InvariantCulture and "1,5" with de-DE. Reading must use the same culture.
-                    strCurrColValStr = CStr(Convert.ChangeType(dr(li_col), GetType(String), ci))
+                    If TypeOf dr(li_col) Is Byte() Then
+                        strCurrColValStr = Convert.ToBase64String(DirectCast(dr(li_col), Byte()))
+                    Else
+                        strCurrColValStr = Convert.ToString(dr(li_col), ci)
+                    End If
                     If blnNullStrToDBNull Then
                         ' With the default strDBNullKeyStr of "", an empty string and DBNull
                         ' produce the same text. On reading back, both become DBNull.
@@ -932,7 +936,7 @@ Optional ByVal strAutoIncrementColName As String = "") As DataTable
 
         Try
             ' Bei MS Access werden Datums-/Zeitwerte auf Sekunden begrenzt.
-            If (paramType.Equals(System.Data.DbType.DateTime) OrElse objValue.GetType.Equals(GetType(System.DateTime))) AndAlso GetDBSystemIDFromConnectionType(cmd.Connection).Equals(clsDataSQLTools.DBSysEnum.MSAccess) AndAlso
+            If objValue IsNot Nothing AndAlso (paramType.Equals(System.Data.DbType.DateTime) OrElse objValue.GetType.Equals(GetType(System.DateTime))) AndAlso GetDBSystemIDFromConnectionType(cmd.Connection).Equals(clsDataSQLTools.DBSysEnum.MSAccess) AndAlso
             Not DBNull.Value.Equals(objValue) Then
                 objValue = clsDateTime.LimitDateTimeOnSeconds(DirectCast(objValue, DateTime?), True, Nothing)
             End If
