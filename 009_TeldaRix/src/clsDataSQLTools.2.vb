@@ -96,12 +96,13 @@ Partial Public Class clsDataSQLTools
             Next
             CnnOpenedNow = clsDataSQLTools.OpenCnn(cnn)
             intRet = Cmd.ExecuteNonQuery()
-            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, CnnOpenedNow)
             Return intRet
         Catch ex As Exception
             Call clsErrHandler.DisplayError(ex,, clsErrHandler.ExHandlingModeEnum.ErrDisplay)
             ' Int32.MaxValue marks a failure here, not Integer.MinValue.
             Return Int32.MaxValue
+        Finally
+            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, CnnOpenedNow)
         End Try
     End Function
 
@@ -112,8 +113,11 @@ Partial Public Class clsDataSQLTools
         Dim CnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
         Dim intRet As Integer
         CnnOpenRet = clsDataSQLTools.OpenCnn(cmd.Connection)
-        intRet = cmd.ExecuteNonQuery
-        Call clsDataSQLTools.CloseCnnIfOpenedBefore(cmd.Connection, CnnOpenRet)
+        Try
+            intRet = cmd.ExecuteNonQuery
+        Finally
+            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cmd.Connection, CnnOpenRet)
+        End Try
         Return intRet
     End Function
 
@@ -121,8 +125,11 @@ Partial Public Class clsDataSQLTools
         Dim CnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
         Dim objResult As Object
         CnnOpenRet = clsDataSQLTools.OpenCnn(cmd.Connection)
-        objResult = cmd.ExecuteScalar
-        Call clsDataSQLTools.CloseCnnIfOpenedBefore(cmd.Connection, CnnOpenRet)
+        Try
+            objResult = cmd.ExecuteScalar
+        Finally
+            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cmd.Connection, CnnOpenRet)
+        End Try
         Return objResult
     End Function
 

@@ -362,6 +362,7 @@ Partial Public Class clsDataSQLTools
             ' The returned state is handed to CloseCnnIfOpenedBefore so the connection is left as
             ' it was found.
             Dim retVal As clsDataSQLTools.CnnOpenRetEnum = OpenCnn(cmd.Connection)
+            Try
 
             Select Case intGetBy
 
@@ -369,7 +370,11 @@ Partial Public Class clsDataSQLTools
 
                     Dim rdr As DbDataReader = cmd.ExecuteReader
 
-                    dt.Load(rdr)
+                    Try
+                        dt.Load(rdr)
+                    Finally
+                        rdr.Close()
+                    End Try
 
 
                 Case DataTableGetByEnum.DataAdapterFill
@@ -381,8 +386,9 @@ Partial Public Class clsDataSQLTools
             End Select
 
             'Umgebung wieder so herstellen:
-
+            Finally
             CloseCnnIfOpenedBefore(cmd.Connection, retVal, False)
+            End Try
 
             Return dt
 
@@ -590,9 +596,6 @@ Partial Public Class clsDataSQLTools
             End If
 
 
-            ' The connection is restored before merging, since Merge works only in memory.
-            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, retVal, False)
-
             'damit man, falls nur eine Shema geholt werden soll, beide Infos in dtEx strukturiert wird:
             If Not dtExisting Is Nothing AndAlso blnMergeToExistDataSetTbl Then
                 dtExisting.Merge(dtNew)
@@ -624,6 +627,8 @@ Partial Public Class clsDataSQLTools
             ' When Nothing is returned, cmdSelect_ret and da_ret may already have been created or
             ' replaced.
             Return Nothing
+        Finally
+            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, retVal, False)
         End Try
 
 
@@ -707,12 +712,9 @@ Partial Public Class clsDataSQLTools
                 dt.Load(rdr, intLoadOption)
             End If
 
-            ' The reader is closed before the connection is restored. The Finally block also
-            ' closes it when an error occurs first.
+            ' The reader is closed before the connection is restored in the Finally block, which
+            ' also closes it when an error occurs first.
             rdr.Close()
-
-
-            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, retVal, False)
 
 
             If Not dtReader Is Nothing Then
@@ -774,6 +776,7 @@ Partial Public Class clsDataSQLTools
             If Not rdr Is Nothing Then
                 If Not rdr.IsClosed Then rdr.Close()
             End If
+            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, retVal, False)
         End Try
 
     End Function

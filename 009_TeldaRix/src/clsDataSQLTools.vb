@@ -83,9 +83,9 @@ Partial Public Class clsDataSQLTools
 
     <ComVisible(False)>
     Public Shared Function GetPvdrFactOnCnn(cnn As DbConnection) As DbProviderFactory
-        ' An Access connection maps to the OleDb factory by name; every other connection type is
+        ' An OleDb Access connection maps to the OleDb factory by name; every other connection type is
         ' resolved from the connection object itself.
-        If GetDBSystemIDFromConnectionType(cnn) = DBSysEnum.MSAccess Then Return DbProviderFactories.GetFactory(GetPvdrFactNameOnDBSysID(DBSysEnum.MSAccess)) Else Return DbProviderFactories.GetFactory(cnn)
+        If GetDBSystemIDFromConnectionType(cnn) = DBSysEnum.MSAccess AndAlso TypeOf cnn Is OleDbConnection Then Return DbProviderFactories.GetFactory(GetPvdrFactNameOnDBSysID(DBSysEnum.MSAccess)) Else Return DbProviderFactories.GetFactory(cnn)
     End Function
 
     <ComVisible(False)>
@@ -266,7 +266,9 @@ Partial Public Class clsDataSQLTools
                     If String.IsNullOrEmpty(strProviderName) OrElse strProviderName.Equals("$UseDft$", StringComparison.OrdinalIgnoreCase) Then strProviderName = GetCnnProviderNameDft(dbSystem)
                     cnnStr = "Provider=" & strProviderName & ";Data Source=" & strDBNameOrPath & ";"
                     If Not String.IsNullOrEmpty(strUsrPwd) Then
-                        cnnStr = cnnStr & "Jet OLEDB:Database Password=" & strUsrPwd & ";"
+                        Dim sbPwd As New System.Text.StringBuilder(cnnStr)
+                        DbConnectionStringBuilder.AppendKeyValuePair(sbPwd, "Jet OLEDB:Database Password", strUsrPwd)
+                        cnnStr = sbPwd.ToString() & ";"
                     End If
                     If blnReadOnlyMode Then
                         ' The read-only mode is written only for Access.
@@ -286,7 +288,11 @@ Partial Public Class clsDataSQLTools
                     cnnStr = cnnStr & "Server=" & strServerName & IIf(intPort <> Nothing, "," & intPort.ToString, "") & ";"
                     If Not String.IsNullOrEmpty(strDBNameOrPath) Then cnnStr = cnnStr & ";Database=" & strDBNameOrPath & ";"
                     If blnTrustedConnection = False Then
-                        cnnStr = cnnStr & ";Uid=" & strUsrName & ";Pwd=" & strUsrPwd & ";"
+                        Dim sbLogin As New System.Text.StringBuilder()
+                        DbConnectionStringBuilder.AppendKeyValuePair(sbLogin, "Uid", strUsrName)
+                        sbLogin.Append(";")
+                        DbConnectionStringBuilder.AppendKeyValuePair(sbLogin, "Pwd", strUsrPwd)
+                        cnnStr = cnnStr & ";" & sbLogin.ToString() & ";"
                     Else
                         cnnStr &= ";Trusted_Connection=Yes;"
                     End If
@@ -346,11 +352,11 @@ Partial Public Class clsDataSQLTools
     End Function
 
     ''' <summary>
-    ''' The clone's class is chosen by the detected DB system: OleDbConnection for Access and
-    ''' SqlConnection for SQL Server. Any error is reported and Nothing is returned.
+    ''' The clone gets the same connection class as the template; only Access and SQL Server
+    ''' are supported. Any error is reported and Nothing is returned.
     ''' </summary>
     Public Function CloneConnection(cnn As DbConnection, CloneConnectionOpenMode As CloneConnectionOpenModeEnum) As DbConnection
-        Dim RetCnn As DbConnection
+        Dim RetCnn As DbConnection = Nothing
         Dim cnnStr As String = ""
 
         Try
@@ -359,8 +365,7 @@ Partial Public Class clsDataSQLTools
             Select Case DBSys
                 ' A "$ERROR$" string from the read above fails in the constructor and ends in the
                 ' Catch.
-                Case DBSysEnum.MSAccess : RetCnn = New OleDbConnection(cnnStr)
-                Case DBSysEnum.MSSQLServer : RetCnn = New SqlConnection(cnnStr)
+                Case DBSysEnum.MSAccess, DBSysEnum.MSSQLServer : RetCnn = CType(Activator.CreateInstance(cnn.GetType(), cnnStr), DbConnection)
                 Case Else : Throw New Exception("Der Connection-Type ist nicht implementiert.")
             End Select
             ' Any other mode value returns the clone closed.
@@ -380,6 +385,7 @@ Partial Public Class clsDataSQLTools
             End Select
             Return RetCnn
         Catch ex As Exception
+            If RetCnn IsNot Nothing Then RetCnn.Close()
             clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
             Return Nothing
         End Try
@@ -401,9 +407,13 @@ Partial Public Class clsDataSQLTools
         Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(SelectCmd.Connection)
         ' ExecuteScalar returns Nothing only when there is no row. A NULL in the first column
         ' comes back as DBNull, which is not Nothing, so the default is not used for it. There is
-        ' no Try here; exceptions reach the caller.
-        Dim Ret As Object = SelectCmd.ExecuteScalar
-        CloseCnnIfOpenedBefore(SelectCmd.Connection, CnnOpenRet)
+        ' no Catch here; exceptions reach the caller.
+        Dim Ret As Object
+        Try
+            Ret = SelectCmd.ExecuteScalar
+        Finally
+            CloseCnnIfOpenedBefore(SelectCmd.Connection, CnnOpenRet)
+        End Try
         If Ret Is Nothing Then Ret = objRetIfRecNotExists
         Return Ret
     End Function
@@ -423,8 +433,11 @@ Partial Public Class clsDataSQLTools
             cmd.CommandText = strSQL
             Dim ret As Object = Nothing
             Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-            ret = cmd.ExecuteScalar()
-            CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+            Try
+                ret = cmd.ExecuteScalar()
+            Finally
+                CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+            End Try
             ' The default replaces only Nothing, which means no row. The ByRef default is never
             ' written back. On an error Nothing is returned after the message box, which cannot be
             ' told apart from "not found" without a default.
@@ -489,8 +502,11 @@ Partial Public Class clsDataSQLTools
             ' When the key is not unique, only the first row is returned; strSortIfKeyFldNotUnique
             ' fixes which row that is.
             Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-            ret = cmd.ExecuteScalar()
-            CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+            Try
+                ret = cmd.ExecuteScalar()
+            Finally
+                CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+            End Try
             If ret Is Nothing AndAlso Not objRetIfRecNotExists Is Nothing Then
                 ret = objRetIfRecNotExists
             End If
@@ -543,8 +559,12 @@ Partial Public Class clsDataSQLTools
             Dim cmd As DbCommand = cnn.CreateCommand()
             cmd.CommandText = strSQL
             Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-            Dim ret As Integer = CInt(cmd.ExecuteScalar())
-            CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+            Dim ret As Integer
+            Try
+                ret = CInt(cmd.ExecuteScalar())
+            Finally
+                CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+            End Try
             Return ret
         Catch ex As Exception
             MsgBox(ex.Message & vbNewLine & ex.Source)
@@ -574,12 +594,16 @@ Partial Public Class clsDataSQLTools
                     "                SELECT 0"
         ' The IF EXISTS ... ELSE batch is T-SQL, and the command is assigned to an SqlCommand.
         ' Only SqlConnection objects work here; any other connection type throws on the
-        ' assignment. There is no Try, so errors propagate.
+        ' assignment. There is no Catch, so errors propagate.
         Dim cmd As SqlCommand = cnn.CreateCommand()
         cmd.CommandText = strSQL
         Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-        Dim ret As Boolean = (cmd.ExecuteScalar() = 1)
-        CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        Dim ret As Boolean
+        Try
+            ret = (cmd.ExecuteScalar() = 1)
+        Finally
+            CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        End Try
         Return ret
     End Function
 
@@ -632,17 +656,21 @@ Partial Public Class clsDataSQLTools
         If Not String.IsNullOrEmpty(strCrit) Then tmpStr &= " WHERE " + strCrit
         cmd.CommandText = tmpStr
         Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-        Dim reader As DbDataReader = cmd.ExecuteReader()
-        If reader.HasRows Then
-            While reader.Read()
-                ' Only the first column of each row is collected, even when strFldName lists
-                ' several fields. No rows give an empty list. There is no Try, so errors reach the
-                ' caller.
-                ret.Add(reader.Item(0))
-            End While
-        End If
-        reader.Close()
-        CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        Dim reader As DbDataReader = Nothing
+        Try
+            reader = cmd.ExecuteReader()
+            If reader.HasRows Then
+                While reader.Read()
+                    ' Only the first column of each row is collected, even when strFldName lists
+                    ' several fields. No rows give an empty list. There is no Catch, so errors reach the
+                    ' caller.
+                    ret.Add(reader.Item(0))
+                End While
+            End If
+        Finally
+            If reader IsNot Nothing Then reader.Close()
+            CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        End Try
         Return ret
     End Function
 
@@ -662,15 +690,19 @@ Partial Public Class clsDataSQLTools
         If Not String.IsNullOrEmpty(strCrit) Then tmpStr &= " WHERE " + strCrit
         cmd.CommandText = tmpStr
         Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-        Dim reader As DbDataReader = cmd.ExecuteReader()
-        If reader.HasRows Then
-            While reader.Read()
-                ' A NULL value in the column raises an InvalidCastException in CInt.
-                ret.Add(CInt(reader.Item(0)))
-            End While
-        End If
-        reader.Close()
-        CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        Dim reader As DbDataReader = Nothing
+        Try
+            reader = cmd.ExecuteReader()
+            If reader.HasRows Then
+                While reader.Read()
+                    ' A NULL value in the column raises an InvalidCastException in CInt.
+                    ret.Add(CInt(reader.Item(0)))
+                End While
+            End If
+        Finally
+            If reader IsNot Nothing Then reader.Close()
+            CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        End Try
         Return ret
     End Function
 
@@ -690,15 +722,19 @@ Partial Public Class clsDataSQLTools
         If Not String.IsNullOrEmpty(strCrit) Then tmpStr &= " WHERE " + strCrit
         cmd.CommandText = tmpStr
         Dim CnnOpenRet As CnnOpenRetEnum = OpenCnn(cnn)
-        Dim reader As DbDataReader = cmd.ExecuteReader()
-        If reader.HasRows Then
-            While reader.Read()
-                ' A NULL value in the column raises an InvalidCastException in CStr.
-                ret.Add(CStr(reader.Item(0)))
-            End While
-        End If
-        reader.Close()
-        CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        Dim reader As DbDataReader = Nothing
+        Try
+            reader = cmd.ExecuteReader()
+            If reader.HasRows Then
+                While reader.Read()
+                    ' A NULL value in the column raises an InvalidCastException in CStr.
+                    ret.Add(CStr(reader.Item(0)))
+                End While
+            End If
+        Finally
+            If reader IsNot Nothing Then reader.Close()
+            CloseCnnIfOpenedBefore(cnn, CnnOpenRet)
+        End Try
         Return ret
     End Function
 
