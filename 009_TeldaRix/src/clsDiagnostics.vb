@@ -87,6 +87,8 @@ Public Class clsDiagnostics
             ' Every failure, e.g. a missing file, is shown to the user first and then reported
             ' as -1.
             Return -1
+        Finally
+            objPr.Dispose()
         End Try
     End Function
 
@@ -111,7 +113,10 @@ Public Class clsDiagnostics
                              Optional ByVal blnExpandEnvironmentStrings As Boolean = True,
                              Optional ByVal intDelayStart_ms As Integer = -1) As Integer
 
-        ' Only the first five arguments are forwarded to StartProcess.
+        ' A positive start delay is waited out here; the other arguments are forwarded to StartProcess.
+        If intDelayStart_ms > 0 Then
+            Threading.Thread.Sleep(intDelayStart_ms)
+        End If
         StartProcessCOM = StartProcess(strFileName, strArguments, intWindowStyle, intWaitForExit_ms, blnExpandEnvironmentStrings)
     End Function
 
