@@ -128,7 +128,7 @@ Public Class clsEmail
         Try
 
             '* Neues Mailobjekt erstellen
-            Dim objMsgMail As New MailMessage()
+            Using objMsgMail As New MailMessage()
 
             '* Modus abhängig starten
             Select Case intSendMode
@@ -259,9 +259,9 @@ Public Class clsEmail
 
 
                     '* Mail senden
+                    Dim intCurrentSecurityProtocol As System.Net.SecurityProtocolType = System.Net.ServicePointManager.SecurityProtocol
                     Try
                         '***
-                        Dim intCurrentSecurityProtocol As System.Net.SecurityProtocolType = System.Net.ServicePointManager.SecurityProtocol
                         ' Forces TLS 1.2 for this send; the setting belongs to
                         ' ServicePointManager and applies to the whole process, which is why
                         ' the previous value is saved and written back.
@@ -274,6 +274,7 @@ Public Class clsEmail
                         Return True
 
                     Catch ex As Exception
+                        System.Net.ServicePointManager.SecurityProtocol = intCurrentSecurityProtocol
                         ' strTo is passed along so the message names the intended recipients.
                         If blnShowSendExceptions Then Call clsErrHandler.DisplayError(ex, strTo)
                         Return False
@@ -320,6 +321,7 @@ Public Class clsEmail
                     Return False
 
             End Select
+            End Using
 
 
         Catch ex As Exception
@@ -496,7 +498,7 @@ Public Class clsEmail
             If strReplyTo.Trim.Length > 0 Then
                 strReplyTo = strReplyTo.Replace(";", ",").Replace(" ", ",")
                 For Each strSingleReplyTo As String In strReplyTo.Split(CChar(","))
-                    objOutlMsg.ReplyRecipients.Add(strSingleReplyTo)
+                    If strSingleReplyTo.Trim.Length > 0 Then objOutlMsg.ReplyRecipients.Add(strSingleReplyTo)
                 Next
             End If
 
