@@ -130,6 +130,7 @@ Public Class clsFileDialogs
         Try
             myFBD.ShowNewFolderButton = blnShowNewFolderButton
             myFBD.Description = strDialogTitle
+            myFBD.RootFolder = intRootFolder
             ' The folder given here is preselected in the dialog. An empty string keeps the
             ' dialog's default.
             If strInitialDir.Length > 0 Then
