@@ -31,8 +31,9 @@ Public Class clsImageTools
         If Not IO.File.Exists(strImageFullPath) Then Throw New Exception("File " & strImageFullPath & " is not available")
 
         ' The cast requires a raster image; a metafile would fail with an InvalidCastException.
-        Dim imgb As Drawing.Bitmap = CType(System.Drawing.Image.FromFile(strImageFullPath), Drawing.Bitmap)
-        Return ImageToBase64(imgb, format)
+        Using imgb As Drawing.Bitmap = CType(System.Drawing.Image.FromFile(strImageFullPath), Drawing.Bitmap)
+            Return ImageToBase64(imgb, format)
+        End Using
 
     End Function
 
@@ -49,11 +50,12 @@ Public Class clsImageTools
 
     Public Function Base64ToImage(ByVal base64String As String, ByVal strToFileFullPath As String) As Boolean
 
-        Dim Img As Image = Base64ToImage(base64String)
+        Using Img As Image = Base64ToImage(base64String)
 
-        ' Save without a format writes in the image's own format, whatever the file extension.
-        ' Failures throw, so the result is always True.
-        Img.Save(strToFileFullPath)
+            ' Save without a format writes in the image's own format, whatever the file extension.
+            ' Failures throw, so the result is always True.
+            Img.Save(strToFileFullPath)
+        End Using
 
         Return True
 
