@@ -351,9 +351,10 @@ Public Class clsListControl
                 '//den Gesamten Inhalt der ListBox durchsuchen
                 For Each objListEntry In LB.Items
 
-                    ' Every entry's value is converted as well. An entry that cannot be
-                    ' converted to TypeOfValue aborts the whole call with -1.
-                    Dim objListValueAsChangedType As Object = Convert.ChangeType(objListEntry(strValueMember), TypeOfValue)
+                    ' Every entry's value is converted as well. A DBNull entry never matches; any
+                    ' other entry that cannot be converted to TypeOfValue aborts the whole call with -1.
+                    Dim objListValueAsChangedType As Object = If(IsDBNull(objListEntry(strValueMember)), Nothing, _
+                                                                 Convert.ChangeType(objListEntry(strValueMember), TypeOfValue))
 
                     '//eine Übereinstimmung bedeutet: wir merken uns den Index des ListBoxEntry, dessen Wert mit dem aktuellen Suchwert
                     '//  übereinstimmt für spätere Aktivierung (oben schon wurde leergeräumt, hier werden die zu aktivierenden Indizes einmal aufgelistet)
