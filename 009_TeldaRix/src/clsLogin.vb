@@ -210,6 +210,7 @@ Public Class clsLogIn
                 End If
             End If
         End If
+        frmLiDlg.Dispose()
         frmLiDlg = Nothing
 
         Return CType(_DlgResult, System.Windows.Forms.DialogResult)
