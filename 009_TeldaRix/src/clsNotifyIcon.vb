@@ -38,7 +38,9 @@ Public Class clsNotifyIcon
             Else
                 icn = System.Drawing.SystemIcons.Information
             End If
+            Dim oldIcn As Drawing.Icon = _ni.Icon
             _ni.Icon = icn
+            If oldIcn IsNot Nothing AndAlso oldIcn IsNot System.Drawing.SystemIcons.Information AndAlso oldIcn IsNot icn Then oldIcn.Dispose()
             _ni.BalloonTipTitle = strTitle
             _ni.BalloonTipText = strText
             _ni.BalloonTipIcon = CType(intBalloonTipIcon, ToolTipIcon)
