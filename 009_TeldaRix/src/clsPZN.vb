@@ -95,9 +95,9 @@ Public Class clsPZN
                 strRet &= strItem.ToString
             End If
         Next
-        If Not String.IsNullOrEmpty(strRet) Then
+        If Not String.IsNullOrEmpty(strRet) AndAlso Int32.TryParse(strRet, intWork) Then
             ' All digits are joined regardless of separators, so "PZN 0123-4562" gives 1234562.
-            Return Int32.Parse(strRet)
+            Return intWork
         Else
             Return Nothing
         End If
