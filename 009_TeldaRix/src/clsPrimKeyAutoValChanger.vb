@@ -29,6 +29,7 @@ Public Class clsPrimKeyAutoValChanger
         Dim strFilter As String = ""
         Dim strSearchSQL As String = ""
         Dim objSb As New StringBuilder
+        Dim blnIdentityInsertOn As Boolean = False
         Try
             Dim dbType = GetDBSystemIDFromConnectionType(cnn)
             objSb.Append("TableName" & vbTab & "HighVal" & vbTab & "NewVal" & vbTab & "OK" & vbNewLine)
@@ -68,6 +69,7 @@ Public Class clsPrimKeyAutoValChanger
                 If Not EnableIdentityInsert(CType(cnn, Data.SqlClient.SqlConnection), strTblName, True) Then
                     Throw New Exception("INDETITY-INSERT konnte nicht aktiviert werden!" & vbCrLf & strTblName)
                 End If
+                blnIdentityInsertOn = True
             End If
 
             ' For each row the order is: insert the copy, repoint the foreign keys, delete the old
@@ -97,6 +99,8 @@ Public Class clsPrimKeyAutoValChanger
                         Dim intRD As Integer = UpdateRecordToDB(cnn, New Object() {objDrJoin("FK_COLUMN_NAME"), intNewGoodIdVal}, objDrJoin("FK_TABLE_NAME"), , Nothing, New Object() {objDrJoin("FK_COLUMN_NAME"), intOldBadIdVal})
                         If intRD < 0 Then
                             MsgBox("Error bei ID:" & intOldBadIdVal)
+                            blnOk = False
+                            Exit For
                         Else
                             blnOk = True
                         End If
@@ -128,12 +132,16 @@ Public Class clsPrimKeyAutoValChanger
                 If Not EnableIdentityInsert(CType(cnn, Data.SqlClient.SqlConnection), strTblName, False) Then
                     Throw New Exception("INDETITY-INSERT konnte nicht deaktiviert werden!" & vbCrLf & strTblName)
                 End If
+                blnIdentityInsertOn = False
             End If
             MsgBox("Bitte ggf. auch daran denken, Mapping-Einträge (DTransVal) zu bereinigen!!")
         Catch ex As Exception
             ' Errors end the run with -1. Rows already moved stay moved and appear in the log
             ' written below.
             DisplayError(ex)
+            If blnIdentityInsertOn Then
+                EnableIdentityInsert(CType(cnn, Data.SqlClient.SqlConnection), strTblName, False)
+            End If
             Return -1
         Finally
             CloseCnnIfOpenedBefore(cnn, intWasOpenThenOpend)
