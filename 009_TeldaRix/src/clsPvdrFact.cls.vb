@@ -89,6 +89,7 @@ Imports System.Runtime.InteropServices
             ' than rethrown. The name may already hold the new value even though the factory was
             ' not loaded.
             clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Display, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
+            _PvdrFact = Nothing
             Return Nothing
         End Try
 
@@ -112,8 +113,9 @@ Imports System.Runtime.InteropServices
     ''' <returns>ADO.NET dataaccess object of the selected type, given the Provider Factory is already selected</returns>
     Public ReadOnly Property Create(ByVal intObjType As PvdrFactCreateObjEnum) As Object
         Get
-            ' Requires a loaded factory. This reads the backing field, not the lazy-loading
-            ' property. Values outside 1..7 return Nothing.
+            ' Requires a loaded factory. An unset field is loaded through the lazy-loading
+            ' property first. Values outside 1..7 return Nothing.
+            If _PvdrFact Is Nothing Then _PvdrFact = PvdrFact
             Select Case intObjType
                 Case PvdrFactCreateObjEnum.CommandBuilderObj
                     Return _PvdrFact.CreateCommandBuilder
