@@ -15,15 +15,13 @@ Public Class clsRandom
     <ComVisible(False)>
     Public Shared Function GetRandomNo(intLowerBoundIncl As Integer, intUpperBoundIncl As Integer, Optional intSeedVal As Integer = -1, Optional intSleepMillisecForNewAutoSeed As Integer = 0) As Integer
         Dim rnd As Random
-        ' -1 means a time-based seed, so -1 itself cannot be passed as an explicit seed.
+        ' -1 means a fresh automatic seed, so -1 itself cannot be passed as an explicit seed.
         If intSeedVal = -1 Then
             If intSleepMillisecForNewAutoSeed > 0 Then
-                ' A new Random is built on every call, and the parameterless one is seeded from
-                ' the tick count. Calls within the same tick return the same number unless this
-                ' pause separates them.
+                ' Optional pause requested by the caller before creating Rnd.
                 Threading.Thread.Sleep(intSleepMillisecForNewAutoSeed)
             End If
-            rnd = New Random()
+            rnd = New Random(Guid.NewGuid().GetHashCode())
         Else
             ' A fresh Random with the same seed yields the same first value, so a fixed seed
             ' returns the same number on every call.
@@ -71,9 +69,9 @@ Public Class clsRandom
         Dim upperBound As Integer = cols.GetUpperBound(0)
         Dim strRndCharOneChr As String = ""
         Try
-            'We need to sleep a litlle to ensure new Seed for Rnd:
+            'Optional pause requested by the caller before creating Rnd:
             Threading.Thread.Sleep(intRndSeedSleep_ms)
-            Dim rndChar As New System.Random
+            Dim rndChar As New System.Random(Guid.NewGuid().GetHashCode())
             ' The defaults give four blocks of four with three separators, 19 characters. A count
             ' below 1 skips its loop, so zero blocks give "".
             For intBl As Integer = 1 To intBlocks
