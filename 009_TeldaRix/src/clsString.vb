@@ -760,7 +760,7 @@ Public Class clsString
             If blnRemoveQuoteCharFromValue AndAlso Not String.IsNullOrEmpty(strTextFldQuoteChar) Then
                 ' Quotes are removed only when they stand at both ends. Quotes inside the value
                 ' stay as they are.
-                If auxStr.StartsWith(strTextFldQuoteChar) AndAlso auxStr.EndsWith(strTextFldQuoteChar) Then
+                If auxStr.Length > 1 AndAlso auxStr.StartsWith(strTextFldQuoteChar) AndAlso auxStr.EndsWith(strTextFldQuoteChar) Then
                     auxStr = auxStr.Substring(1, auxStr.Length - 2)
                 End If
             End If
@@ -827,6 +827,10 @@ Public Class clsString
             clsErrHandler.DisplayError(ex)
             Return strRetOnError
 
+        Finally
+            If parser IsNot Nothing Then
+                parser.Close()
+            End If
         End Try
     End Function
 
