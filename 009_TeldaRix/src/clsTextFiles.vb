@@ -31,7 +31,7 @@ Public Class clsTextFiles
             Dim strPath As String = System.IO.Path.GetDirectoryName(strFileFullPath)
             ' CreateDirectory builds every missing folder in the chain, so a write to a new nested
             ' path does not fail for lack of a parent folder.
-            If Not System.IO.Directory.Exists(strPath) Then
+            If Not String.IsNullOrEmpty(strPath) AndAlso Not System.IO.Directory.Exists(strPath) Then
                 System.IO.Directory.CreateDirectory(strPath)
             End If
 
