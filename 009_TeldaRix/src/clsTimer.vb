@@ -126,12 +126,12 @@ Public Class clsTimer
     Public Sub StartTimer(Optional ByVal dblTimerInterval As Double = 0.0)
 
         If _T Is Nothing Then _T = New Timers.Timer
-        ' With no positive argument the stored interval is used, and Timers.Timer rejects an
-        ' interval of zero or less.
+        ' With no positive argument the stored interval is used; while none is stored the
+        ' timer keeps its own interval.
         If dblTimerInterval > 0 Then _dblInterval = dblTimerInterval
 
         ' Timer-Intervall einstellen
-        _T.Interval = _dblInterval
+        If _dblInterval > 0 Then _T.Interval = _dblInterval
         _T.Start()
     End Sub
 
@@ -147,6 +147,7 @@ Public Class clsTimer
     <ComVisible(True)>
     Public Sub TimerClose()
         _T.Close()
+        _T = Nothing
     End Sub
 
     Public ReadOnly Property Elapsed_ms As Integer
