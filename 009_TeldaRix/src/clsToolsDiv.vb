@@ -72,7 +72,7 @@ Imports System.Data.SqlClient
                 ' tells the two apart.
                 strPwd = ""
             End If
-            F.Close()
+            F.Dispose()
             F = Nothing
             Return strPwd
 
@@ -308,10 +308,12 @@ Imports System.Data.SqlClient
             Return objRet
         Else
             'Convert List(Of Object) into Object Arr() - needed for Access interface
-            If blnRet_DialogCancelled = False Then
+            If blnRet_DialogCancelled = False AndAlso TypeOf objRet Is Collections.Generic.List(Of Object) Then
                 ' With multi-select, the modal result is a List(Of Object). It has to be cast back
                 ' before ToArray, because the return type is Object.
                 Return CType(objRet, Collections.Generic.List(Of Object)).ToArray
+            ElseIf blnRet_DialogCancelled = False Then
+                Return objRet
             Else
                 Return objRetValOnCancel
             End If
@@ -408,7 +410,7 @@ Imports System.Data.SqlClient
             ' below before a form is created.
             If intCreateValueListMode = frmGetValueFromDialog.GetValueFromDialogCreateValueListModeEnum.FromSqlOnFormLoad Then
                 Dim dt As DataTable = clsDataSQLTools.GetDataTableByReader(cnn, strSQLSelect, "", "", "", Nothing, CType(-1, LoadOption), False, "")
-                Return GetValueFromDialog(dt, strDialogInfoText, strWindowTitle, strRetValColIdxOrName, objDftVal, strInvisibleColList, blnMultiSelect, objRetValOnCancel, strDftSort, intShowFormMode, blnRet_DialogCancelled, intExHandlingMode)
+                Return GetValueFromDialog(dt, strDialogInfoText, strWindowTitle, strRetValColIdxOrName, objDftVal, strInvisibleColList, blnMultiSelect, objRetValOnCancel, strDftSort, intShowFormMode, blnRet_DialogCancelled, intExHandlingMode, intAutoSizeRowsMode)
             Else
                 '... mode = 1 = Load SQL-Select and Create-ValueList First on ShowForm
                 Dim F As New frmGetValueFromDialog
@@ -557,8 +559,10 @@ Imports System.Data.SqlClient
             Return objRet
         Else
             'Convert List(Of Object) into Object Arr() - needed for Access interface
-            If blnRet_DialogCancelled = False Then
+            If blnRet_DialogCancelled = False AndAlso TypeOf objRet Is Collections.Generic.List(Of Object) Then
                 Return CType(objRet, Collections.Generic.List(Of Object)).ToArray
+            ElseIf blnRet_DialogCancelled = False Then
+                Return objRet
             Else
                 Return objRetValOnCancel
             End If
@@ -785,8 +789,10 @@ Imports System.Data.SqlClient
             Return objRet
         Else
             'Convert List(Of Object) into Object Arr() - needed for Access interface
-            If blnRet_DialogCancelled = False Then
+            If blnRet_DialogCancelled = False AndAlso TypeOf objRet Is Collections.Generic.List(Of Object) Then
                 Return CType(objRet, Collections.Generic.List(Of Object)).ToArray
+            ElseIf blnRet_DialogCancelled = False Then
+                Return objRet
             Else
                 Return objRetValOnCancel
             End If
@@ -1122,11 +1128,11 @@ Imports System.Data.SqlClient
             Case clsEnums.ShowFormMode.show
                 F.Show()
 
-            ' The form is shown first and then made top-level. showTopLevel differs from show only
+            ' The form is shown first and then made topmost. showTopLevel differs from show only
             ' by that extra step.
             Case clsEnums.ShowFormMode.showTopLevel
                 F.Show()
-                F.TopLevel = True
+                F.TopMost = True
 
             ' Only this mode blocks until the form closes. Every other mode returns at once, with
             ' the form possibly still open.
@@ -2394,7 +2400,7 @@ Imports System.Data.SqlClient
             strFiles = System.IO.Directory.GetFiles(strTextFilesSrcDir, strFileNameSearchPattern)
             Dim intLine As Integer
             For Each strFilePath As String In strFiles
-                Dim objReader As System.IO.StreamReader = System.IO.File.OpenText(strFilePath)
+                Using objReader As System.IO.StreamReader = System.IO.File.OpenText(strFilePath)
                 intLine = 0
                 ' --- Read the first line of text
                 While objReader.Peek() >= 0
@@ -2411,6 +2417,7 @@ Imports System.Data.SqlClient
                     End If
                 End While
                 objReader.Close()
+                End Using
             Next
             If String.IsNullOrEmpty(strLogFileFullPath) Then
                 ' Without a log path, the log goes to a "!Log" subfolder of the searched folder.
@@ -2419,7 +2426,7 @@ Imports System.Data.SqlClient
                 strLogFileFullPath = Path.Combine(strTextFilesSrcDir, "!Log", "Log" & Now.ToString("yyyyMMdd-HHmmss") & ".csv")
             End If
             Dim strDirName As String = System.IO.Path.GetDirectoryName(strLogFileFullPath)
-            If Not IO.Directory.Exists(strDirName) Then
+            If strDirName <> "" AndAlso Not IO.Directory.Exists(strDirName) Then
                 IO.Directory.CreateDirectory(strDirName)
             End If
             ' The log is written even when nothing matched, which leaves an empty file. An
@@ -2459,19 +2466,23 @@ Imports System.Data.SqlClient
                         ByVal strFile1Path As String,
                         ByVal strFile2Path As String) As Boolean
         ' Identical path strings count as equal without opening anything. This also avoids opening
-        ' one file twice: the two FileStreams below each take read/write access while sharing only
-        ' reading, and a second open of the same file would fail.
+        ' one file twice.
         If strFile1Path = strFile2Path Then
             Return True
         End If
 
         Dim intFile1Byte As Integer
         Dim intFile2Byte As Integer
-        ' Only FileMode is given, so both files are opened for read/write, the FileStream default.
-        ' Read-only files, or files held open by another process, raise an exception. There is no
-        ' Try block here, so such exceptions reach the caller.
-        Dim fs1 As FileStream = New FileStream(strFile1Path, FileMode.Open)
-        Dim fs2 As FileStream = New FileStream(strFile2Path, FileMode.Open)
+        ' Both files are opened for reading only, and other processes may keep reading or writing
+        ' them. Missing or locked files raise an exception, which reaches the caller.
+        Dim fs1 As FileStream = New FileStream(strFile1Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+        Dim fs2 As FileStream
+        Try
+            fs2 = New FileStream(strFile2Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+        Catch
+            fs1.Close()
+            Throw
+        End Try
 
         ' Nur wenn beide Dateien die gleiche Anzahl Bytes besitzen, können
         ' sie miteinander identisch sein. (gleiche File-Size)
@@ -2617,6 +2628,7 @@ Imports System.Data.SqlClient
             ' position 10 and its length is 12, so the first 22 characters,
             ' C:\Office\MSACCESS.EXE, are kept.
             intEndPos = strFilePath.ToUpper.IndexOf(strExeName.ToUpper)
+            If intEndPos < 0 Then Return ""
             strFilePath = strFilePath.Substring(0, intEndPos + strExeName.Length)
 
             Return strFilePath.Trim()
