@@ -62,7 +62,7 @@ Public Class clsWAEIBTools
                     dr.Item("ZeitstempelDate") = Convert.ToDateTime(strIsoDate, Globalization.CultureInfo.GetCultureInfo("en-US"))
                 Next
                 'innerhalb einer Datei gibt es bereits nach Zeitstempel sortierte Zeilen für die Kundennummer intGPID
-                Dim rwsGoogle As DataRow() = dtGoogleContent.Select("[(#1) Kunden-Nr]=" & CreateSQLText(intGPID.ToString, "NULL"), "Zeitstempel DESC")
+                Dim rwsGoogle As DataRow() = dtGoogleContent.Select("[(#1) Kunden-Nr]=" & CreateSQLText(intGPID.ToString, "NULL"), "ZeitstempelDate DESC")
                 Select Case rwsGoogle.Length
                     ' A file without a match leaves its slot Nothing and gets no section.
                     Case Is = 0
