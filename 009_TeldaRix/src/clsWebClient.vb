@@ -44,14 +44,14 @@ Public Class clsWebClient
     <ComVisible(True)>
     Public ReadOnly Property TotalBytesToReceive As Integer
         Get
-            Return CInt(_TotalBytesToReceive)
+            Return CInt(Math.Min(_TotalBytesToReceive, Integer.MaxValue))
         End Get
     End Property
 
     <ComVisible(True)>
     Public ReadOnly Property BytesReceived As Integer
         Get
-            Return CInt(_BytesReceived)
+            Return CInt(Math.Min(_BytesReceived, Integer.MaxValue))
         End Get
     End Property
 
@@ -89,6 +89,12 @@ Public Class clsWebClient
         _wc.Proxy = p
     End Sub
 
+    Private Sub ResetDownloadState()
+        _DownLoadError = False
+        _DownloadCompleted = False
+        _DownloadCancelled = False
+    End Sub
+
 
     ''' <summary>
     ''' Fixed numeric values, since COM clients pass the mode as a plain integer.
@@ -119,13 +125,13 @@ Public Class clsWebClient
         Try
             Select Case intProxyMode
                 Case ProxyModeEnum.noProxy
-                    p = WebRequest.GetSystemWebProxy
+                    p = New WebProxy()
                 Case ProxyModeEnum.useSettingsFromIE
                     p = WebRequest.GetSystemWebProxy
                 Case ProxyModeEnum.useGivenParameters
-                    ' An Integer Nothing is 0, so the default port takes this branch; only a
-                    ' negative port builds the proxy from the address alone.
-                    If intProxyPort >= 0 Then
+                    ' An Integer Nothing is 0, so the default port, like a negative port, builds
+                    ' the proxy from the address alone.
+                    If intProxyPort > 0 Then
                         p = New WebProxy(strProxyAddress, intProxyPort)
                     Else
                         p = New WebProxy(strProxyAddress)
@@ -162,6 +168,7 @@ Public Class clsWebClient
     Public Function DownloadFile(strURL As String, strLocalFileName As String, Optional blnShowProgressBarAnim As Boolean = False, Optional intExHandlingMode As clsErrHandler.ExHandlingModeEnum = clsErrHandler.ExHandlingModeEnum.ShowMsgAndReThrow) As Boolean
 
         Dim animForm As frmProgressBar = Nothing
+        ResetDownloadState()
 
         Try
             ' The window is only an animation: the call below blocks this thread, so it cannot
@@ -181,6 +188,7 @@ Public Class clsWebClient
             Return True
         Catch ex As Exception
             _DownLoadError = True
+            If animForm IsNot Nothing Then animForm.CloseForm()
             clsErrHandler.DisplayError(ex, "", intExHandlingMode)
             Return False
         End Try
@@ -192,6 +200,7 @@ Public Class clsWebClient
     Public Sub DownloadFileAsync(strURL As String, strLocalFileName As String, Optional blnShowProgressBar As Boolean = False)
 
         Dim uri As Uri
+        ResetDownloadState()
 
         Try
             ' Parsing first reports a malformed address before any progress window opens or the
@@ -214,6 +223,7 @@ Public Class clsWebClient
 
         Dim uri As Uri
         Dim animForm As frmProgressBar = Nothing
+        ResetDownloadState()
 
         Try
             If blnShowProgressBarAnim = True Then
@@ -235,6 +245,7 @@ Public Class clsWebClient
 
         Catch ex As Exception
             _DownLoadError = True
+            If animForm IsNot Nothing Then animForm.CloseForm()
             clsErrHandler.DisplayError(ex)
             ' Callers tell failure apart by this sentinel, "$ERROR$" unless another is passed.
             Return strRetOnError
@@ -247,6 +258,7 @@ Public Class clsWebClient
     Public Sub DownloadStringAsync(strURL As String, Optional strEncodingNoOrName As String = "", Optional blnShowProgressBar As Boolean = False)
 
         Dim uri As Uri
+        ResetDownloadState()
 
         ' An unknown encoding name ends the call here, without starting a download and without
         ' setting the error flag.
@@ -281,7 +293,7 @@ Public Class clsWebClient
         _BytesReceived = e.BytesReceived
         _ProgressPercentage = e.ProgressPercentage
 
-        RaiseEvent DownloadProgressChanged(e.ProgressPercentage, CInt(e.BytesReceived), CInt(e.TotalBytesToReceive))
+        RaiseEvent DownloadProgressChanged(e.ProgressPercentage, CInt(Math.Min(e.BytesReceived, Integer.MaxValue)), CInt(Math.Min(e.TotalBytesToReceive, Integer.MaxValue)))
 
         If _ShowProgressBar = True Then
             _ProgressBarForm.pgb1.Value = e.ProgressPercentage
