@@ -17,7 +17,7 @@ Public Class clsWinAPI
 
     Public Structure WINDOWPLACEMENT_POINTAPI
         Dim X As Integer
-        Dim Y As Long
+        Dim Y As Integer
     End Structure
 
     Public Structure WINDOWPLACEMENT_RECT
