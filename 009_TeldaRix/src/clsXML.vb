@@ -214,9 +214,9 @@ Public Class clsXML
             If blnAddDeclaration Then
                 ' create a declaration and add it to the document.
                 Dim xmlDecl As XmlDeclaration = xmlDoc.CreateXmlDeclaration(strDeclVersion, strDeclEncoding, strStandAlone)
-                ' The declaration is placed directly before the root element, since it has to
-                ' precede it.
-                xmlDoc.InsertBefore(xmlDecl, xmlDoc.DocumentElement)
+                ' The declaration is placed before the first node of the document, since it
+                ' has to be the first child.
+                xmlDoc.PrependChild(xmlDecl)
             End If
             Ret_RootNode = xmlDoc.DocumentElement
             Return xmlDoc
@@ -601,10 +601,7 @@ Public Class clsXML
     ''' <remarks>Directory will be created if missing</remarks>
     Public Shared Function SaveXmlDocAsFile(ByVal xmlDoc As XmlDocument, ByVal strFullPath As String) As Boolean
         Try
-            ' Path.GetDirectoryName gives an empty string for a bare file name, which
-            ' CreateDirectory rejects. strFullPath therefore has to include a directory, or
-            ' the call returns False.
-            If Directory.Exists(Path.GetDirectoryName(strFullPath)) = False Then
+            If Path.GetDirectoryName(strFullPath) <> "" AndAlso Directory.Exists(Path.GetDirectoryName(strFullPath)) = False Then
                 Directory.CreateDirectory(Path.GetDirectoryName(strFullPath))
             End If
             ' Save overwrites an existing file and writes with the encoding named in the
@@ -627,10 +624,8 @@ Public Class clsXML
             Dim nDoc As New XmlDocument
             ' Loading comes first, so malformed XML never creates the directory or the file.
             nDoc.LoadXml(strXml)
-            ' The same directory rule as in SaveXmlDocAsFile applies: a bare file name makes
-            ' the call return False.
             Dim strDirectory As String = Path.GetDirectoryName(strSaveFullPath)
-            If Directory.Exists(strDirectory) = False Then
+            If strDirectory <> "" AndAlso Directory.Exists(strDirectory) = False Then
                 Directory.CreateDirectory(strDirectory)
             End If
             nDoc.Save(strSaveFullPath)
@@ -693,10 +688,10 @@ Public Class clsXML
                     xmlNewDecl.Standalone = strStandAlone.ToLower
                 End If
             End If
-            ' With a root present, the declaration goes directly before it; an empty document
+            ' With a root present, the declaration goes before the first node; an empty document
             ' gets it as its only child.
             If xmlDoc.DocumentElement IsNot Nothing Then
-                xmlDoc.InsertBefore(xmlNewDecl, xmlDoc.DocumentElement)
+                xmlDoc.PrependChild(xmlNewDecl)
             Else
                 xmlDoc.AppendChild(xmlNewDecl)
             End If
