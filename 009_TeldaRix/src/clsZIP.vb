@@ -51,9 +51,9 @@ Public Class clsZIP
                             Optional ByRef dblRet_SizeMB As Double = 0.0,
                              Optional ByRef strRet_ExMsg As String = "") As Boolean
 
+        Dim strTempDirFullPath As String = ""
         Try
             Dim objIO As New clsIO
-            Dim strTempDirFullPath As String = ""
             Dim strTempSrcFileFullPath As String = ""
 
             ' Copy the srcFilePath into a temporary directory
@@ -78,6 +78,12 @@ Public Class clsZIP
             Return True
         Catch ex As Exception
             strRet_ExMsg = ex.Message
+            If strTempDirFullPath <> "" AndAlso Directory.Exists(strTempDirFullPath) Then
+                Try
+                    Directory.Delete(strTempDirFullPath, True)
+                Catch
+                End Try
+            End If
             Return False
         End Try
 
