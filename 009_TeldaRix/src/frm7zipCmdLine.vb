@@ -250,6 +250,7 @@ Public Class frm7zipCmdLine
         Else
             intExitCode = ExitCodes.NotAvailable
         End If
+        objProcess.Dispose()
 
         'Increment execution-counter
         If intExitCode = ExitCodes.Success Then
@@ -315,12 +316,14 @@ Public Class frm7zipCmdLine
         objProcess.StartInfo.WindowStyle = intCmdWindowStyle
         objProcess.Start()
         Me._SevenZipExeProcessID = objProcess.Id
-        ' Without waiting, intExitCode is not assigned and keeps the value the caller passed in,
-        ' so the Success check below depends on that starting value.
+        ' Without waiting, intExitCode is set to NotAvailable, so the Success check below fails.
         If blnWaitForExit Then
             objProcess.WaitForExit()
             intExitCode = CType(objProcess.ExitCode, ExitCodes)
+        Else
+            intExitCode = ExitCodes.NotAvailable
         End If
+        objProcess.Dispose()
 
         'Increment execution-counter
         If intExitCode = ExitCodes.Success Then
@@ -606,10 +609,10 @@ Public Class frm7zipCmdLine
         Dim objAssembly As Reflection.Assembly
         Dim objAssemblyUri As System.Uri
         objAssembly = Reflection.Assembly.GetExecutingAssembly()
-        ' CodeBase is a file URI; AbsolutePath gives its path part so the folder can be taken from
-        ' it.
+        ' CodeBase is a file URI; LocalPath gives its unescaped path part so the folder can be
+        ' taken from it.
         objAssemblyUri = New System.Uri(objAssembly.GetName().CodeBase)
-        strSearchPath = New System.IO.FileInfo(objAssemblyUri.AbsolutePath).Directory.FullName
+        strSearchPath = New System.IO.FileInfo(objAssemblyUri.LocalPath).Directory.FullName
 
         If System.IO.Directory.Exists(strSearchPath) Then
             objDirInfo = New DirectoryInfo(strSearchPath)
@@ -667,13 +670,18 @@ Public Class frm7zipCmdLine
         strSearchPath = System.Environment.ExpandEnvironmentVariables("%ProgramFiles%")
         'In alle Sub-Folders suchen
         Me.Cursor = Cursors.WaitCursor
-        objDirInfo = New DirectoryInfo(strSearchPath)
-        arrFileInfo = objDirInfo.GetFiles(_SevenZipExeFileName, SearchOption.AllDirectories)
-        If arrFileInfo.Length > 0 Then
+        Try
+            objDirInfo = New DirectoryInfo(strSearchPath)
+            arrFileInfo = objDirInfo.GetFiles(_SevenZipExeFileName, SearchOption.AllDirectories)
+            If arrFileInfo.Length > 0 Then
+                Me.Cursor = Cursors.Default
+                strSevenZipExeFullPath = arrFileInfo(0).FullName
+                Return strSevenZipExeFullPath
+            End If
+        Catch ex As UnauthorizedAccessException
+        Finally
             Me.Cursor = Cursors.Default
-            strSevenZipExeFullPath = arrFileInfo(0).FullName
-            Return strSevenZipExeFullPath
-        End If
+        End Try
 
         '----------------------------------
         'RETURN
@@ -875,7 +883,7 @@ Public Class frm7zipCmdLine
             'Default-ExtractFolder, if Extract-Folder NOT available!
             '------------------------------------------------------
             If String.IsNullOrEmpty(Me.ExtractFolderFullPath) Then
-                Me.ExtractFolderFullPath = GetDftExtractFolderFullPath(Me.SrcFileFullPath, System.IO.Path.GetFileNameWithoutExtension(Me.ZipFileFullPath))
+                Me.ExtractFolderFullPath = GetDftExtractFolderFullPath(Me.ZipFileFullPath, System.IO.Path.GetFileNameWithoutExtension(Me.ZipFileFullPath))
             End If
         End Set
     End Property
