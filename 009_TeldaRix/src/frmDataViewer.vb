@@ -65,20 +65,18 @@ Public Class frmDataViewer
     <ComVisible(True)>
     Public Sub SetDataGridDataSource(objDataSource As Object, Optional intShowForm As ShowFormMode = ShowFormMode.dontShow)
         Try
-            ' Only the first call fills _dt, so later calls rebind the grid but
-            ' GetDataGridDataTable and the exports keep using the first table. A source that is
-            ' neither a DataTable nor a DataView leaves _dt as a new empty table. A Nothing source
-            ' throws here, and the error is shown.
-            If Me._dt Is Nothing Then
-                Me._dt = New DataTable
-                ' GetType Is compares exact types, so a class derived from DataTable or DataView
-                ' takes neither branch.
-                If objDataSource.GetType() Is Me._dt.GetType() Then
-                    Me._dt = CType(objDataSource, DataTable)
-                ElseIf objDataSource.GetType() Is New DataView().GetType() Then
-                    Dim dv = CType(objDataSource, DataView)
-                    Me._dt = dv.Table
-                End If
+            ' Every call refills _dt from the new source, so GetDataGridDataTable and the exports
+            ' use the table the grid shows. A source that is neither a DataTable, a DataView nor a
+            ' BindingSource over a DataView, and a Nothing source, leave _dt as a new empty table.
+            Me._dt = New DataTable
+            ' TypeOf Is also accepts classes derived from DataTable or DataView.
+            If TypeOf objDataSource Is DataTable Then
+                Me._dt = CType(objDataSource, DataTable)
+            ElseIf TypeOf objDataSource Is DataView Then
+                Dim dv = CType(objDataSource, DataView)
+                Me._dt = dv.Table
+            ElseIf TypeOf objDataSource Is BindingSource AndAlso TypeOf CType(objDataSource, BindingSource).List Is DataView Then
+                Me._dt = CType(CType(objDataSource, BindingSource).List, DataView).Table
             End If
             Me.dgv1.DataSource = objDataSource
             clsToolsDiv.ShowForm(Me, intShowForm)
@@ -237,6 +235,7 @@ Public Class frmDataViewer
                 MsgBox("Abbruch oder Error")
             End If
         Catch ex As Exception
+            Me.UseWaitCursor = False
             clsErrHandler.DisplayError(ex)
         End Try
     End Sub
