@@ -219,6 +219,9 @@ Public Class frmFileCopyJob
                 strTarget = CStr(r("Dest"))
                 Select Case FileOrDir
                     Case FileOrDirEnum.File
+                        If strSource.TrimEnd("\"c).Equals(strTarget.TrimEnd("\"c), StringComparison.OrdinalIgnoreCase) Then
+                            Throw New Exception("Quelle und Ziel dürfen nicht identisch sein!")
+                        End If
                         If File.Exists(strTarget) Then
                             File.Delete(strTarget)
                         End If
@@ -265,6 +268,8 @@ Public Class frmFileCopyJob
 
     Public Event FolderCopied(strFolderName As String)
 
+    Private _strRootDestFolder As String = Nothing
+
     ''' <summary>
     ''' Copies this folder's files, then recurses into each subfolder under the same name at the
     ''' destination. The ByRef counters add up over the whole tree, so the caller must start them at
@@ -282,7 +287,12 @@ Public Class frmFileCopyJob
                     Optional ByVal LogInfo As StringBuilder = Nothing)
         Dim strSubDirectory As String = String.Empty
         Dim strSubDirectoryName As String = String.Empty
+        Dim blnIsRoot As Boolean = False
         Try
+            If _strRootDestFolder Is Nothing Then
+                _strRootDestFolder = strDestFolderFullPath.TrimEnd("\"c)
+                blnIsRoot = True
+            End If
 
             CopyFolderFiles(strSrcFolderFullPath, strDestFolderFullPath, blnDeleteDestFolderFirst, intCopyMode, intRetCopied, intRetError, intRetProcessed, strSearchPattern, strFileExtensionExclusionList, dblMaxFileSizeMB, dblMinFileSizeMB, dtmMinFileLastWriteTime, LogInfo)
 
@@ -293,6 +303,7 @@ Public Class frmFileCopyJob
                 If strSubDirectory.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString) Then
                     strSubDirectory = strSubDirectory.Substring(0, strSubDirectory.Length - 1)
                 End If
+                If strSubDirectory.Equals(_strRootDestFolder, StringComparison.OrdinalIgnoreCase) Then Continue For
                 strSubDirectoryName = Path.GetFileName(strSubDirectory)
                 CopyFolderRecursive(strSubDirectory, Path.Combine(strDestFolderFullPath, strSubDirectoryName), blnDeleteDestFolderFirst, intCopyMode, intRetCopied, intRetError, intRetProcessed, strSearchPattern, strFileExtensionExclusionList, dblMaxFileSizeMB, dblMinFileSizeMB, dtmMinFileLastWriteTime, LogInfo)
             Next
@@ -300,8 +311,13 @@ Public Class frmFileCopyJob
             ' strSubDirectory is the last subfolder entered, or empty if the listing itself
             ' failed.
             Console.WriteLine("Zugriff nicht erlaubt auf: " & strSubDirectory)
+            intRetError += 1
+            WriteToLogFile("No Access on Folder: " & strSrcFolderFullPath)
         Catch ex As Exception
+            intRetError += 1
             WriteToLogFile(ex.Message & " " & ex.StackTrace)
+        Finally
+            If blnIsRoot Then _strRootDestFolder = Nothing
         End Try
     End Sub
 
@@ -467,8 +483,11 @@ Public Class frmFileCopyJob
             RaiseEvent FolderCopied(strSrcFolderFullPath)
             Console.WriteLine("Copied: " & intRetCopied.ToString & ",  Error: " & intRetError.ToString & ",  Processed: " & intRetProcessed.ToString & vbCrLf)
         Catch dramae As System.UnauthorizedAccessException
+            intRetError += 1
             WriteToLogFile("No Access on Folder: " & strSrcFolderFullPath)
         Catch dramae As System.Security.SecurityException
+            intRetError += 1
+            WriteToLogFile("Security Error on Folder: " & strSrcFolderFullPath & " | " & dramae.Message)
         Catch ex As Exception
             intRetError += 1
             WriteToLogFile("Error on Folder: " & strSrcFolderFullPath & " | " & ex.ToString)
@@ -500,6 +519,7 @@ Public Class frmFileCopyJob
 
     Private Sub dgvCopyList_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvCopyList.CellDoubleClick
         Try
+            If e.RowIndex < 0 Then Exit Sub
             Dim dgv As DataGridView = sender
             Dim c As DataGridViewCell = dgv.CurrentCell
 
