@@ -88,8 +88,10 @@ Public Class frmGetDateDlg
             dtmPicker1.Value = dtmValue
             Return True
         Else
-            MsgBox("Das Datum muss innerhalb der Min/Max-Werte liegen." + vbCrLf + vbCrLf +
-                   Me.MinVal.ToString() + " / " + Me.MaxVal.ToString())
+            If blnShowMinMaxRuleMsg Then
+                MsgBox("Das Datum muss innerhalb der Min/Max-Werte liegen." + vbCrLf + vbCrLf +
+                       Me.MinVal.ToString() + " / " + Me.MaxVal.ToString())
+            End If
             Return False
         End If
 
