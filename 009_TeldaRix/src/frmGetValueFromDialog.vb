@@ -518,7 +518,7 @@ Partial Public Class frmGetValueFromDialog
             Dim intColIdx As Integer = clsDataGrid.GetFirstVisibleColumnIdx(dgvValueList)
 
             'nächste Zeile wg. mehrfacher Tastendrücke suchen:
-            Dim intRowIdx As Integer = dgvValueList.CurrentRow.Index + 1
+            Dim intRowIdx As Integer = If(dgvValueList.CurrentRow Is Nothing, 0, dgvValueList.CurrentRow.Index + 1)
             Dim dgvr As DataGridViewRow = Nothing
             Dim blnFnd As Boolean = False 'Eintrag gefunden?
             ' The first pass runs from the row after the current one to the end, and the second
@@ -618,6 +618,7 @@ Partial Public Class frmGetValueFromDialog
                     _bs.Filter = strSQLWhere
 
                 Case GetValueFromDialogCreateValueListModeEnum.FromSqlOnFormLoad
+                    If strSQLWhere.ToUpper = "$RESET$" Then strSQLWhere = ""
                     _bs.Filter = strSQLWhere
 
                 Case GetValueFromDialogCreateValueListModeEnum.FromSqlOnSearchInput
@@ -746,7 +747,7 @@ Partial Public Class frmGetValueFromDialog
             If MultiSelect Then
                 ' The grid is read-only, so a click on the flag column toggles the bound DataRow
                 ' directly; the cell color only marks the state for the user.
-                If e.ColumnIndex = dgvValueList.Columns(conMultiSelectColName).Index Then
+                If e.RowIndex >= 0 AndAlso e.ColumnIndex = dgvValueList.Columns(conMultiSelectColName).Index Then
                     Dim bln As Boolean
                     Dim row As DataGridViewRow = dgvValueList.Rows(e.RowIndex)
                     Dim cell As DataGridViewCell = row.Cells(e.ColumnIndex)
@@ -774,5 +775,6 @@ Partial Public Class frmGetValueFromDialog
         Dim dlgInfoText As New frmDisplayText
         dlgInfoText.SetDisplayText(lblDialogInfoText.Text)
         dlgInfoText.ShowDialog()
+        dlgInfoText.Dispose()
     End Sub
 End Class
