@@ -167,6 +167,10 @@ Public Class frmProgressBar
     Public Overloads Sub AnimateBar1(Optional ByVal intStepTimerIntervall As Integer = 100)
         Try
             SetValue1Var = New SetValue1Dlg(AddressOf SetValue1)
+            If Not _pgb1Timer Is Nothing Then
+                _pgb1Timer.Stop()
+                _pgb1Timer.Dispose()
+            End If
             _pgb1Timer = New System.Timers.Timer
             ' Animation always runs on 0..100 and replaces any range set by Init1.
             pgb1.Minimum = 0
@@ -202,6 +206,10 @@ Public Class frmProgressBar
     Public Overloads Sub AnimateBar2(Optional ByVal intStepTimerIntervall As Integer = 200)
         Try
             SetValue2Var = New SetValue1Dlg(AddressOf SetValue2)
+            If Not _pgb2Timer Is Nothing Then
+                _pgb2Timer.Stop()
+                _pgb2Timer.Dispose()
+            End If
             _pgb2Timer = New System.Timers.Timer
             pgb2.Minimum = 0
             pgb2.Maximum = 100
