@@ -206,7 +206,7 @@ Public Class Form1
                 retval = String.Empty
                 Return retval
             End If
-            If txteRezTransNo_Crit.Text.Length > 0 Then 'Kriterium zunächst ab 1 Stelle akzeptieren
+            If txteRezTransNo_Crit.Text.Trim.Length > 0 Then 'Kriterium zunächst ab 1 Stelle akzeptieren
                 ' The list is only used when its first character is a digit. Any other separators
                 ' are handled by BuildTransNoSQLList.
                 If IsNumeric(txteRezTransNo_Crit.Text.Trim.Substring(0, 1)) Then
@@ -393,6 +393,10 @@ Public Class Form1
 
             'hier wie oben die Rezeptliste on screen aufbauen und editierbar bleiben
             strCritSQL = GetCritForSendBlockFilesBuild()
+            If strCritSQL.Length = 0 Then
+                Me.Cursor = Cursors.Default
+                Exit Sub
+            End If
             frm.LoadSendeRezeptData(strCritSQL)
             frmRpList = New frmRpListShow
             With frmRpList.ctlRpList
@@ -407,6 +411,7 @@ Public Class Form1
 
             Me.Cursor = Cursors.Default
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             MsgBox(ex.Message & vbNewLine & ex.StackTrace)
         End Try
     End Sub
@@ -826,6 +831,10 @@ Public Class Form1
         ConfigChanged = True
     End Sub
 
+    Private Sub txtSetpw_TextChanged(sender As Object, e As EventArgs) Handles txtSetpw.TextChanged
+        ConfigChanged = True
+    End Sub
+
     Private Sub txtSetapoIk_TextChanged(sender As Object, e As EventArgs) Handles txtSetapoIk.TextChanged
         ConfigChanged = True
     End Sub
@@ -850,6 +859,10 @@ Public Class Form1
         Try
             Me.Cursor = Cursors.WaitCursor
             strCrit = GetCritForSendBlockFilesBuild()
+            If strCrit.Length = 0 Then
+                Me.Cursor = Cursors.Default
+                Exit Sub
+            End If
             frm = New frmPRIVABEX
             frm.CritForRez = strCrit
             frm.Show()
@@ -857,6 +870,7 @@ Public Class Form1
 
             Me.Cursor = Cursors.Default
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             MsgBox(ex.Message & vbNewLine & ex.StackTrace)
         End Try
     End Sub
