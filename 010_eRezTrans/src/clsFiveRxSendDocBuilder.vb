@@ -130,17 +130,24 @@ Public Class clsFiveRxSendDocBuilder
 
                     ' The MD5 hash can only be taken once the file is on disk, so the block is
                     ' first saved under a GUID name and then renamed to "date.HASH.xml". Two
-                    ' blocks with identical content on the same day get the same name. MoveTo then
-                    ' throws, the GUID file stays, and the remaining blocks are not built.
+                    ' blocks with identical content on the same day get the same name. The GUID
+                    ' file is then removed and the existing file is kept.
                     Dim fleSourceF As New FileInfo(strFullPath)
                     Dim strSourceFHash As String = clsToolsDiv.GetFileMD5Hash(strFullPath)
                     strFileName = Date.Now.ToString("yyyy-MM-dd") & "." & UCase(strSourceFHash) & ".xml"
                     strFullPath = Path.Combine(strOutputFolderFullPath, strFileName)
-                    fleSourceF.MoveTo(strFullPath)
+                    If File.Exists(strFullPath) Then
+                        fleSourceF.Delete()
+                        If Not Form1.lbxToSendFilesList.Items.Contains(strFullPath) Then
+                            Form1.lbxToSendFilesList.Items.Add(strFullPath, True)
+                        End If
+                    Else
+                        fleSourceF.MoveTo(strFullPath)
 
-                    intActFilesCreated += 1
-                    'add the newly created file to the list of "toSend" files
-                    Form1.lbxToSendFilesList.Items.Add(strFullPath, True)
+                        intActFilesCreated += 1
+                        'add the newly created file to the list of "toSend" files
+                        Form1.lbxToSendFilesList.Items.Add(strFullPath, True)
+                    End If
                 Else
                     'no xmlDoc has to be created
                 End If
@@ -350,6 +357,9 @@ Public Class clsFiveRxSendDocBuilder
                 AppendXMLNodeWithValue(xmlDoc, pPositionParentNode, "herstellerNr", chargeNode.SelectSingleNode("HerstNr").InnerText)
 
                 strTemp = FormatFiveRxHerstDatToUniversalDate(chargeNode.SelectSingleNode("HerstDat").InnerText)
+                If strTemp Is Nothing Then
+                    Return Nothing
+                End If
                 AppendXMLNodeWithValue(xmlDoc, pPositionParentNode, "herstellungsDatum", strTemp)
 
                 AppendXMLNodeWithValue(xmlDoc, pPositionParentNode, "chargenNr", chargeNode.SelectSingleNode("PosNr").InnerText)
