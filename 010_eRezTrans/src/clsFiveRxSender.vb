@@ -49,6 +49,7 @@ Public Class clsFiveRxSender
                     ' moves the file. This unmodified copy later maps transaction numbers to
                     ' avsId.
                     strLieferId = String.Empty
+                    xmlDocServiceResponse.RemoveAll()
                     ' Only the last checked item asks for the browser view, so the pane ends on
                     ' the final archived file. If that item is skipped, nothing is shown.
                     blnSentSuccessfull = SendBlockFile(strReceivedFromServerFullPath, strLieferId, xmlDocServiceResponse, CBool(iCnt = inCheckedItemsCount - 1))
@@ -255,8 +256,11 @@ Public Class clsFiveRxSender
             ' SecurityProtocol is process-wide, so TLS 1.2 is set only around this call and the
             ' previous value is restored after it.
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
-            strSendeBlockReturn = oFiveRxSvc.sendeRezepte(strRzeSendeBlockStr, strRzeQueryInfo)
-            System.Net.ServicePointManager.SecurityProtocol = SecurityProtocol_Orig
+            Try
+                strSendeBlockReturn = oFiveRxSvc.sendeRezepte(strRzeSendeBlockStr, strRzeQueryInfo)
+            Finally
+                System.Net.ServicePointManager.SecurityProtocol = SecurityProtocol_Orig
+            End Try
 
             ' A null or empty reply counts as not executed. If the user still archives it, no
             ' response is appended and no LieferId is read.
