@@ -26,7 +26,7 @@ Public Class clsToolsDiv
 					strSQL = dtmDate.ToString("#yyyy-MM-dd HH:mm:ss#")
 				Case sqlLangEnum.sqlLang_MSSQLServer
 					'Datum als String für SQL formatieren (MSSQLServer)
-					strSQL = dtmDate.ToString("'yyyy-MM-dd HH:mm:ss.ttt'")
+					strSQL = dtmDate.ToString("\'yyyy-MM-dd HH:mm:ss.fff\'")
 			End Select
 
 			CreateSQLDate = strSQL
@@ -151,7 +151,7 @@ Public Class clsToolsDiv
 
 		Try
 			If Not File.Exists(strFileFullPath) Then
-				Return True
+				Return "$ERROR$"
 			End If
 
 			NewFile = New FileInfo(strFileFullPath)
@@ -214,6 +214,9 @@ Public Class clsToolsDiv
 				tmpTempFileNameExt = Path.GetFileNameWithoutExtension(tmpTempFileName)
 			End If
 			tmpTempFileFullPath = Path.Combine(Path.GetTempPath, tmpTempFileNameExt)
+			If String.Compare(tmpTempFileFullPath, tmpTempFileName, True) <> 0 Then
+				File.Delete(tmpTempFileName)
+			End If
 			Return tmpTempFileFullPath
 		Catch ex As Exception
 			MsgBox(ex.Message & vbNewLine & ex.StackTrace)
