@@ -284,7 +284,7 @@ Module mod_Main
     End Sub
 
     Public Function GetSBDatFullPathFromRegistry() As String
-        Dim SubKey As RegistryKey
+        Dim SubKey As RegistryKey = Nothing
         Dim strCurDBFile As String = String.Empty
 
         Try
@@ -296,6 +296,7 @@ Module mod_Main
                     ' the local machine skips the fallback entirely.
                     strCurDBFile = SubKey.GetValue("CurDBFile").ToString
                 Catch ex As Exception
+                    SubKey.Close()
                     SubKey = Registry.CurrentUser.OpenSubKey("Software\IXLARO\SteriBase", False)
                     strCurDBFile = SubKey.GetValue("CurDBFile").ToString
 
@@ -313,6 +314,8 @@ Module mod_Main
 
             Return String.Empty
 
+        Finally
+            If SubKey IsNot Nothing Then SubKey.Close()
         End Try
     End Function
 
