@@ -98,10 +98,8 @@ Public Class frm_MM
                 Exit Sub
             End If
 
-            ' A bare file name gives an empty directory, which CreateDirectory rejects, so the
-            ' export stops in the error handler before anything runs.
             strExpToDir = Path.GetDirectoryName(strExpToFile)
-            If Not Directory.Exists(strExpToDir) Then
+            If Not String.IsNullOrEmpty(strExpToDir) AndAlso Not Directory.Exists(strExpToDir) Then
                 Directory.CreateDirectory(strExpToDir)
             End If
 
