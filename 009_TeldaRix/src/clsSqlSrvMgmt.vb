@@ -130,7 +130,7 @@ Namespace Global.IXLAROSqlSrvMgmt
             If objLogIn.TrustedConnection Then
                 strCnn &= "Trusted_Connection=True;"
             Else
-                strCnn &= "User Id=" & objLogIn.UsrName & ";Password=" & objLogIn.PWD & ";"
+                strCnn &= (New SqlConnectionStringBuilder With {.UserID = objLogIn.UsrName, .Password = objLogIn.PWD}).ConnectionString & ";"
             End If
             Return strCnn & "Database=" & strDBName & ";"
         End Function
