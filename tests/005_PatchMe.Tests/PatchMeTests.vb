@@ -145,6 +145,20 @@ Public Class PatchMeTests
     End Sub
 
     <Fact>
+    Public Sub PatchRun_StartProcessWithWaitInCapitalsWaitsForTheProcess()
+        SetRegistry("1.00.005", "1.00.005")
+        Dim strDone As String = Path.Combine(strDir, "done.txt")
+        server.AddText(conInfo, InfoXml("1.00.000", "1.01.000", Cmd("startprocess", "/bin/sh", "", "-c ""sleep 1; echo done > " & strDone & """", "+ShowFL2+WAIT")))
+        Dim f = OpenForm()
+        Try
+            Assert.Empty(RunPatch(f))
+            Assert.True(File.Exists(strDone))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub VersionCheck_InstalledBelowTheMinimumAndNotConfirmed_RunsNoCommand()
         SetRegistry("0.09.000", "0.09.000")
         server.AddText(conInfo, InfoXml("1.00.000", "1.01.000", Cmd("download", "readme.txt", Path.Combine(strDir, "readme.txt"))))
