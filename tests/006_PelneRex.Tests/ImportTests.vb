@@ -129,4 +129,22 @@ Public Class ImportTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SaveToDB_LogsARecordTheDatabaseRefuses()
+        Using db As New TestDb, box As New MsgBoxCatcher
+            Dim strFile As String = db.CopyIn("006_PelneRex/db/Artikel-Import.xml")
+            ' ArtName may not be empty in the database.
+            File.WriteAllText(strFile, File.ReadAllText(strFile).Replace("<ArtName>Skalpell</ArtName>", "<ArtName>$NULL$</ArtName>"))
+            Dim imp As clsDataImport = NewImport(db, strFile)
+            BehindLicCheck.InitImport(imp)
+            imp.PrepareImport(False)
+            imp.SaveToDB()
+
+            Assert.Equal(1, db.Query("SELECT * FROM Artikel WHERE ArtNr LIKE 'P-%'").Rows.Count)
+            Dim rows = imp.dtImpLog.Select("", "IDValueSndr")
+            Assert.Equal(2, rows.Length)
+            Assert.Equal(CInt(clsDataImport.ActionLogSuccessInfoEnum.FailedByException), CInt(rows(1)("SuccessInfo")))
+        End Using
+    End Sub
+
 End Class

@@ -63,4 +63,28 @@ Public Class MergeImportFilesTests
         Directory.Delete(strDir, True)
     End Sub
 
+    <Fact>
+    Public Sub MergeImportFiles_LeavesTheSourceFilesUnmarkedWhenTheMergeFails()
+        Dim strDB As String = "M" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        SQLTools.ExecuteSqlText(_srv.CreateCnn("master"), "CREATE DATABASE [" & strDB & "]")
+        Dim cnn As DbConnection = _srv.CreateCnn(strDB)
+        SQLTools.ExecuteSqlText(cnn, "CREATE TABLE [dbo].[Artikel] ([ExtApplID] [int] NOT NULL, [ExtID] [nvarchar](20) NOT NULL, [Name] [nvarchar](50) NULL, " &
+                                     "CONSTRAINT [PK_Artikel] PRIMARY KEY CLUSTERED ([ExtApplID] ASC, [ExtID] ASC))")
+        Dim strDir As String = Path.Combine(Path.GetTempPath(), "Merge-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(strDir)
+        Dim f1 As String = ImportFile(strDir, "E1", "3:A:alt")
+        Dim f2 As String = ImportFile(strDir, "E2", "3:B:neu")
+        ' The second file is of another theme, so the two cannot be merged.
+        File.WriteAllText(f2, File.ReadAllText(f2).Replace("<Theme>Artikel</Theme>", "<Theme>Bestellung</Theme>"))
+
+        Using box As New MsgBoxCatcher
+            Assert.Null(New Global.PelneRex.clsDataImport().MergeImportFiles(DirectCast(cnn, SqlConnection), New List(Of String) From {f1, f2}, Path.Combine(strDir, "merged.xml")))
+        End Using
+
+        ' No merged file exists, so neither source file may carry a MergedTo stamp.
+        Assert.Null(XDocument.Load(f1).Root.Element("MgmtInfo").Element("MergedTo"))
+        Assert.Null(XDocument.Load(f2).Root.Element("MgmtInfo").Element("MergedTo"))
+        Directory.Delete(strDir, True)
+    End Sub
+
 End Class
