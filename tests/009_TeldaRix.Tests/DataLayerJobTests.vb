@@ -182,6 +182,42 @@ Public Class DataLayerJobTests
         End Using
     End Sub
 
+    Private Shared Function NewDynaset() As Global.TeldaRix.DAOsim.DAORecordset
+        Dim dt As New DataTable("T")
+        dt.Columns.Add("Id", GetType(Integer))
+        For i As Integer = 1 To 3
+            dt.Rows.Add(i)
+        Next
+        dt.AcceptChanges()
+        Dim rs As New Global.TeldaRix.DAOsim.DAORecordset
+        rs.SetDataTable(dt, Global.TeldaRix.DAOsim.DAORecordset.OpenDaoRecordsetTypeEnum.dbOpenDynaset, "T", "Id")
+        Return rs
+    End Function
+
+    ' Delete the last record, step back, then MoveLast lands on the new last record.
+    <Fact>
+    Public Sub DaoRecordsetDeleteThenMoveBack()
+        Dim rs As Global.TeldaRix.DAOsim.DAORecordset = NewDynaset()
+        rs.MoveLast()
+        rs.Delete()
+        rs.MovePrevious()
+        rs.MoveLast()
+        Assert.Equal(2, rs.Fields("Id").Value)
+        Assert.Equal(2, rs.RecordCount)
+    End Sub
+
+    ' Delete a record, then AddNew and Update keep the new record and drop the deleted one.
+    <Fact>
+    Public Sub DaoRecordsetDeleteThenAddNew()
+        Dim rs As Global.TeldaRix.DAOsim.DAORecordset = NewDynaset()
+        rs.Delete()
+        rs.AddNew()
+        rs.Fields("Id").Value = 4
+        rs.Update()
+        Assert.Equal(4, rs.Fields("Id").Value)
+        Assert.Equal({2, 3, 4}, rs.DataTable.Select("", "Id").Select(Function(r) CInt(r("Id"))).ToArray())
+    End Sub
+
 End Class
 
 ' Job 8: clsCOMcnn's SQL-Server-only helpers against the SQL Server stand-in.
