@@ -105,4 +105,21 @@ Public Class DataSQLToolsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub GetListOfValuesInteger_ClosesTheConnectionItOpenedWhenANullValueFails()
+        Using cnn As DbConnection = NewAccessDb("CREATE TABLE Zahl (Wert INTEGER)")
+            Dim cmd As DbCommand = cnn.CreateCommand
+            cmd.CommandText = "INSERT INTO Zahl (Wert) VALUES (NULL)"
+            cmd.ExecuteNonQuery()
+            cnn.Close()
+            Assert.ThrowsAny(Of Exception)(Sub() SQLTools.GetListOfValuesInteger(cnn, "Wert", "Zahl"))
+            Assert.Equal(ConnectionState.Closed, cnn.State)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GetDataColumnDataTypeMaxStringLength_UnsignedTypesCountTheirLargestValue()
+        Assert.Equal({3, 10}, {New DataColumn("B", GetType(Byte)), New DataColumn("U", GetType(UInt32))}.Select(Function(c) SQLTools.GetDataColumnDataTypeMaxStringLength(c)).ToArray())
+    End Sub
+
 End Class
