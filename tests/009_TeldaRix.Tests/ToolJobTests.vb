@@ -307,4 +307,21 @@ Public Class ToolJobTests
         End Sub
     End Class
 
+    ' clsTimer starts without a set interval.
+    <Fact>
+    Public Sub TimerStartsWithoutInterval()
+        Dim t As New Global.TeldaRix.clsTimer
+        t.StartTimer()
+        Assert.True(t.TimerEnabled)
+        t.TimerClose()
+    End Sub
+
+    ' A data line ending in a lone quote char sets the error flag.
+    <Fact>
+    Public Sub DataLineWithLoneQuoteSetsErrorFlag()
+        Dim blnErr As Boolean
+        Assert.Equal({"a", """"}, New Global.TeldaRix.clsString().GetDataLineFieldValues("a;""", ";", """", blnErr))
+        Assert.True(blnErr)
+    End Sub
+
 End Class
