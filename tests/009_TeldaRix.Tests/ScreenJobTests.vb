@@ -285,4 +285,33 @@ Public Class ScreenJobTests
         Assert.Matches("^\d{3}$", strShownCode)
     End Sub
 
+    ' Job 17: a file row whose destination was edited in the grid to its own source keeps the file.
+    <Fact>
+    Public Sub FileCopyJobKeepsAFileWhoseDestinationIsItsSource()
+        Dim strFile As String = ExampleDb.NewTempPath(".txt")
+        File.WriteAllText(strFile, "a")
+        Dim f As New Global.TeldaRix.frmFileCopyJob
+        f.Show()
+        f.AddCopyJob(Global.TeldaRix.frmFileCopyJob.FileOrDirEnum.File, strFile, ExampleDb.NewTempPath(".txt"))
+        CType(f.dgvCopyList.DataSource, DataTable).Rows(0)("Dest") = strFile
+        Using New MsgBoxCatcher
+            f.RunCopyJobs()
+        End Using
+        f.Close()
+        Assert.Equal("a", File.ReadAllText(strFile))
+    End Sub
+
+    ' Job 16: an archive chosen while no source file is set gets the extract folder beside it.
+    <Fact>
+    Public Sub SevenZipFormTakesTheExtractFolderFromTheArchive()
+        Dim strOld As String = Environment.GetEnvironmentVariable("ProgramFiles")
+        If String.IsNullOrEmpty(strOld) Then Environment.SetEnvironmentVariable("ProgramFiles", Path.GetTempPath())
+        Dim f As New Global.TeldaRix.frm7zipCmdLine
+        Environment.SetEnvironmentVariable("ProgramFiles", strOld)
+        Dim strZip As String = ExampleDb.NewTempPath(".7z")
+        f.ZipFileFullPath = strZip
+        f.Close()
+        Assert.Equal(Path.Combine(Path.GetDirectoryName(strZip), Path.GetFileNameWithoutExtension(strZip)), f.ExtractFolderFullPath)
+    End Sub
+
 End Class
