@@ -73,7 +73,7 @@ Public Class clsIO
     ''' Legt ein Verzeichnis samt fehlender Oberverzeichnisse an; True, wenn es danach existiert.
     ''' </summary>
     Public Shared Function CreateDirectory(ByVal strDirFullPath As String) As Boolean
-        If Not Directory.Exists(strDirFullPath) Then Directory.CreateDirectory(strDirFullPath)
+        If strDirFullPath <> "" AndAlso Not Directory.Exists(strDirFullPath) Then Directory.CreateDirectory(strDirFullPath)
         Return Directory.Exists(strDirFullPath)
     End Function
 
