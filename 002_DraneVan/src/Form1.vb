@@ -231,7 +231,9 @@ Public Class Form1
                 If blnPwdOK Then
                     strPwd = ""
                 Else
-                    strPwd = ";Jet OLEDB:Database Password=" & _DbCompArgs.Pwd
+                    Dim sbPwd As New System.Text.StringBuilder(";")
+                    System.Data.Common.DbConnectionStringBuilder.AppendKeyValuePair(sbPwd, "Jet OLEDB:Database Password", _DbCompArgs.Pwd)
+                    strPwd = sbPwd.ToString
                 End If
             End If
             ' The first 12 characters of a GUID are 8 hex digits, a hyphen and 3 hex digits. For
