@@ -305,15 +305,15 @@ Public Class Form1
         Loop
     End Sub
 
-    Private Sub BackgroundWorker1_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles BGWorker.DoWork
+    Private Sub BGWorker_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles BGWorker.DoWork
         Call Me.CompactDatabase()
     End Sub
 
-    Private Sub BackgroundWorker1_ProgressChanged(sender As System.Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles BGWorker.ProgressChanged
+    Private Sub BGWorker_ProgressChanged(sender As System.Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles BGWorker.ProgressChanged
         Me.ProgressBar1.Value = e.ProgressPercentage
     End Sub
 
-    Private Sub BackgroundWorker1_RunWorkerCompleted(sender As System.Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BGWorker.RunWorkerCompleted
+    Private Sub BGWorker_RunWorkerCompleted(sender As System.Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BGWorker.RunWorkerCompleted
         ' This runs whether or not the compaction succeeded. The result comes from
         ' _DbCompArgs.Success, not e.Error.
         Me.ProgressBar1.Value = 100
@@ -328,11 +328,11 @@ Public Class Form1
         Me.Refresh()
     End Sub
 
-    Private Sub txtDBPwd_Enter(sender As System.Object, e As System.EventArgs) Handles txtPwd.Enter
+    Private Sub txtPwd_Enter(sender As System.Object, e As System.EventArgs) Handles txtPwd.Enter
         Call Me.SetPwdPasswordChar()
     End Sub
 
-    Private Sub txtDBPwd_Leave(sender As System.Object, e As System.EventArgs) Handles txtPwd.Leave
+    Private Sub txtPwd_Leave(sender As System.Object, e As System.EventArgs) Handles txtPwd.Leave
         Call Me.SetPwdPasswordChar()
     End Sub
     Private Sub txtPwd_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtPwd.KeyPress
