@@ -289,10 +289,10 @@ Public Class Form1
                 _lngCurSize = Me.GetFileSize(fileFullPath)
                 ' GetFileSize returns -1 when the file is missing or its length cannot be read.
                 If _lngCurSize >= 0 Then
-                    Dim intPercent As Double = CDbl(_lngCurSize) / CDbl(_lngInitSize) * 100.0
-                    Debug.Print(intPercent.ToString)
+                    Dim dblPercent As Double = CDbl(_lngCurSize) / CDbl(_lngInitSize) * 100.0
+                    Debug.Print(dblPercent.ToString)
                     ' Set here on the UI thread: the worker may already be done, and ReportProgress then throws.
-                    Me.ProgressBar1.Value = CInt(intPercent)
+                    Me.ProgressBar1.Value = CInt(dblPercent)
                 End If
             Else
                 Exit Do
