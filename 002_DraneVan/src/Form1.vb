@@ -289,7 +289,7 @@ Public Class Form1
                 _lngCurSize = Me.GetFileSize(fileFullPath)
                 ' GetFileSize returns -1 when the file is missing or its length cannot be read.
                 If _lngCurSize >= 0 Then
-                    Dim dblPercent As Double = CDbl(_lngCurSize) / CDbl(_lngInitSize) * 100.0
+                    Dim dblPercent As Double = _lngCurSize / _lngInitSize * 100.0
                     Debug.Print(dblPercent.ToString)
                     ' Set here on the UI thread: the worker may already be done, and ReportProgress then throws.
                     Me.ProgressBar1.Value = CInt(dblPercent)
