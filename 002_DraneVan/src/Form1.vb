@@ -372,12 +372,10 @@ Public Class Form1
 
     Public Function GetFileSize(ByVal strFileFullPath As String) As Long
         Dim myinfo As IO.FileInfo
-        Dim llngFileSize As Long
         If File.Exists(strFileFullPath) Then
             myinfo = My.Computer.FileSystem.GetFileInfo(strFileFullPath)
             Try
-                llngFileSize = myinfo.Length
-                Return llngFileSize
+                Return myinfo.Length
             Catch ex As Exception
                 Return -1
             End Try
