@@ -199,11 +199,11 @@ Public Class Form1
         Dim dt As New Data.DataTable("JetVersion")
         dt.Columns.Add(New Data.DataColumn("ID", GetType(System.Int32)))
         dt.Columns.Add(New Data.DataColumn("JetVersion", GetType(System.String)))
-        dt.Rows.Add(1, "JET-10")
-        dt.Rows.Add(2, "JET-11")
-        dt.Rows.Add(3, "JET-2x")
-        dt.Rows.Add(4, "JET-3x")
-        dt.Rows.Add(5, "JET-4x")
+        dt.Rows.Add(JetFormatEnum.Jet10, "JET-10")
+        dt.Rows.Add(JetFormatEnum.Jet11, "JET-11")
+        dt.Rows.Add(JetFormatEnum.Jet2x, "JET-2x")
+        dt.Rows.Add(JetFormatEnum.Jet3x, "JET-3x")
+        dt.Rows.Add(JetFormatEnum.Jet4x, "JET-4x")
         Return dt
     End Function
     Public Sub CompactDatabase()
