@@ -1,6 +1,6 @@
 Public Class Form1
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReplace.Click
+    Private Sub btnReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReplace.Click
         Try
             ' RunReplace shows its own error messages, so this False may follow one of them.
             If RunReplace() Then
