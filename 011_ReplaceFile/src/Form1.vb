@@ -18,13 +18,13 @@ Public Class Form1
         Dim i As Integer = 0
         Try
             Try
-                txtFileToReplaceFullPath.Text = My.Application.CommandLineArgs(0).ToString
+                txtFileToReplaceFullPath.Text = My.Application.CommandLineArgs(0)
                 i = 1
             Catch EX1 As Exception
                 'do nothing
             End Try
             Try
-                txtReplaceByFileFullPath.Text = My.Application.CommandLineArgs(1).ToString
+                txtReplaceByFileFullPath.Text = My.Application.CommandLineArgs(1)
                 i = 2
             Catch EX2 As Exception
                 'do nothing
@@ -82,7 +82,7 @@ Public Class Form1
             ofDlg.Title = "Zu ersetzende Datei auswählen..."
 
             If ofDlg.ShowDialog = DialogResult.OK Then
-                Me.txtFileToReplaceFullPath.Text = ofDlg.FileName.ToString
+                Me.txtFileToReplaceFullPath.Text = ofDlg.FileName
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -95,7 +95,7 @@ Public Class Form1
             ofDlg.Title = "Neue Datei auswählen..."
 
             If ofDlg.ShowDialog = DialogResult.OK Then
-                Me.txtReplaceByFileFullPath.Text = ofDlg.FileName.ToString
+                Me.txtReplaceByFileFullPath.Text = ofDlg.FileName
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
