@@ -395,22 +395,22 @@ Public Class Form1
 
     Private Sub CheckForNewPatchMe(Optional blnAskBeforeUpd As Boolean = False)
         Dim strApplDirPath As String = String.Empty
-        Dim strPatchMeUDateFileName As String = String.Empty
+        Dim strPatchMeUpdFileName As String = String.Empty
         Dim strReplaceFileExeName As String = String.Empty
         Dim procInfo As New System.Diagnostics.ProcessStartInfo
         Dim proc As New System.Diagnostics.Process()
         Try
             strApplDirPath = My.Application.Info.DirectoryPath
-            strPatchMeUDateFileName = Path.Combine(strApplDirPath, My.Application.Info.AssemblyName & ".upd")
+            strPatchMeUpdFileName = Path.Combine(strApplDirPath, My.Application.Info.AssemblyName & ".upd")
             strReplaceFileExeName = Path.Combine(strApplDirPath, "ReplaceFile.exe")
-            If File.Exists(strPatchMeUDateFileName) Then
+            If File.Exists(strPatchMeUpdFileName) Then
                 If blnAskBeforeUpd Then
                     If MsgBox("Es liegt ein Update für " & My.Application.Info.AssemblyName & " selbst vor." & vbNewLine & "Möchten Sie die neue Version verwenden?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.No Then
                         Exit Sub
                     End If
                 End If
                 procInfo.FileName = strReplaceFileExeName
-                procInfo.Arguments = Chr(34).ToString & Path.Combine(strApplDirPath, My.Application.Info.AssemblyName & ".exe") & Chr(34).ToString & " " & Chr(34).ToString & strPatchMeUDateFileName & Chr(34).ToString & " 1 60"
+                procInfo.Arguments = Chr(34).ToString & Path.Combine(strApplDirPath, My.Application.Info.AssemblyName & ".exe") & Chr(34).ToString & " " & Chr(34).ToString & strPatchMeUpdFileName & Chr(34).ToString & " 1 60"
                 proc.StartInfo = procInfo
                 proc.Start()
                 Application.Exit()
