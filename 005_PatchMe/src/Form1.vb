@@ -410,7 +410,7 @@ Public Class Form1
                     End If
                 End If
                 procInfo.FileName = strReplaceFileExeName
-                procInfo.Arguments = Chr(34).ToString & Path.Combine(strApplDirPath, My.Application.Info.AssemblyName & ".exe") & Chr(34).ToString & " " & Chr(34).ToString & strPatchMeUpdFileName & Chr(34).ToString & " 1 60"
+                procInfo.Arguments = Chr(34) & Path.Combine(strApplDirPath, My.Application.Info.AssemblyName & ".exe") & Chr(34) & " " & Chr(34) & strPatchMeUpdFileName & Chr(34) & " 1 60"
                 proc.StartInfo = procInfo
                 proc.Start()
                 Application.Exit()
