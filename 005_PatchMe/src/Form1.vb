@@ -362,7 +362,7 @@ Public Class Form1
             If strTargetVersion.Length = 0 Then
                 Return strWebAdr & conPatchInfoFileName
             Else
-                Return strWebAdr & strTargetVersion & "/!PatchUpdInfo.xml"
+                Return strWebAdr & strTargetVersion & "/" & conPatchInfoFileName
             End If
         Catch ex As Exception
             MsgBox(ex.Message & vbNewLine & ex.StackTrace)
