@@ -49,7 +49,6 @@ Public Class Form1
         Dim xmlnodCmd As XmlNode
         Dim webClientObj As New WebClient
         Dim webProxyObj As IWebProxy
-        Dim vpnWebProxyObj As WebProxy
         Dim webCredObj As ICredentials
 
         Dim strData As String = String.Empty
