@@ -14,7 +14,6 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim sErrTxt As String = ""
         Dim i As Integer = 0
         Try
             Try
