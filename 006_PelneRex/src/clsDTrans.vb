@@ -739,14 +739,14 @@ Public Class clsDTrans
         ' Loops over every DTransContextDfn row and adds up the per-context results. A failing
         ' context adds -1 instead of aborting, so deletions of 3 and 5 plus one failed context
         ' return 7. The total cannot show that a failure happened.
-        Dim CnnOji As clsDataSQLTools.CnnOpenRetEnum
+        Dim intCnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
         Dim rowDTransContextDfn As System.Data.DataTable
         Dim intRetVal As Integer
         Dim oneTssformatRow As Data.DataRow
 
         '---------------------------------------------------------------------------------
         'Verbindung zur Datenbank herstellen
-        CnnOji = clsDataSQLTools.OpenCnn(cnn)
+        intCnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
         rowDTransContextDfn = clsDataSQLTools.GetDataTableByReader(cnn, "DTransContextDfn")
 
@@ -757,7 +757,7 @@ Public Class clsDTrans
             intRetVal = intRetVal + DeleteDTransValOnNotExistingContextRecords(cnn, CType(oneTssformatRow("ContextID"), PelneRexEnums.clsDTrans.DTransContextEnum), intExtSysID, strMoreCrit, intDBSysID)
         Next oneTssformatRow
 
-        Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, CnnOji)
+        Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, intCnnOpenRet)
 
         Return intRetVal
     End Function
@@ -777,7 +777,7 @@ Public Class clsDTrans
         Dim strSQL_crit As String = ""
         Dim intIntBasDatTypID As clsBasDatTyp.BasDatTypEnum
         Dim strIntFldNameCast As String = ""
-        Dim CnnOji As clsDataSQLTools.CnnOpenRetEnum
+        Dim intCnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
 
         Try
             ' A DBSysEnum parameter set to Nothing holds 0, so 0 means the system is detected from
@@ -789,7 +789,7 @@ Public Class clsDTrans
 
             '-----------------------------------------------------------------------------------------------------------
             'Verbindung zur Datenbank herstellen
-            CnnOji = clsDataSQLTools.OpenCnn(cnn)
+            intCnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
             '-----------------------------------------------------------------------------------------------------------
             With clsDataSQLTools.GetDataTableByReader(cnn, "DTransContextDfn", "ContextID=" & intContextID.ToString("D")).Rows(0)
@@ -907,13 +907,13 @@ Public Class clsDTrans
 
             '-----------------------------------------------------------------------------------------------------------
             'Verbindung zur Datenbank wieder schliessen, wenn sie weder vorher offen war...
-            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, CnnOji)
+            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, intCnnOpenRet)
 
             Return intRetVal
 
         Catch ex As Exception
             Call clsErrHandler.DisplayError(ex)
-            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, CnnOji)
+            Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, intCnnOpenRet)
             Return -1
         End Try
     End Function
