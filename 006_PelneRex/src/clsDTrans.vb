@@ -740,22 +740,22 @@ Public Class clsDTrans
         ' context adds -1 instead of aborting, so deletions of 3 and 5 plus one failed context
         ' return 7. The total cannot show that a failure happened.
         Dim intCnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
-        Dim rowDTransContextDfn As System.Data.DataTable
+        Dim dtDTransContextDfn As System.Data.DataTable
         Dim intRetVal As Integer
-        Dim oneTssformatRow As Data.DataRow
+        Dim oneRow As Data.DataRow
 
         '---------------------------------------------------------------------------------
         'Verbindung zur Datenbank herstellen
         intCnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
-        rowDTransContextDfn = clsDataSQLTools.GetDataTableByReader(cnn, "DTransContextDfn")
+        dtDTransContextDfn = clsDataSQLTools.GetDataTableByReader(cnn, "DTransContextDfn")
 
         intRetVal = 0
-        For Each oneTssformatRow In rowDTransContextDfn.Rows
+        For Each oneRow In dtDTransContextDfn.Rows
             ' ContextID is cast to DTransContextEnum so that VB picks the per-context overload
             ' here. An Integer in that position would match the all-contexts overload instead.
-            intRetVal = intRetVal + DeleteDTransValOnNotExistingContextRecords(cnn, CType(oneTssformatRow("ContextID"), PelneRexEnums.clsDTrans.DTransContextEnum), intExtSysID, strMoreCrit, intDBSysID)
-        Next oneTssformatRow
+            intRetVal = intRetVal + DeleteDTransValOnNotExistingContextRecords(cnn, CType(oneRow("ContextID"), PelneRexEnums.clsDTrans.DTransContextEnum), intExtSysID, strMoreCrit, intDBSysID)
+        Next oneRow
 
         Call clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, intCnnOpenRet)
 
