@@ -242,7 +242,7 @@ Partial Public Class clsDataImport
         Dim r_TblName As String
         Dim dtSndr As DataTable
         Dim nTblSchema As Xml.XmlNode
-        Dim rntr As DTransContextEnum
+        Dim intDTransContextID As DTransContextEnum
 
         Try
 
@@ -252,9 +252,9 @@ Partial Public Class clsDataImport
                 ' Fire Event
                 RaiseEvent PrepareImportTableStart(r_TblName)
 
-                rntr = GetDTransContextIDByTblName(r_TblName)
+                intDTransContextID = GetDTransContextIDByTblName(r_TblName)
                 ' Tables without a positive DTransContextID are not translated.
-                If (CInt(rntr) <= 0) Then
+                If (CInt(intDTransContextID) <= 0) Then
                     Continue For
                 End If
 
@@ -272,7 +272,7 @@ Partial Public Class clsDataImport
                     ' translates gets its context recorded.
                     If (transColMode And TranslateColumnModeEnum.PrimKeyColOnly) = TranslateColumnModeEnum.PrimKeyColOnly Then
                         ' Save the DTransContextID already translated to avoid a rewrite of their raw values in the second loop
-                        _TranslatedDTransContextIDList.Add(rntr)
+                        _TranslatedDTransContextIDList.Add(intDTransContextID)
                     End If
                 End If
             Next
