@@ -565,20 +565,20 @@ Partial Public Class clsDataImport
                                                          ByVal dtExpr As DataTable,
                                                          Optional ByRef intCntErr As Integer = 0) As Integer
 
-        Dim tabUseful As DataTable = Nothing
+        Dim tabExprMem As DataTable = Nothing
         Dim colExprMem As DataColumn = Nothing
         Dim cntApplied As Integer = 0
 
         Try
             For Each rExpr As DataRow In dtExpr.Rows
                 Try
-                    tabUseful = ds.Tables(rExpr(0).ToString)
+                    tabExprMem = ds.Tables(rExpr(0).ToString)
                     ' Tables or columns absent from ds are skipped and not counted.
-                    If tabUseful Is Nothing Then
+                    If tabExprMem Is Nothing Then
                         Continue For
                     End If
 
-                    colExprMem = tabUseful.Columns(rExpr(1).ToString)
+                    colExprMem = tabExprMem.Columns(rExpr(1).ToString)
 
                     If colExprMem Is Nothing Then
                         Continue For
