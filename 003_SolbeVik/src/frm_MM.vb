@@ -396,10 +396,10 @@ Public Class frm_MM
         End If
 
         Try
-            Dim strZubSenderId As Integer
-            Dim strZubSystemId As Integer
-            Dim strZubEmpfaengerId As Integer
-            Dim strZubSystemEmpfaengerId As Integer
+            Dim intSenderExtApplID As Integer
+            Dim intSenderExtSysID As Integer
+            Dim intReceiverExtApplID As Integer
+            Dim intReceiverExtSysID As Integer
             Dim strVersion As String
             Dim strProcessName As String
             Dim strMgmtInfo1 As String
@@ -407,10 +407,10 @@ Public Class frm_MM
 
             ' Empty or non-numeric input, including a cancelled box, makes CInt throw, so the
             ' definition is left unchanged.
-            strZubSenderId = CInt(InputBox("Sender Externe Appl.-ID", , "0"))
-            strZubSystemId = CInt(InputBox("Sender Externe System-ID", , "0"))
-            strZubEmpfaengerId = CInt(InputBox("Empfänger Externe Appl.-ID", , "0"))
-            strZubSystemEmpfaengerId = CInt(InputBox("Empfänger Externe System-ID", , "0"))
+            intSenderExtApplID = CInt(InputBox("Sender Externe Appl.-ID", , "0"))
+            intSenderExtSysID = CInt(InputBox("Sender Externe System-ID", , "0"))
+            intReceiverExtApplID = CInt(InputBox("Empfänger Externe Appl.-ID", , "0"))
+            intReceiverExtSysID = CInt(InputBox("Empfänger Externe System-ID", , "0"))
             ' Version and process name are fixed values, whatever the definition contained before.
             strVersion = "4.31.000"
             strProcessName = "OrderImport"
@@ -418,7 +418,7 @@ Public Class frm_MM
             ' here.
             strMgmtInfo1 = "$EVAL:System.Guid.NewGuid()"
             strMgmtInfo2 = "$EVAL:System.DateTime.Now()"
-            SetExpDfnFileMgmtInfo(strExpDFNFileFullPath, strZubSenderId, strZubSystemId, strZubEmpfaengerId, strZubSystemEmpfaengerId,
+            SetExpDfnFileMgmtInfo(strExpDFNFileFullPath, intSenderExtApplID, intSenderExtSysID, intReceiverExtApplID, intReceiverExtSysID,
                                   strVersion, strProcessName, strMgmtInfo1, strMgmtInfo2, ImportStatEnum.ToBeImported)
 
         Catch ex As Exception
