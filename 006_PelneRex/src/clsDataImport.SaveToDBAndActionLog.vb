@@ -104,7 +104,7 @@ Partial Public Class clsDataImport
                     intDataAction = 0
                     objPrimKeyVal = Nothing
                     strIDValueSndr = ""
-                    enumDTransContextID = 0
+                    enumDTransContextID = DTransContextEnum.None
 
                     ' Rows removed earlier in this run, as children of denied or failed inserts,
                     ' end up here. Reading their Current key further down would throw.
