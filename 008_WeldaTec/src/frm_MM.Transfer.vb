@@ -122,7 +122,7 @@ Partial Public Class frm_MM
                     ' Like with "4.41.*" accepts any 4.41 sub-version. Only the WAESB target gets
                     ' a structure check.
                     If Not (strDBVer Like "4.41.*") Then
-                        Throw New Exception("Die ausgewähle Access-DB hat nicht die passende Struktur-Version 4.41.000!" & vbNewLine & CStr(strDBVer))
+                        Throw New Exception("Die ausgewähle Access-DB hat nicht die passende Struktur-Version 4.41.000!" & vbNewLine & strDBVer)
                     End If
             End Select
 
@@ -269,10 +269,10 @@ Partial Public Class frm_MM
                             Debug.Print(strSourceColName)
                             MsgBox("Die Spalte " & strTableName & "." & strSourceColName & " konnte in der Zieltabelle nicht gefunden werden." & vbNewLine & "Die Spalte wird ausgelassen, was zu einem unvollständigem Datentransfehr führt.", MsgBoxStyle.Critical)
                         Else
-                            If Not (String.Equals(strSourceColName, CStr(destCol.ColumnName))) Then
+                            If Not (String.Equals(strSourceColName, destCol.ColumnName)) Then
                                 Debug.Print(strSourceColName)
                             End If
-                            Dim colmap As New SqlBulkCopyColumnMapping(strSourceColName, CStr(destCol.ColumnName))
+                            Dim colmap As New SqlBulkCopyColumnMapping(strSourceColName, destCol.ColumnName)
                             bulkCopy.ColumnMappings.Add(colmap)
                         End If
                     Next
