@@ -579,8 +579,7 @@ Partial Public Class frm_MM
             Return True
 
         Catch ex As Exception
-            Dim _ex As Exception = ex
-            clsErrHandler.DisplayError(_ex, "", clsErrHandler.ExHandlingModeEnum.ErrHILAndContinue, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ErrHILAndContinue, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
 
         Finally
