@@ -481,7 +481,7 @@ Partial Public Class frm_MM
         cnoSqlSrvStateEnum = OpenCnn(cnnSql)
         cnoOleStateEnum = OpenCnn(cnnAcc)
 
-        Dim objCultureEnUS As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+        Dim objCultureInvariant As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
 
         Try
 
@@ -549,7 +549,7 @@ Partial Public Class frm_MM
 
                     ' The key is converted to the Access column type with the invariant culture,
                     ' so the parameter type is the same for the SQL lookup and the Access update.
-                    Dim accPKValue = Convert.ChangeType(drAccTbl(strPKColName), AccPKDatatype, objCultureEnUS)
+                    Dim accPKValue = Convert.ChangeType(drAccTbl(strPKColName), AccPKDatatype, objCultureInvariant)
                     cmdSql.CommandText = "IF EXISTS (SELECT * FROM " & strTableName & " WHERE " & strPKColName & "=@PKValue)" & vbNewLine & _
                                                   "    SELECT 1" & vbNewLine & _
                                                   "ELSE" & vbNewLine & _
