@@ -37,7 +37,6 @@ Partial Public Class frm_MM
 
         Dim strAccDBFullPath As String = txtAccDBFullPath.Text
         Dim strAccDBPassword As String = txtAccDBPassword.Text
-        Dim strAccDBLoginName As String = ""
         ' Both values are parsed before the Try block, so non-numeric combo text throws a
         ' FormatException to the caller without the error box.
         Dim intSqlBulkCopyBatchSize As Integer = Integer.Parse(cboBlkCpyBatchSize.Text)
@@ -45,7 +44,6 @@ Partial Public Class frm_MM
 
         Dim cnnAcc As New System.Data.OleDb.OleDbConnection
         Dim strAccConn As String = ""
-        Dim strSql As String = ""
 
         Dim sqlComm As New System.Data.SqlClient.SqlCommand
         Dim oleComm As New System.Data.OleDb.OleDbCommand
