@@ -328,10 +328,10 @@ Partial Public Class frm_MM
 
 
                 sqlComm.CommandText = "SELECT COUNT(*) AS RecCnt FROM dbo." & strTableName
-                Dim intRecCntSql1 As Integer = CInt(sqlComm.ExecuteScalar())
-                drSql("RecCntSql") = intRecCntSql1
+                Dim intRecCntSqlAfter As Integer = CInt(sqlComm.ExecuteScalar())
+                drSql("RecCntSql") = intRecCntSqlAfter
 
-                intSumRecCntSql += intRecCntSql1
+                intSumRecCntSql += intRecCntSqlAfter
                 pgbTables.Value = intTblCnt
                 pgbTables.Update()
                 pgbRecords.Value = pgbRecords.Maximum
