@@ -51,14 +51,14 @@ Partial Public Class frm_MM
     Protected Overrides Sub OnLoad(e As EventArgs)
         Me.Text = My.Application.Info.Title + " " + My.Application.Info.Version.ToString
 
-        Dim strListSts As String = ""
+        Dim strSqlSrvNames As String = ""
 
-        strListSts = My.Settings.SqlSrvName
+        strSqlSrvNames = My.Settings.SqlSrvName
         ' The setting holds several server names separated by ";". An empty setting still yields
         ' one empty entry.
-        Dim lst_strListSts() As String = strListSts.Split(";"c)
-        For Each sts As String In lst_strListSts
-            cboSqlSrvName.Items.Add(sts.Trim)
+        Dim arrSqlSrvNames() As String = strSqlSrvNames.Split(";"c)
+        For Each strSqlSrvName As String In arrSqlSrvNames
+            cboSqlSrvName.Items.Add(strSqlSrvName.Trim)
         Next
 
         txtAccDBFullPath.Text = My.Settings.AccessDBFullPath
