@@ -69,8 +69,8 @@ Partial Public Class frm_MM
         cboBlkCpyTimeout.Text = My.Settings.BlkCpyTimeout
 
         ' The database choices are the member names of WAEDBNameEnum, in enum order.
-        For Each tmpObj As WAEDBNameEnum In [Enum].GetValues(WAEDBNameEnum.WAESB.GetType)
-            cboSqlSrvDatabase.Items.Add(tmpObj.ToString)
+        For Each DBName As WAEDBNameEnum In [Enum].GetValues(WAEDBNameEnum.WAESB.GetType)
+            cboSqlSrvDatabase.Items.Add(DBName.ToString)
         Next
 
         ToolTip1.SetToolTip(btnCreateSBUsrLogInList, "Es wird eine CSV-Datei erzeugt, die dann dazu verwendet werden kann, um in einer Aktion eine Liste von SQL-Server-Logins (SQL-Server-Auth.) zu erzeugen. Es wird ein init. Passwort generiert.")
