@@ -366,7 +366,7 @@ Partial Public Class frm_MM
             ' The day count is forced negative so AddDays moves back in time. For example, 180
             ' becomes -180, giving today minus 180 days. A value of 0 has already ended the method
             ' without a list.
-            letzterSBStartFilter = CInt(Math.Abs(letzterSBStartFilter) * -1)
+            letzterSBStartFilter = Math.Abs(letzterSBStartFilter) * -1
 
             Dim resOpen As clsDataSQLTools.CnnOpenRetEnum
 
