@@ -378,7 +378,6 @@ Partial Public Class frm_MM
             ' before the query.
             Me.cnnSql.ChangeDatabase(frm_MM.WAEDBNameEnum.WAESB.ToString)
             Dim cmdSql As SqlCommand = Me.cnnSql.CreateCommand
-            Dim sqlSrvMgmt As New clsSqlSrvMgmt
 
 
             ' The '00-00-00' constant only creates the Password column. Every row except a skipped
