@@ -183,12 +183,12 @@ Partial Public Class frm_MM
             ' Sorting by ID lists the "all" entry first.
             dtResult.DefaultView.Sort = dtResult.Columns(0).ColumnName
 
-            Dim selectedRow As Integer = CInt(clsToolsDiv.GetValueFromDialog(dtResult,
+            Dim selectedID As Integer = CInt(clsToolsDiv.GetValueFromDialog(dtResult,
                                                "Welche Datenbank(en) möchten Sie anlegen?", "Datenbanken anlegen",
                                                "0", 0, "0", False, -1, dtResult.Columns(0).ColumnName,
                                                clsEnums.ShowFormMode.SelectListWithBtns2))
             ' -1 is the value the dialog is given for no selection, so the run ends.
-            If selectedRow = -1 Then Exit Sub
+            If selectedID = -1 Then Exit Sub
 
 
             Dim DBNameCur As String = ""
@@ -197,12 +197,12 @@ Partial Public Class frm_MM
 
             ' 0 runs every enum value in declaration order. Any other ID is cast straight to the
             ' enum, so the table IDs must be the enum values.
-            If selectedRow = 0 Then
+            If selectedID = 0 Then
                 For Each DBEnumCur In [Enum].GetValues(GetType(WAEDBNameEnum))
                     ArrAllDBs.Add(DBEnumCur)
                 Next
             Else
-                ArrAllDBs.Add(CType(selectedRow, WAEDBNameEnum))
+                ArrAllDBs.Add(CType(selectedID, WAEDBNameEnum))
             End If
 
             For Each DBEnumCur In ArrAllDBs
