@@ -30,7 +30,7 @@ Public Class clsAccessPrepare
     Private Function GetDBTableColumnsSchema(cnn As OleDbConnection, strCrit As String) As DataTable
 
         ' CloseCnnIfOpenedBefore in Finally receives this value on every exit, including errors.
-        Dim blnWithClosing As clsDataSQLTools.CnnOpenRetEnum = clsDataSQLTools.OpenCnn(cnn)
+        Dim cnnOpenRet As clsDataSQLTools.CnnOpenRetEnum = clsDataSQLTools.OpenCnn(cnn)
 
         Try
             Dim dtSchemaA As DataTable = cnn.GetSchema("COLUMNS")
@@ -66,7 +66,7 @@ Public Class clsAccessPrepare
             GetDBTableColumnsSchema = Nothing
 
         Finally
-            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, blnWithClosing)
+            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, cnnOpenRet)
         End Try
 
     End Function
@@ -96,13 +96,13 @@ Public Class clsAccessPrepare
 
         ' Returns "Table: Column" for each NOT NULL column that still holds NULLs. Returns Nothing
         ' on error, including when no column qualifies, so callers must allow for Nothing.
-        Dim blnWithClosing As clsDataSQLTools.CnnOpenRetEnum
+        Dim cnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
         Dim cmd As OleDbCommand = CType(cnn.CreateCommand, OleDbCommand)
         Dim lstAff As New List(Of String)
 
         Try
             Dim lstNotUsed As New List(Of String)
-            blnWithClosing = clsDataSQLTools.OpenCnn(cnn)
+            cnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
             '// get non-boolean columns ,,not null''..
             '// DataType-Enum: '129=VARCHAR, 3=INTEGER, 11=BOOLEAN, 135=SMALLDATETIME
@@ -152,7 +152,7 @@ Public Class clsAccessPrepare
             CheckNotNullColumns = Nothing
 
         Finally
-            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, blnWithClosing)
+            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, cnnOpenRet)
         End Try
 
     End Function
@@ -177,14 +177,14 @@ Public Class clsAccessPrepare
 
         ' Sets text columns to NULL where they equal '' or ' ', and lists the columns it changed.
         ' On error it returns Nothing. Updates already run on earlier columns stay applied.
-        Dim blnWithClosing As clsDataSQLTools.CnnOpenRetEnum
+        Dim cnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
         Dim lngRecs As Integer
         Dim cmd As OleDbCommand = CType(cnn.CreateCommand, OleDbCommand)
         Dim lstAff As New List(Of String)
 
         Try
             Dim lstNotUsed As New List(Of String)
-            blnWithClosing = clsDataSQLTools.OpenCnn(cnn)
+            cnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
             '// get nullable text columns
             Dim dtSchmaA As DataTable = GetDBTableColumnsSchema(CType(cnn, OleDbConnection), "DATA_TYPE=130 AND IS_NULLABLE=TRUE AND NOT TABLE_NAME LIKE 'MSys%'")
@@ -235,7 +235,7 @@ Public Class clsAccessPrepare
             CleanTextColumnsWhiteSpaceToDBNull = Nothing
 
         Finally
-            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, blnWithClosing)
+            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, cnnOpenRet)
         End Try
 
     End Function
@@ -246,13 +246,13 @@ Public Class clsAccessPrepare
     ''' </summary>
     Public Sub CleanSBMainDBTempData(cnn As DbConnection)
 
-        Dim blnWithClosing As clsDataSQLTools.CnnOpenRetEnum
+        Dim cnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
         Dim cmd As OleDbCommand = CType(cnn.CreateCommand, OleDbCommand)
         Dim strSQL As String = ""
 
         Try
 
-            blnWithClosing = clsDataSQLTools.OpenCnn(cnn)
+            cnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
             '// delete entries in tables
             strSQL = "DELETE FROM ApplReports;
@@ -277,7 +277,7 @@ Public Class clsAccessPrepare
         Catch ex As Exception
             clsErrHandler.DisplayError(ex)
         Finally
-            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, blnWithClosing)
+            clsDataSQLTools.CloseCnnIfOpenedBefore(cnn, cnnOpenRet)
         End Try
 
     End Sub
