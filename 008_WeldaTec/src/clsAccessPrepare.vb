@@ -127,16 +127,16 @@ Public Class clsAccessPrepare
                 ' The loop does not run when the count is zero, so there is no division by zero.
                 RaiseEvent CheckNotNullColumnsStarted("Check NOT NULL Columns ....  " & strTblName & "." & strColName, CDbl(rowIdx / maxRowIdx))
 
-                Dim InteMatchRecord As Integer = 0
+                Dim intMatchRecords As Integer = 0
 
                 strCheckNotNullColumnsSQL = "SELECT COUNT(*) AS X FROM [" & strTblName & "] WHERE " & strFld
 
                 Debug.Print(strCheckNotNullColumnsSQL)
 
                 cmd.CommandText = strCheckNotNullColumnsSQL
-                InteMatchRecord = CInt(cmd.ExecuteScalar())
+                intMatchRecords = CInt(cmd.ExecuteScalar())
 
-                If InteMatchRecord > 0 Then
+                If intMatchRecords > 0 Then
                     Dim str As String = strTblName & ": " & strColName
                     ' The text is built from table and column, so a repeat is added only once.
                     If Not lstAff.Contains(str) Then lstAff.Add(str)
@@ -206,23 +206,23 @@ Public Class clsAccessPrepare
 
                 RaiseEvent ClearTextColumnNullStringsStarted("Clear NULL-Strings ....  " & strTblName & "." & strColName, CDbl(rowIdx / maxRowIdx))
 
-                Dim InteMatchRecord As Integer = 0
+                Dim intMatchRecords As Integer = 0
 
                 strCleanTextColumnsWhiteSpaceToDBNullSQL = "SELECT COUNT(*) AS X FROM [" & strTblName & "] WHERE " & strFld
 
                 Debug.Print(strCleanTextColumnsWhiteSpaceToDBNullSQL)
 
                 cmd.CommandText = strCleanTextColumnsWhiteSpaceToDBNullSQL
-                InteMatchRecord = CInt(cmd.ExecuteScalar())
+                intMatchRecords = CInt(cmd.ExecuteScalar())
 
                 ' The UPDATE runs only on columns where the count found matches.
-                If InteMatchRecord > 0 Then
+                If intMatchRecords > 0 Then
                     strCleanTextColumnsWhiteSpaceToDBNullSQL = "UPDATE [" & strTblName & "] SET [" & strColName _
                         & "]=NULL WHERE " & strFld
                     cmd.CommandText = strCleanTextColumnsWhiteSpaceToDBNullSQL
-                    InteMatchRecord = cmd.ExecuteNonQuery
-                    lngRecs += InteMatchRecord
-                    lstAff.Add(strTblName & ": " & strColName & "  (" & InteMatchRecord.ToString & ")")
+                    intMatchRecords = cmd.ExecuteNonQuery
+                    lngRecs += intMatchRecords
+                    lstAff.Add(strTblName & ": " & strColName & "  (" & intMatchRecords.ToString & ")")
                 End If
 
             Next
