@@ -178,7 +178,7 @@ Public Class clsAccessPrepare
         ' Sets text columns to NULL where they equal '' or ' ', and lists the columns it changed.
         ' On error it returns Nothing. Updates already run on earlier columns stay applied.
         Dim cnnOpenRet As clsDataSQLTools.CnnOpenRetEnum
-        Dim lngRecs As Integer
+        Dim intRecs As Integer
         Dim cmd As OleDbCommand = CType(cnn.CreateCommand, OleDbCommand)
         Dim lstAff As New List(Of String)
 
@@ -221,7 +221,7 @@ Public Class clsAccessPrepare
                         & "]=NULL WHERE " & strFld
                     cmd.CommandText = strCleanTextColumnsWhiteSpaceToDBNullSQL
                     intMatchRecords = cmd.ExecuteNonQuery
-                    lngRecs += intMatchRecords
+                    intRecs += intMatchRecords
                     lstAff.Add(strTblName & ": " & strColName & "  (" & intMatchRecords.ToString & ")")
                 End If
 
