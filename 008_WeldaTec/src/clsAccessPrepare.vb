@@ -101,7 +101,6 @@ Public Class clsAccessPrepare
         Dim lstAff As New List(Of String)
 
         Try
-            Dim lstNotUsed As New List(Of String)
             cnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
             '// get non-boolean columns ,,not null''..
@@ -183,7 +182,6 @@ Public Class clsAccessPrepare
         Dim lstAff As New List(Of String)
 
         Try
-            Dim lstNotUsed As New List(Of String)
             cnnOpenRet = clsDataSQLTools.OpenCnn(cnn)
 
             '// get nullable text columns
