@@ -124,7 +124,7 @@ Public Class clsAccessPrepare
 
                 ' The percent is a fraction, not 0-100. For example, column 3 of 12 gives 0.25.
                 ' The loop does not run when the count is zero, so there is no division by zero.
-                RaiseEvent CheckNotNullColumnsStarted("Check NOT NULL Columns ....  " & strTblName & "." & strColName, CDbl(rowIdx / maxRowIdx))
+                RaiseEvent CheckNotNullColumnsStarted("Check NOT NULL Columns ....  " & strTblName & "." & strColName, rowIdx / maxRowIdx)
 
                 Dim intMatchRecords As Integer = 0
 
@@ -202,7 +202,7 @@ Public Class clsAccessPrepare
 
                 Application.DoEvents()
 
-                RaiseEvent ClearTextColumnNullStringsStarted("Clear NULL-Strings ....  " & strTblName & "." & strColName, CDbl(rowIdx / maxRowIdx))
+                RaiseEvent ClearTextColumnNullStringsStarted("Clear NULL-Strings ....  " & strTblName & "." & strColName, rowIdx / maxRowIdx)
 
                 Dim intMatchRecords As Integer = 0
 
