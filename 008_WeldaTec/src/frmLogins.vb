@@ -61,9 +61,8 @@ Public Class frmLogins
     Public Sub CreateLoginsForActiveSBUsr()
         Dim strSQL As String = ""
         Dim strPwd As String = ""
-        Dim cnnSql = New SqlConnection
         _MainForm.CreateSqlCnn(True)
-        cnnSql = _MainForm.cnnSql
+        Dim cnnSql As SqlConnection = _MainForm.cnnSql
         cnnSql.Open()
         Try
         cnnSql.ChangeDatabase("WAESB")
@@ -233,9 +232,8 @@ Public Class frmLogins
 
     Private Sub btnShowActiveSBUsrList_Click(sender As Object, e As EventArgs) Handles btnShowActiveSBUsrList.Click
         Dim strSQL As String = ""
-        Dim cnnSql = New SqlConnection
         _MainForm.CreateSqlCnn(True)
-        cnnSql = _MainForm.cnnSql
+        Dim cnnSql As SqlConnection = _MainForm.cnnSql
         cnnSql.Open()
         cnnSql.ChangeDatabase("WAESB")
         strSQL = "SELECT UsrID, UsrShort, UsrName FROM Usr 
@@ -262,9 +260,8 @@ Public Class frmLogins
         End If
 
 
-        Dim cnnSql = New SqlConnection
         _MainForm.CreateSqlCnn(True)
-        cnnSql = _MainForm.cnnSql
+        Dim cnnSql As SqlConnection = _MainForm.cnnSql
         Dim DBNameList As List(Of String) = GetDatabaseNameList()
         Dim intErrCnt As Integer
         Dim strErrInfo As String = ""
@@ -291,9 +288,8 @@ Public Class frmLogins
         End If
 
 
-        Dim cnnSql = New SqlConnection
         _MainForm.CreateSqlCnn(True)
-        cnnSql = _MainForm.cnnSql
+        Dim cnnSql As SqlConnection = _MainForm.cnnSql
         Dim DBNameList As List(Of String) = GetDatabaseNameList()
         Dim intErrCnt As Integer
         Dim strErrInfo As String = ""
@@ -309,9 +305,8 @@ Public Class frmLogins
 
     Private Sub btnShowSqlSrvLogins_Click(sender As Object, e As EventArgs) Handles btnShowSqlSrvLogins.Click
         Dim strSQL As String = ""
-        Dim cnnSql = New SqlConnection
         _MainForm.CreateSqlCnn(True)
-        cnnSql = _MainForm.cnnSql
+        Dim cnnSql As SqlConnection = _MainForm.cnnSql
         Dim IXLAROSqlSvrMgmt = New clsSqlSrvMgmt
 
         Dim tblLoginList As DataTable = IXLAROSqlSvrMgmt.GetLoginList(cnnSql)
