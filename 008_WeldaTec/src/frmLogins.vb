@@ -120,10 +120,9 @@ Public Class frmLogins
             ' counts.
             For Each DBName As String In DBNameList
                 cnnSql.ChangeDatabase(DBName)
-                Dim strLoginName As String = strUsrShort
-                blnLoginChk = IXLAROSqlSvrMgmt.CreateDataBaseUser(cnnSql, DBName, strUsrShort, strLoginName, conSchemaName)
+                blnLoginChk = IXLAROSqlSvrMgmt.CreateDataBaseUser(cnnSql, DBName, strUsrShort, strUsrShort, conSchemaName)
                 If blnLoginChk Then
-                    Dim blnDBSchemaChk As Boolean = IXLAROSqlSvrMgmt.GrantDataBaseSchemaPermission(cnnSql, DBName, conSchemaName, strLoginName,
+                    Dim blnDBSchemaChk As Boolean = IXLAROSqlSvrMgmt.GrantDataBaseSchemaPermission(cnnSql, DBName, conSchemaName, strUsrShort,
                                                                                 True, True, True, True,
                                                                                 True, True)
                 End If
@@ -182,16 +181,15 @@ Public Class frmLogins
             For Each DBName As String In DBNameList
                 cnn.ChangeDatabase(DBName)
                 ' The database user gets the same name as the login.
-                Dim strLoginName1 As String = strLoginName
-                Dim blnCreateDbUser = IXLAROSqlSvrMgmt.CreateDataBaseUser(cnn, DBName, strLoginName, strLoginName1, conSchemaName)
+                Dim blnCreateDbUser = IXLAROSqlSvrMgmt.CreateDataBaseUser(cnn, DBName, strLoginName, strLoginName, conSchemaName)
                 If blnCreateDbUser Then
-                    Dim blnDBSchemaChk = IXLAROSqlSvrMgmt.GrantDataBaseSchemaPermission(cnn, DBName, conSchemaName, strLoginName1,
+                    Dim blnDBSchemaChk = IXLAROSqlSvrMgmt.GrantDataBaseSchemaPermission(cnn, DBName, conSchemaName, strLoginName,
                                                                                     True, True, True, True,
                                                                                     True, True)
-                    If Not blnDBSchemaChk Then intErrCnt += 1 : strErrInfo &= "Fehler beim Setzen der Berechtigungen auf das Schema dbo des Database-Users " & strLoginName1 & " für DB = " & DBName & "." & vbNewLine
+                    If Not blnDBSchemaChk Then intErrCnt += 1 : strErrInfo &= "Fehler beim Setzen der Berechtigungen auf das Schema dbo des Database-Users " & strLoginName & " für DB = " & DBName & "." & vbNewLine
                 Else
                     intErrCnt += 1
-                    strErrInfo &= "Fehler beim Anlegen des Database-Users " & strLoginName1 & " für DB = " & DBName & "." & vbNewLine
+                    strErrInfo &= "Fehler beim Anlegen des Database-Users " & strLoginName & " für DB = " & DBName & "." & vbNewLine
                 End If
             Next
         Catch ex As Exception
