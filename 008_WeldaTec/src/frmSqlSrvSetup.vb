@@ -554,7 +554,7 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
         ' which changes nothing.
         Dim userInput = InputBox("Syntax:  Domäne\UserName", "Benutzer hinzufügen...", userName & "\")
         If Not String.IsNullOrEmpty(userInput) Then
-            Me.txtSQLSYSADMINACCOUNTS.Text = CStr(Me.txtSQLSYSADMINACCOUNTS.Text & ";" & userInput).Trim(";"c)
+            Me.txtSQLSYSADMINACCOUNTS.Text = (Me.txtSQLSYSADMINACCOUNTS.Text & ";" & userInput).Trim(";"c)
         End If
     End Sub
 
