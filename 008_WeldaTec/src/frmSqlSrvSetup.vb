@@ -416,7 +416,6 @@ ggf. Firewall-Regel erstellen, wenn Zugriff von anderen Client-Frontends nötig.
     End Function
     Private Function LoadIniFileAsText(ByVal strIniFullPath As String) As String
         Try
-            Dim blnExists As Boolean = False
             Dim strRet As String = ""
 
             If Not File.Exists(strIniFullPath) Then
