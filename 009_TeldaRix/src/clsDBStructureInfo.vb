@@ -136,7 +136,7 @@ Public Class clsDBStructureInfo
             End Select
         Catch ex As Exception
             ' Errors are displayed, not rethrown, and callers get Nothing and must check for it.
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
 
@@ -179,7 +179,7 @@ Public Class clsDBStructureInfo
                 Return 0
             End If
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return -1
         End Try
 
@@ -215,7 +215,7 @@ Public Class clsDBStructureInfo
 
             Return tmpRelationList
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
 
@@ -266,7 +266,7 @@ Public Class clsDBStructureInfo
             End If
 
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
 
@@ -482,7 +482,7 @@ Public Class clsDBStructureInfo
 
             Return DBRelationsInfoTable
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
 
@@ -527,7 +527,7 @@ Public Class clsDBStructureInfo
 
 
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
 
@@ -579,7 +579,7 @@ Public Class clsDBStructureInfo
             Return tmpList
 
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
 
@@ -616,7 +616,7 @@ Public Class clsDBStructureInfo
 
             Return tmpList
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
 
@@ -665,7 +665,7 @@ Public Class clsDBStructureInfo
             Return CType(-1, Rule)
 
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return CType(-1, Rule)
         End Try
 
@@ -692,7 +692,7 @@ Public Class clsDBStructureInfo
             Return DBTblList
 
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -835,7 +835,7 @@ Public Class clsDBStructureInfo
             End If
 
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             ' Nothing converts to False, so an error looks the same as "no relation found".
             Return Nothing
         End Try
@@ -904,7 +904,7 @@ Public Class clsDBStructureInfo
 
             Return ResultTbl
         Catch ex As Exception
-            DisplayError(ex, "", CType(1, ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            DisplayError(ex, "", ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         Finally
             CloseCnnIfOpenedBefore(cnn, retOpenCnn, False)

@@ -117,7 +117,7 @@ Partial Public Class clsDataSQLTools
                 Return CnnOpenRetEnum.Opened
             End If
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return CnnOpenRetEnum.ErrorOccured
         End Try
     End Function
@@ -141,7 +141,7 @@ Partial Public Class clsDataSQLTools
             End If
             Return True
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -175,7 +175,7 @@ Partial Public Class clsDataSQLTools
             End If
             Return True
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -213,7 +213,7 @@ Partial Public Class clsDataSQLTools
                 Case Else : Return DBSysEnum.NotImplemented
             End Select
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return DBSysEnum.NotDefined
         End Try
     End Function
@@ -304,7 +304,7 @@ Partial Public Class clsDataSQLTools
                 Case Else : MsgBox("unbekanntes DB-System") : Throw New Exception("Connection-String für unbekanntes DB-System noch nicht implementiert!")
             End Select
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             ' "$ERROR$" is the only failure signal this method gives. Callers have to compare
             ' against it.
             strRet = "$ERROR$"
@@ -386,7 +386,7 @@ Partial Public Class clsDataSQLTools
             Return RetCnn
         Catch ex As Exception
             If RetCnn IsNot Nothing Then RetCnn.Close()
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Show, clsEnums.OkProtectionLevelEnum.NoProtection, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
