@@ -36,7 +36,7 @@ Public Class clsDBStructureInfo
             Dim tmpRelationsTbl As New DataTable
             Dim ResultTbl As DataTable  'Find the related tbls
             Dim sbResultDataReader As SqlClient.SqlDataReader
-            Dim cndcmd As SqlClient.SqlCommand
+            Dim cmd As SqlClient.SqlCommand
             Dim SQL As String = ""
             Dim cnnOleDb As OleDb.OleDbConnection
             Dim sqlCnn As SqlClient.SqlConnection
@@ -120,10 +120,10 @@ Public Class clsDBStructureInfo
                           "sys.foreign_key_columns AS fc ON f.object_id = fc.constraint_object_id"
 
                     sqlCnn = DirectCast(cnn, SqlClient.SqlConnection)
-                    cndcmd = sqlCnn.CreateCommand
-                    cndcmd.CommandText = SQL
+                    cmd = sqlCnn.CreateCommand
+                    cmd.CommandText = SQL
                     objCnnOpenRet = OpenCnn(sqlCnn)
-                    sbResultDataReader = cndcmd.ExecuteReader
+                    sbResultDataReader = cmd.ExecuteReader
                     tmpRelationsTbl.Load(sbResultDataReader)
                     CloseCnnIfOpenedBefore(sqlCnn, objCnnOpenRet, False)
                     ' The criteria filter the loaded rows, as for Access; the PK table name is one of them here.
@@ -740,15 +740,15 @@ Public Class clsDBStructureInfo
                 End If
 
             ElseIf cnnType = GetType(SqlClient.SqlConnection) Then
-                Dim cndcmd As SqlClient.SqlCommand
-                cndcmd = cnn.CreateCommand
-                cndcmd.CommandType = CommandType.StoredProcedure
-                cndcmd.CommandText = "sp_pkeys"
-                cndcmd.Parameters.Add(New SqlClient.SqlParameter("@table_name", strTblName))
+                Dim cmd As SqlClient.SqlCommand
+                cmd = cnn.CreateCommand
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "sp_pkeys"
+                cmd.Parameters.Add(New SqlClient.SqlParameter("@table_name", strTblName))
                 If String.IsNullOrEmpty(strDBSchemaName) Then strDBSchemaName = "dbo"
-                cndcmd.Parameters.Add(New SqlParameter("@table_owner", strDBSchemaName))
-                If Not String.IsNullOrEmpty(strDBName) Then cndcmd.Parameters.Add(New SqlParameter("@table_qualifier", strDBName))
-                sdClient = cndcmd.ExecuteReader()
+                cmd.Parameters.Add(New SqlParameter("@table_owner", strDBSchemaName))
+                If Not String.IsNullOrEmpty(strDBName) Then cmd.Parameters.Add(New SqlParameter("@table_qualifier", strDBName))
+                sdClient = cmd.ExecuteReader()
 
                 If sdClient.HasRows = False Then
                     ' Returning inside the Try still runs Finally, which closes the reader and the
