@@ -340,7 +340,7 @@ Partial Public Class clsDataSQLTools
         Dim cmd As DbCommand
         Dim intCnnOpenRet As CnnOpenRetEnum
         ' Das muss der Name im DataSet sein (Klasse DataTable)
-        Dim expo As New DataTable(strTblName)
+        Dim dtRet As New DataTable(strTblName)
         Dim strSQL As String = ""
 
         Try
@@ -365,10 +365,10 @@ Partial Public Class clsDataSQLTools
             rdr = cmd.ExecuteReader
             ' Load builds the columns from the reader, so a missing key value gives an empty table
             ' with columns rather than Nothing. Nothing means an error.
-            expo.Load(rdr)
+            dtRet.Load(rdr)
             rdr.Close()
 
-            Return expo
+            Return dtRet
         Catch ex As Exception
             clsErrHandler.DisplayError(ex, , clsErrHandler.ExHandlingModeEnum.DisplayErr)
             Return Nothing
