@@ -467,7 +467,7 @@ Public Class clsDBStructureInfo
                     ' Primary keys are looked up in schema dbo; the OLE DB branch ignores the
                     ' schema.
                     Dim tmpPrimKeyFldNames As List(Of String) = GetDBTablePrimKeyColumnNames(cnn, CurrTblName, "dbo", "")
-                    Dim tmpPrimKeyFldList As String = clsString.ListToValueListString((tmpPrimKeyFldNames), ";", "", "")
+                    Dim tmpPrimKeyFldList As String = clsString.ListToValueListString(tmpPrimKeyFldNames, ";", "", "")
                     dtrPkc.Item("PrimKeyCol") = tmpPrimKeyFldList
                 Next
 
