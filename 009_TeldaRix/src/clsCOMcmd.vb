@@ -248,15 +248,15 @@ Public Class clsCOMcmd
     ''' <param name="objValue">Value of parameter</param>
     <ComVisible(True)>
     Sub SetParameterValue(strParameterName As String, objValue As Object)
-        Dim SetCommandParameterValue As SqlClient.SqlParameter = Nothing
+        Dim prm As SqlClient.SqlParameter = Nothing
         Try
-            SetCommandParameterValue = Cmd.Parameters(strParameterName)
+            prm = Cmd.Parameters(strParameterName)
         Catch
-            SetCommandParameterValue = Nothing
+            prm = Nothing
         End Try
 
-        If SetCommandParameterValue IsNot Nothing Then
-            SetCommandParameterValue.Value = objValue
+        If prm IsNot Nothing Then
+            prm.Value = objValue
         Else
             CmdSqlClient.Parameters.AddWithValue(strParameterName, objValue)
         End If
@@ -286,15 +286,15 @@ Public Class clsCOMcmd
     ''' <param name="strParameterName">Name of the parameter</param>
     <ComVisible(True)>
     Sub RemoveParameter(strParameterName As String)
-        Dim SetCommandParameterValue As DbParameter = Nothing
+        Dim prm As DbParameter = Nothing
         Try
-            SetCommandParameterValue = Cmd.Parameters(strParameterName)
+            prm = Cmd.Parameters(strParameterName)
         Catch
-            SetCommandParameterValue = Nothing
+            prm = Nothing
         End Try
 
-        If SetCommandParameterValue IsNot Nothing Then
-            Cmd.Parameters.Remove(SetCommandParameterValue)
+        If prm IsNot Nothing Then
+            Cmd.Parameters.Remove(prm)
         End If
     End Sub
 
