@@ -5,7 +5,6 @@ Imports System.Security.Cryptography
 Imports System.Data.Common
 Imports System.Runtime.InteropServices
 
-Imports TeldaRix.clsStringTools
 
 
 #Disable Warning BC42105 ' Function-Value wird von keinem Pfad zurückgegeben.

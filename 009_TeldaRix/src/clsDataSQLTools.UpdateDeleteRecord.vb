@@ -6,7 +6,6 @@ Imports System.Data.SqlClient
 Imports System.Text
 Imports System.Transactions
 Imports TeldaRix.clsEnums
-Imports TeldaRix.clsSharedTools
 
 Partial Public Class clsDataSQLTools
 
