@@ -8,7 +8,6 @@ Imports System.Runtime.InteropServices
 
 
 #Disable Warning BC42105 ' Function-Value wird von keinem Pfad zurückgegeben.
-#Disable Warning BC42105 ' Function-Value wird von keinem Pfad zurückgegeben.
 
 Partial Public Class clsDataSQLTools
 
