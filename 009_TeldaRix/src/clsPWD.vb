@@ -27,7 +27,7 @@ Public Class clsPWD
     Public Shared Function CheckPasswordCompexityRule(ByVal strPwd2Check As String, ByVal strRuleExpr As String, Optional ByRef strRetInfoMsg As String = "", Optional ByRef intRetViolationCnt As Integer = 0) As Boolean
         Try
 
-            Dim reggs As String
+            Dim strPattern As String
             Dim rm As MatchCollection = Nothing
             Dim MinimumLength, MinimumNumberOfDigits, MinimumNumberOfUppercaseCharacters, MinimumNumberOfNonAlphanumCharacters As Integer
             Dim MinimumNumberOfLowercaseCharacters As Boolean = False
@@ -60,8 +60,8 @@ Public Class clsPWD
 
 
             ' Kontrolle: Mindestanzahl Ziffern. [0-9]
-            reggs = "(\d)"
-            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, reggs)
+            strPattern = "(\d)"
+            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, strPattern)
             If rm.Count < MinimumNumberOfDigits Then
                 strRetInfoMsg = strRetInfoMsg & "Minimum " & MinimumNumberOfDigits.ToString & " Ziffern [0-9]" & vbCrLf
                 intRetViolationCnt += 1
@@ -69,8 +69,8 @@ Public Class clsPWD
 
 
             ' Kontrolle: Mindestanzahl Buchstaben.
-            reggs = "([a-zA-Z])"
-            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, reggs)
+            strPattern = "([a-zA-Z])"
+            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, strPattern)
             If rm.Count < MinimumNumberOfUppercaseCharacters Then
                 strRetInfoMsg = strRetInfoMsg & "Minimum " & MinimumNumberOfUppercaseCharacters.ToString & " alphanumerische Zeichen [a-z A-Z]" & vbCrLf
                 intRetViolationCnt += 1
@@ -78,16 +78,16 @@ Public Class clsPWD
 
             If MinimumNumberOfLowercaseCharacters Then
                 ' Kontrolle: Mindestanzahl Buchstaben a-z.
-                reggs = "([a-z])"
-                rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, reggs)
+                strPattern = "([a-z])"
+                rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, strPattern)
                 If rm.Count < 1 Then
                     strRetInfoMsg = strRetInfoMsg & "Minimum 1 ""kleine"" alphanumerische Zeichen [a-z]" & vbCrLf
                     intRetViolationCnt += 1
                 End If
 
                 ' Kontrolle: Mindestanzahl Buchstaben A-Z.
-                reggs = "([A-Z])"
-                rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, reggs)
+                strPattern = "([A-Z])"
+                rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, strPattern)
                 If rm.Count < 1 Then
                     strRetInfoMsg = strRetInfoMsg & "Minimum 1 ""GROSSE"" alphanumerische Zeichen [A-Z]" & vbCrLf
                     intRetViolationCnt += 1
@@ -96,8 +96,8 @@ Public Class clsPWD
             End If
 
             ' Kontrolle: Mindestanzahl Sonderzeichen [^a-z^A-Z]
-            reggs = "(\W)"
-            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, reggs)
+            strPattern = "(\W)"
+            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, strPattern)
             If rm.Count < MinimumNumberOfNonAlphanumCharacters Then
                 strRetInfoMsg = strRetInfoMsg & "Minimum " & MinimumNumberOfNonAlphanumCharacters.ToString & " NICHT-Alphanumerische Zeichen (z.b.: # + ! $ ~ .)" & vbCrLf
                 intRetViolationCnt += 1
@@ -105,8 +105,8 @@ Public Class clsPWD
 
 
             ' Kontrolle: Keinen Whitespace am anfang und ende
-            reggs = "(^\s+.*|.*\s+$)"
-            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, reggs) 'returns count 0 or occurrence count
+            strPattern = "(^\s+.*|.*\s+$)"
+            rm = System.Text.RegularExpressions.Regex.Matches(strPwd2Check, strPattern) 'returns count 0 or occurrence count
             If rm.Count > 0 Then
                 strRetInfoMsg = strRetInfoMsg & "Keine ""Whitespace""-Zeichen am Anfang und Ende (z.b. Leerzeichen, TAB)" & vbCrLf
                 intRetViolationCnt += 1
