@@ -378,14 +378,14 @@ Public Class clsMath
             Dim tempposition As Integer = TempString.Length - (i + 1)
 
             Dim tempdez As Integer = 0
-            Dim templer As String
+            Dim strHexChar As String
 
 
             ' The "x2" format writes lowercase hex; upper-casing makes each character match the
             ' Case labels below.
-            templer = TempString(i).ToString(CultureInfo.InvariantCulture).ToUpper(CultureInfo.InvariantCulture)
+            strHexChar = TempString(i).ToString(CultureInfo.InvariantCulture).ToUpper(CultureInfo.InvariantCulture)
 
-            Select Case templer
+            Select Case strHexChar
                 Case "0"
                     tempdez = 0
                 Case "1"
