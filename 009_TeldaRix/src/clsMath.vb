@@ -259,10 +259,10 @@ Public Class clsMath
             ' Two digits plus a carry never exceed 19, so the carry is 0 or 1. Leading zeros of
             ' the inputs stay in the result: "007" + "1" gives "008".
             If zwsumma >= 10 Then
-                Dim zwsummazinfo As Integer = zwsumma Mod 10
-                Dim zwsummazehner As Integer = (zwsumma - zwsummazinfo) \ 10
+                Dim zwsummaeiner As Integer = zwsumma Mod 10
+                Dim zwsummazehner As Integer = (zwsumma - zwsummaeiner) \ 10
 
-                sum = zwsummazinfo.ToString(CultureInfo.InvariantCulture) & sum
+                sum = zwsummaeiner.ToString(CultureInfo.InvariantCulture) & sum
                 tempuebertrag = zwsummazehner
             Else
                 sum = zwsumma.ToString(CultureInfo.InvariantCulture) & sum
@@ -308,10 +308,10 @@ Public Class clsMath
                 If zwprodukt >= 10 Then
 
 
-                    Dim zwproduktzinfo As Integer = zwprodukt Mod 10
-                    Dim zwproduktzehner As Integer = (zwprodukt - zwproduktzinfo) \ 10
+                    Dim zwprodukteiner As Integer = zwprodukt Mod 10
+                    Dim zwproduktzehner As Integer = (zwprodukt - zwprodukteiner) \ 10
 
-                    tempstelle = zwproduktzinfo.ToString(CultureInfo.InvariantCulture) & tempstelle
+                    tempstelle = zwprodukteiner.ToString(CultureInfo.InvariantCulture) & tempstelle
                     übertrag = zwproduktzehner
 
                 Else
