@@ -285,7 +285,6 @@ Public Class clsMath
     ''' <remarks>VB.Net-Version vom 10.10.2009 auf Binnen-I umgeändert am 11.01.2019</remarks>
     Public Shared Function Bigmultyply(ByVal faktora As String, ByVal faktorb As String) As String
 
-        Dim vstellen As String = String.Empty
         Dim vnullen As String = String.Empty
         Dim tempstelle As String = String.Empty
         Dim tempstellen As String = String.Empty
@@ -337,8 +336,7 @@ Public Class clsMath
             vnullen = vnullen & "0"
 
         Next
-        vstellen = tempstellen
-        Return (vstellen)
+        Return (tempstellen)
 
     End Function
 
