@@ -487,7 +487,7 @@ Public Class clsDateTime
     Public Shared Function LimitDateTimeOnMilliSeconds(ByVal dtmIn As DateTime?, Optional blnRoundMilliSecValOnMicroseconds As Boolean = False, Optional ByVal objRetIfNothing As Object = Nothing) As DateTime?
         ' Declared outside the Try and filled only when rounding is requested. It is read only
         ' under the same flag, so its default 0 never counts.
-        Dim dblMicroSeconds As Integer
+        Dim intMicroSeconds As Integer
         Try
             If dtmIn Is Nothing Then Return objRetIfNothing
             Dim dtm As DateTime = dtmIn.Value
@@ -496,7 +496,7 @@ Public Class clsDateTime
                 ' within the current millisecond, e.g. .123501 gives 501. The seventh tick digit
                 ' is ignored.
                 Dim strMic As String = dtm.ToString("ffffff")
-                dblMicroSeconds = Integer.Parse(strMic.Substring(3, 3))
+                intMicroSeconds = Integer.Parse(strMic.Substring(3, 3))
             End If
 
             ' Truncates to whole milliseconds through the string. The rounding is applied
@@ -506,7 +506,7 @@ Public Class clsDateTime
             If blnRoundMilliSecValOnMicroseconds Then
                 ' Strictly greater than 500, unlike the >= used at the other levels: .123501
                 ' becomes .124, while .123500 stays .123.
-                If dblMicroSeconds > 500 Then
+                If intMicroSeconds > 500 Then
                     dtm = dtm.AddMilliseconds(1)
                 End If
             End If
