@@ -667,7 +667,7 @@ Public Class clsDateTime
 
         Else
             ' Maps quarter to first month: 1 → 1, 2 → 4, 3 → 7, 4 → 10.
-            Dim intMonth As Integer = CInt(((intQuarter - 1) * 3) + 1)
+            Dim intMonth As Integer = ((intQuarter - 1) * 3) + 1
             Return New DateTime(intYear, intMonth, 1)
 
         End If
@@ -692,7 +692,7 @@ Public Class clsDateTime
             Return dtmRetOnError
 
         Else
-            Dim intMonth As Integer = CInt(((intQuarter - 1) * 3) + 1)
+            Dim intMonth As Integer = ((intQuarter - 1) * 3) + 1
             Dim dtm As DateTime = New DateTime(intYear, intMonth, 1)
             ' The first day of the next quarter minus one day, e.g. Q1 2024: 1 April minus one day
             ' = 31 March.
