@@ -620,8 +620,7 @@ Public Class clsDateTime
             ' Formatting and reparsing with the current culture strips the finer parts without
             ' rounding. A formatting failure comes back as "$ERROR$", which does not parse, so
             ' this line then throws after the error has already been shown.
-            Dim ret As DateTime? = Convert.ToDateTime(clsDateTime.FormatDateTimeIXLARO(vDate, myFormatString))
-            Return ret
+            Return Convert.ToDateTime(clsDateTime.FormatDateTimeIXLARO(vDate, myFormatString))
         Else
             Return vDate
         End If
