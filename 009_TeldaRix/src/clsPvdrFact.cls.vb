@@ -16,7 +16,7 @@ Imports System.Runtime.InteropServices
         Get
             ' Lazy load only happens when the field is Nothing, such as after a failed
             ' SetProviderFactory or an assignment of Nothing.
-            If _PvdrFact Is Nothing Then _PvdrFact = DbProviderFactories.GetFactory(_PvdrFactfName)
+            If _PvdrFact Is Nothing Then _PvdrFact = DbProviderFactories.GetFactory(_PvdrFactName)
             Return _PvdrFact
         End Get
         Set(ByVal value As DbProviderFactory)
@@ -27,20 +27,20 @@ Imports System.Runtime.InteropServices
     ''' <summary>
     ''' Backing field for Provider Factory fully qualified name
     ''' </summary>
-    Private _PvdrFactfName As String
+    Private _PvdrFactName As String
 
     ''' <summary>
     ''' Provider Factory fully qualified name (also sets the Provider Factory!)
     ''' </summary>
     <ComVisible(True)> Public Property PvdrFactName() As String
         Get
-            Return _PvdrFactfName
+            Return _PvdrFactName
         End Get
         Set(ByVal value As String)
-            _PvdrFactfName = value
+            _PvdrFactName = value
             ' Loads the factory at once, so an unregistered name throws here, and that exception
             ' reaches the caller.
-            _PvdrFact = DbProviderFactories.GetFactory(_PvdrFactfName)
+            _PvdrFact = DbProviderFactories.GetFactory(_PvdrFactName)
         End Set
     End Property
 #End Region
@@ -52,7 +52,7 @@ Imports System.Runtime.InteropServices
         ' If loading fails, the error is displayed and the field stays Nothing, but the name below
         ' still allows a later lazy load.
         _PvdrFact = SetProviderFactory(PvdrFactEnum.DefaultFact) 'Same as "System.Data.OleDb"
-        _PvdrFactfName = "System.Data.OleDb"
+        _PvdrFactName = "System.Data.OleDb"
 
     End Sub
 #End Region
@@ -70,18 +70,18 @@ Imports System.Runtime.InteropServices
             ' is loaded again.
             Select Case intPvdrID
                 Case PvdrFactEnum.DefaultFact
-                    _PvdrFactfName = "System.Data.OleDb"
+                    _PvdrFactName = "System.Data.OleDb"
                 Case PvdrFactEnum.OleDB
-                    _PvdrFactfName = "System.Data.OleDb"
+                    _PvdrFactName = "System.Data.OleDb"
                 Case PvdrFactEnum.SqlClient
-                    _PvdrFactfName = "System.Data.SqlClient"
+                    _PvdrFactName = "System.Data.SqlClient"
                 Case PvdrFactEnum.ODBC
-                    _PvdrFactfName = "System.Data.Odbc"
+                    _PvdrFactName = "System.Data.Odbc"
                 Case PvdrFactEnum.Oracle
-                    _PvdrFactfName = "System.Data.OracleClient"
+                    _PvdrFactName = "System.Data.OracleClient"
             End Select
 
-            _PvdrFact = DbProviderFactories.GetFactory(_PvdrFactfName)
+            _PvdrFact = DbProviderFactories.GetFactory(_PvdrFactName)
             Return _PvdrFact
 
         Catch ex As Exception
