@@ -323,7 +323,7 @@ Public Class clsListControl
                                                            Optional ByRef strSuccessErrorInfo As String = "") As Integer
 
         Dim intSelected As Integer = 0
-        Dim intNewSelect As New List(Of Integer)
+        Dim lstNewSelect As New List(Of Integer)
 
         Try
 
@@ -368,7 +368,7 @@ Public Class clsListControl
                         ' Only the first matching entry per search value is kept. A value
                         ' repeated in objValueList adds the same index again and counts again,
                         ' so {3, 3} returns 2 with one row selected.
-                        intNewSelect.Add(indx)
+                        lstNewSelect.Add(indx)
                         intSelected += 1
                         blnSelectorFound = True
 
@@ -396,8 +396,8 @@ Public Class clsListControl
             Next
 
             '//Auswahl aktivieren
-            If intNewSelect.Count > 0 Then
-                For Each indx As Integer In intNewSelect
+            If lstNewSelect.Count > 0 Then
+                For Each indx As Integer In lstNewSelect
                     ' Selection is applied only after all values were searched, so a
                     ' conversion error leaves no new rows selected. With SelectionMode.One
                     ' each call replaces the previous one, so only the last index stays
