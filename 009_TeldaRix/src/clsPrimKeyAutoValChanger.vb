@@ -57,8 +57,8 @@ Public Class clsPrimKeyAutoValChanger
                 ' Listed columns are dropped from the copies before the insert. A name that is not
                 ' in the table raises an error and the call returns -1.
                 Dim clnNamesToExclude = ValueListStringToList(strColNameListExclude, ";", True, True, True)
-                For Each clsName In clnNamesToExclude
-                    dtDat.Columns.Remove(clsName)
+                For Each strColName In clnNamesToExclude
+                    dtDat.Columns.Remove(strColName)
                 Next
             End If
             'bei einem SqlServer muss IDENTITY-INSERT eingeschaltet werden
