@@ -65,8 +65,8 @@ Public Class clsRandom
         Dim sb As New StringBuilder
         ' Entries may be longer than one character, and a repeated entry is drawn more often:
         ' "a,a,b" yields "a" two times in three.
-        Dim cols() As String = Split(strCharList, ",")
-        Dim upperBound As Integer = cols.GetUpperBound(0)
+        Dim strChars() As String = Split(strCharList, ",")
+        Dim upperBound As Integer = strChars.GetUpperBound(0)
         Dim strRndCharOneChr As String = ""
         Try
             'Optional pause requested by the caller before creating Rnd:
@@ -76,7 +76,7 @@ Public Class clsRandom
             ' below 1 skips its loop, so zero blocks give "".
             For intBl As Integer = 1 To intBlocks
                 For intChr As Integer = 1 To intLenBlock
-                    strRndCharOneChr = cols(rndChar.Next(0, upperBound + 1))
+                    strRndCharOneChr = strChars(rndChar.Next(0, upperBound + 1))
                     If blnDoRandomUCASElcase Then
                         ' Next(1, 3) returns 1 or 2, so each character is upper case about half
                         ' the time.
