@@ -90,9 +90,9 @@ Public Class clsPZN
         ' digits both yield 0.
         If String.IsNullOrEmpty(strInp) Then Return Nothing
         Dim chrlist As Char() = strInp.ToCharArray
-        For Each strItem As Char In chrlist
-            If Char.IsNumber(strItem) Then
-                strRet &= strItem.ToString
+        For Each chrItem As Char In chrlist
+            If Char.IsNumber(chrItem) Then
+                strRet &= chrItem.ToString
             End If
         Next
         If Not String.IsNullOrEmpty(strRet) AndAlso Int32.TryParse(strRet, intWork) Then
