@@ -39,17 +39,17 @@ Public Class Proxy
             Case clsWebClient.ProxyModeEnum.useSettingsFromIE
                 p = WebRequest.GetSystemWebProxy
             Case clsWebClient.ProxyModeEnum.useGivenParameters
-                Dim net As WebProxy
+                Dim objWebProxy As WebProxy
                 ' As in CreateProxyObj, a port of 0 means the address is used alone.
                 If Me.ProxyParameters.Port > 0 Then
-                    net = New WebProxy(Me.ProxyParameters.Address, Me.ProxyParameters.Port)
+                    objWebProxy = New WebProxy(Me.ProxyParameters.Address, Me.ProxyParameters.Port)
                 Else
-                    net = New WebProxy(Me.ProxyParameters.Address)
+                    objWebProxy = New WebProxy(Me.ProxyParameters.Address)
                 End If
                 ' Credentials are attached even when the user name is empty.
-                net.Credentials = New NetworkCredential(Me.ProxyParameters.UserName,
+                objWebProxy.Credentials = New NetworkCredential(Me.ProxyParameters.UserName,
                                                         Me.ProxyParameters.UserPwd)
-                p = net
+                p = objWebProxy
             Case Else
                 ' Unknown modes fall back to the system proxy rather than Nothing.
                 p = WebRequest.GetSystemWebProxy
