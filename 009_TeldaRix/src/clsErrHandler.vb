@@ -104,15 +104,15 @@ Public Class clsErrHandler
 
     Private Shared Sub ShowError(ex As Exception, strInfo As String, intOkProtectionLevel As clsEnums.OkProtectionLevelEnum, strTitle As String, blnWithStackTrace As Boolean)
         Dim strMsg As String = If(String.IsNullOrEmpty(strInfo), "", strInfo & vbNewLine & vbNewLine) & ex.Message
-        Dim strDetailed As New StringBuilder(ex.GetType.FullName & ": " & ex.Message)
+        Dim sbDetailed As New StringBuilder(ex.GetType.FullName & ": " & ex.Message)
         Dim exInner As Exception = ex.InnerException
         While exInner IsNot Nothing
-            strDetailed.Append(vbNewLine & "---> " & exInner.GetType.FullName & ": " & exInner.Message)
+            sbDetailed.Append(vbNewLine & "---> " & exInner.GetType.FullName & ": " & exInner.Message)
             exInner = exInner.InnerException
         End While
-        If blnWithStackTrace Then strDetailed.Append(vbNewLine & ex.StackTrace)
+        If blnWithStackTrace Then sbDetailed.Append(vbNewLine & ex.StackTrace)
         Dim strData As String = GetExDataAsString(ex)
-        If strData.Length > 0 Then strDetailed.Append(vbNewLine & strData)
+        If strData.Length > 0 Then sbDetailed.Append(vbNewLine & strData)
 
         If intOkProtectionLevel > clsEnums.OkProtectionLevelEnum.NoProtection Then
             Dim frm As New frmErrorDisplay
@@ -121,12 +121,12 @@ Public Class clsErrHandler
             frm.OkProtectionLevel = intOkProtectionLevel
             frm.OkProtectionCode = CreateOkProtectionCode(intOkProtectionLevel)
             frm.txtErrorString.Text = strMsg
-            frm.txtErrorStringDetailed.Text = strDetailed.ToString
+            frm.txtErrorStringDetailed.Text = sbDetailed.ToString
             frm.btnOK.Enabled = False
             frm.ShowDialog()
             frm.Dispose()
         Else
-            MsgBox(strMsg & If(blnWithStackTrace, vbNewLine & vbNewLine & strDetailed.ToString, ""), MsgBoxStyle.Critical, strTitle)
+            MsgBox(strMsg & If(blnWithStackTrace, vbNewLine & vbNewLine & sbDetailed.ToString, ""), MsgBoxStyle.Critical, strTitle)
         End If
     End Sub
 
