@@ -105,15 +105,13 @@ Public Class clsMD5
     ''' Beispiel: GetFileMD5Hash("D:\test2.ct")</remarks>
     <ComVisible(False)>
     Public Shared Function GetFileMD5Hash(sFile As String) As String
-        Dim strFile As String = ""
         Dim objMD5 As System.Security.Cryptography.MD5CryptoServiceProvider
         Dim arrbytHash() As Byte
         Dim strHashData As String = ""
         Dim strTemp As String = ""
-        strFile = sFile
 
         objMD5 = New System.Security.Cryptography.MD5CryptoServiceProvider
-        Dim objFSt As New System.IO.FileStream(strFile, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read, 8192)
+        Dim objFSt As New System.IO.FileStream(sFile, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read, 8192)
         objMD5.ComputeHash(objFSt)
         objFSt.Close()
         arrbytHash = objMD5.Hash
