@@ -26,8 +26,7 @@ Public Class clsFormat
     <ComVisible(False)>
     Public Shared Function FormatNumberXDigits(ByVal objNo As Object, Optional ByVal strDecSepChar As String = ".", Optional ByVal intDigits As Integer = 2, Optional ByVal strRetOnError As String = "$ERROR$") As String
         Try
-            Dim strBuf As String = Replace(Replace(FormatNumber(objNo, intDigits, TriState.True, TriState.False, TriState.False), ",", ".", 1, , CompareMethod.Binary), ".", strDecSepChar, 1, , CompareMethod.Binary)
-            Return strBuf
+            Return Replace(Replace(FormatNumber(objNo, intDigits, TriState.True, TriState.False, TriState.False), ",", ".", 1, , CompareMethod.Binary), ".", strDecSepChar, 1, , CompareMethod.Binary)
 
         Catch ex As Exception
             clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.DisplayMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
