@@ -196,13 +196,10 @@ Public Class clsEnums
 												Optional ByVal intRetOnNotFound As Integer = Integer.MinValue, _
 												Optional ByVal blnThrowExOnNotFound As Boolean = True _
 												) As Object
-		Dim objRetEnumVal As Object
-
 		Try
 			' Parse also accepts numbers and comma-separated names. E.g. "permLvl_Read,
 			' permLvl_Edit" gives 3, and "3" gives 3 even where no member has that value.
-			objRetEnumVal = System.Enum.Parse(EnumType, strElementName, blnIgnoreCase)
-			Return objRetEnumVal
+			Return System.Enum.Parse(EnumType, strElementName, blnIgnoreCase)
 		Catch ex As Exception
 			If blnThrowExOnNotFound Then
 				Throw
