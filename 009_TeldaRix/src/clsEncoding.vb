@@ -38,12 +38,10 @@ Public Class clsEncoding
 			' from windows-1252 to US-ASCII comes back as "?".
 			Dim oldBytes() As Byte = encInput.GetBytes(strTextIN)
 			Dim newBytes() As Byte = Text.Encoding.Convert(encInput, encOutput, oldBytes)
-			Dim strReturnText As String
 			Dim r() As Char
 			ReDim r(encOutput.GetCharCount(newBytes, 0, newBytes.Length) - 1)
 			r = encOutput.GetChars(newBytes)
-			strReturnText = New String(r)
-			Return strReturnText
+			Return New String(r)
 
 		Catch ex As Exception
 			MsgBox(ex.Message & vbCrLf & ex.StackTrace)
@@ -122,8 +120,7 @@ Public Class clsEncoding
 
 	Public Function Base64String2ByteArr(ByVal strBase64String As String) As Byte() Implements _clsEncoding.Base64String2ByteArr
 		' Invalid Base64 throws FormatException straight to the caller; there is no Catch here.
-		Dim bytArr() As Byte = System.Convert.FromBase64String(strBase64String)
-		Return bytArr
+		Return System.Convert.FromBase64String(strBase64String)
 	End Function
 	'-------------------------------------------------------
 
