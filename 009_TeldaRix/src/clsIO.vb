@@ -49,7 +49,7 @@ Public Class clsIO
     ''' </summary>
     Public Function GetFileSizeInUnit(ByVal strFileFullPath As String, ByVal intUnit As FileSizeUnitEnum) As Double
         Dim lngBytes As Long = New FileInfo(strFileFullPath).Length
-        Return lngBytes / Math.Pow(1024, CInt(intUnit))
+        Return lngBytes / Math.Pow(1024, intUnit)
     End Function
 
     ''' <summary>
