@@ -307,7 +307,7 @@ Public Class frmFileCopyJob
                 strSubDirectoryName = Path.GetFileName(strSubDirectory)
                 CopyFolderRecursive(strSubDirectory, Path.Combine(strDestFolderFullPath, strSubDirectoryName), blnDeleteDestFolderFirst, intCopyMode, intRetCopied, intRetError, intRetProcessed, strSearchPattern, strFileExtensionExclusionList, dblMaxFileSizeMB, dblMinFileSizeMB, dtmMinFileLastWriteTime, LogInfo)
             Next
-        Catch dramae As System.UnauthorizedAccessException
+        Catch ex As System.UnauthorizedAccessException
             ' strSubDirectory is the last subfolder entered, or empty if the listing itself
             ' failed.
             Console.WriteLine("Zugriff nicht erlaubt auf: " & strSubDirectory)
@@ -482,12 +482,12 @@ Public Class frmFileCopyJob
             ' below.
             RaiseEvent FolderCopied(strSrcFolderFullPath)
             Console.WriteLine("Copied: " & intRetCopied.ToString & ",  Error: " & intRetError.ToString & ",  Processed: " & intRetProcessed.ToString & vbCrLf)
-        Catch dramae As System.UnauthorizedAccessException
+        Catch ex As System.UnauthorizedAccessException
             intRetError += 1
             WriteToLogFile("No Access on Folder: " & strSrcFolderFullPath)
-        Catch dramae As System.Security.SecurityException
+        Catch ex As System.Security.SecurityException
             intRetError += 1
-            WriteToLogFile("Security Error on Folder: " & strSrcFolderFullPath & " | " & dramae.Message)
+            WriteToLogFile("Security Error on Folder: " & strSrcFolderFullPath & " | " & ex.Message)
         Catch ex As Exception
             intRetError += 1
             WriteToLogFile("Error on Folder: " & strSrcFolderFullPath & " | " & ex.ToString)
