@@ -455,7 +455,7 @@ Public Class frmXmlTreeViewEditor
       Case XmlNodeType.Text, XmlNodeType.CDATA
         _CurTreeNodeInEdit.Text = strValue
         blnDidSomething = True
-        GoTo Xxx
+        GoTo MarkNodeChanged
       Case XmlNodeType.Element
         If Not clsXML.ElementNameIsValid(strValue, True) Then
           Return False
@@ -466,7 +466,7 @@ Public Class frmXmlTreeViewEditor
       _CurTreeNodeInEdit.Text = strValue
       blnDidSomething = True
     End If
-Xxx:
+MarkNodeChanged:
     If blnDidSomething Then
       ' _Dirty is set only here and cleared by SaveTreeViewAsXml, so the close prompt tracks value
       ' and name edits.
