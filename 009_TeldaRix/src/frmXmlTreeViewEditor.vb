@@ -922,16 +922,16 @@ MarkNodeChanged:
   ''' This handler serves the current-node item and expands only the selected subtree. The
   ''' whole-tree items call TV1.ExpandAll and CollapseAll directly.
   ''' </summary>
-  Private Sub tsbExpandAllNodes_Click(sender As Object, e As EventArgs) Handles tsbExpandCurNode.Click
+  Private Sub tsbExpandCurNode_Click(sender As Object, e As EventArgs) Handles tsbExpandCurNode.Click
     ExpandAllNodes()
   End Sub
-  Private Sub tsbCollapseAllNodes_Click(sender As Object, e As EventArgs) Handles tsbCollapseCurNode.Click
+  Private Sub tsbCollapseCurNode_Click(sender As Object, e As EventArgs) Handles tsbCollapseCurNode.Click
     CollapseAllNodes()
   End Sub
-  Private Sub tsbExpandAllNodes_Click_1(sender As Object, e As EventArgs) Handles tsbExpandAllNodes.Click
+  Private Sub tsbExpandAllNodes_Click(sender As Object, e As EventArgs) Handles tsbExpandAllNodes.Click
     TV1.ExpandAll()
   End Sub
-  Private Sub tsbCollapseAllNodes_Click_1(sender As Object, e As EventArgs) Handles tsbCollapseAllNodes.Click
+  Private Sub tsbCollapseAllNodes_Click(sender As Object, e As EventArgs) Handles tsbCollapseAllNodes.Click
     TV1.CollapseAll()
   End Sub
   Private Sub tsbAddNewEmptyXmlDoc_Click(sender As Object, e As EventArgs) Handles tsbAddNewEmptyXmlDoc.Click
