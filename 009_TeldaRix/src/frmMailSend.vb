@@ -161,7 +161,7 @@ Public Class frmMailSend
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub btlSelectAttachment_Click(sender As Object, e As EventArgs) Handles btnAddAttachmentFromDialog.Click
+    Private Sub btnAddAttachmentFromDialog_Click(sender As Object, e As EventArgs) Handles btnAddAttachmentFromDialog.Click
 
         Dim controller As New clsFileDialogs
         Dim strDirectory As String = txtAttachmentFileFullPath.Text
@@ -199,7 +199,7 @@ Public Class frmMailSend
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub btnGetAdrToFromDialog_Click(sender As Object, e As EventArgs) Handles btnAddAdrCCFromDialog.Click, btnAddAdrBCCFromDialog.Click, btnAddAdrToFromDialog.Click
+    Private Sub btnAddAdrFromDialog_Click(sender As Object, e As EventArgs) Handles btnAddAdrCCFromDialog.Click, btnAddAdrBCCFromDialog.Click, btnAddAdrToFromDialog.Click
 
         Dim strNewData As String
 
