@@ -163,7 +163,7 @@ Public Class frmMailSend
     ''' <remarks></remarks>
     Private Sub btnAddAttachmentFromDialog_Click(sender As Object, e As EventArgs) Handles btnAddAttachmentFromDialog.Click
 
-        Dim controller As New clsFileDialogs
+        Dim objFileDialogs As New clsFileDialogs
         Dim strDirectory As String = txtAttachmentFileFullPath.Text
 
         Try
@@ -178,13 +178,13 @@ Public Class frmMailSend
                 clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMsg, clsEnums.OkProtectionLevelEnum.none, "", "Error-Display", True)
             End Try
 
-            controller.OpenFileFromDialog(strDirectory, "Anlage auswählen...", "", "All files (*.*)|*.*", False, "")
+            objFileDialogs.OpenFileFromDialog(strDirectory, "Anlage auswählen...", "", "All files (*.*)|*.*", False, "")
 
-            If controller.DialogReturn.Length > 0 Then
+            If objFileDialogs.DialogReturn.Length > 0 Then
                 ' Attachments share one field, separated by " | ". Trimming drops the leading
                 ' separator when the field was empty, e.g. "" becomes " | C:\a.txt", which trims
                 ' to "C:\a.txt".
-                FormData.AttachmentFileFullPath = (FormData.AttachmentFileFullPath & " | " & controller.DialogReturn).Trim("|"c, " "c)
+                FormData.AttachmentFileFullPath = (FormData.AttachmentFileFullPath & " | " & objFileDialogs.DialogReturn).Trim("|"c, " "c)
             End If
 
         Catch ex As Exception
