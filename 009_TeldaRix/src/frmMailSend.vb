@@ -203,7 +203,6 @@ Public Class frmMailSend
 
         Dim strNewData As String
 
-        Dim ctrl As New clsToolsDiv
 
 
         strNewData = clsToolsDiv.GetValueFromDialog(clsDataSQLTools.CreateCnn(FormData.SearchEmail_DBDysID, FormData.SearchEmail_CnnStr), FormData.SearchEmail_SQLSelect, "Bitte email-Adresse auswählen.", "email Auswählen", 0, Nothing, "", False, "", "", clsEnums.ShowFormMode.showDialog, frmGetValueFromDialog.GetValueFromDialogCreateValueListModeEnum.FromSqlOnFormLoad, False, clsErrHandler.ExHandlingModeEnum.ShowMsgAndReThrow, clsDataGrid.DataGridViewAutoSizeRowsModeEnum.None).ToString.Trim
