@@ -112,7 +112,7 @@ Public Class frmGetDateDlg
         SetValue(clsDateTime.GetDateTimeOnMinute(True))
     End Sub
 
-    Private Sub btnMorgen_Click(sender As Object, e As EventArgs) Handles btnTomorrow.Click
+    Private Sub btnTomorrow_Click(sender As Object, e As EventArgs) Handles btnTomorrow.Click
         SetValue(Today.AddDays(1))
     End Sub
 
