@@ -578,7 +578,7 @@ Public Class frm7zipCmdLine
     End Sub
 #End Region
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnShowExtractFolderInWinExplorer.Click
+    Private Sub btnShowExtractFolderInWinExplorer_Click(sender As Object, e As EventArgs) Handles btnShowExtractFolderInWinExplorer.Click
         If Not String.IsNullOrEmpty(Me.ExtractFolderFullPath) Then
             If IO.Directory.Exists(Me.ExtractFolderFullPath) Then
                 clsToolsDiv.ShowWinExplorer(Me.ExtractFolderFullPath, clsEnums.ProcessWindowStyleEnum.normal)
