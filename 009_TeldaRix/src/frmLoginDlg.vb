@@ -107,7 +107,7 @@ Public Class frmLoginDlg
     ''' <summary>
     ''' SQL-Server-Instances listen
     ''' </summary>
-    Private Sub btnListSQLSrvInstanzes_Click(sender As Object, e As EventArgs) Handles btnListSQLSrvInstances.Click
+    Private Sub btnListSQLSrvInstances_Click(sender As Object, e As EventArgs) Handles btnListSQLSrvInstances.Click
         Dim sqlSrvInstances As DataTable = Nothing
 
         ' wait Cursor einschalten
@@ -184,7 +184,7 @@ Public Class frmLoginDlg
         End Try
     End Sub
 
-    Private Sub ctlPWD_TextChanged(sender As Object, e As EventArgs) Handles ctlPWD.Enter, ctlPWD.KeyDown
+    Private Sub ctlPWD_ShowCapsLockIndicator(sender As Object, e As EventArgs) Handles ctlPWD.Enter, ctlPWD.KeyDown
         ' Runs only on Enter and KeyDown of the password field, so toggling Caps Lock elsewhere
         ' shows up only after returning here.
         lblCapsLockIndicator.Visible = Control.IsKeyLocked(Keys.CapsLock)
