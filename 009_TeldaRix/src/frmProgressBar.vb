@@ -134,7 +134,7 @@ Public Class frmProgressBar
             Me.Close()
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
         End Try
     End Sub
 
@@ -181,7 +181,7 @@ Public Class frmProgressBar
             _pgb1Timer.Start()
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
         End Try
     End Sub
 
@@ -218,7 +218,7 @@ Public Class frmProgressBar
             _pgb2Timer.Start()
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", CType(1, clsErrHandler.ExHandlingModeEnum), CType(0, clsEnums.OkProtectionLevelEnum), "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
         End Try
     End Sub
 
