@@ -77,7 +77,7 @@ Public Class clsWinAPI
         ' GetWindowPlacement needs Length set to the marshalled structure size before the call, or
         ' it fails.
         W.Length = System.Runtime.InteropServices.Marshal.SizeOf(W)
-        Dim success As Boolean = CBool(GetWindowPlacement(hWnd, W))
+        Dim success As Boolean = GetWindowPlacement(hWnd, W)
         If Not success Then
             ' -1 is outside the enum; callers must test for it before treating the result as a
             ' show command.
