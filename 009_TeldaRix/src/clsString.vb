@@ -794,7 +794,6 @@ Public Class clsString
         ) As String()
 
 
-        Dim str As Stream
         Dim ms As MemoryStream
         Dim parser As TextFieldParser = Nothing
 
@@ -804,9 +803,8 @@ Public Class clsString
             ms = New MemoryStream(clsEncoding.GetEncodingFromEncodingNoOrName(strEncNoOrName).GetBytes(strCSVLine))
             ' The line is encoded into a memory stream because TextFieldParser reads from a stream
             ' or file, not from a string.
-            str = ms
 
-            parser = New TextFieldParser(str)
+            parser = New TextFieldParser(ms)
             With parser
                 .TextFieldType = FieldType.Delimited
                 .HasFieldsEnclosedInQuotes = blnHasFieldsEnclosedInQuotes
