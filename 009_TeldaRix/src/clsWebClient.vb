@@ -142,8 +142,8 @@ Public Class clsWebClient
                         ' The marker "$DIALOG$", in any case, asks for the password through a
                         ' dialog instead of using the given text.
                         If strUserPWD.Equals("$DIALOG$", StringComparison.OrdinalIgnoreCase) Then
-                            Dim cf As New clsToolsDiv
-                            strUserPWD = cf.GetPwdFromDialog("Passort für Proxy-Anmeldung für User: " & strUserName, clsEnums.DialogResultEnum.None)
+                            Dim objToolsDiv As New clsToolsDiv
+                            strUserPWD = objToolsDiv.GetPwdFromDialog("Passort für Proxy-Anmeldung für User: " & strUserName, clsEnums.DialogResultEnum.None)
                         End If
                         myCred = New NetworkCredential(strUserName, strUserPWD)
                         p.Credentials = myCred
