@@ -79,7 +79,7 @@ Imports System.Data.SqlClient
         Catch ex As Exception
             ' Errors are shown and answered with "". If the failure happens before the dialog
             ' closes, intDlgResult keeps the value the caller passed in.
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return ""
         End Try
     End Function
@@ -210,7 +210,7 @@ Imports System.Data.SqlClient
             ' intExHandlingMode decides whether DisplayError passes the exception on. If it
             ' returns, the result is Nothing, not objRetValOnCancel, and blnRet_DialogCancelled is
             ' not set.
-            clsErrHandler.DisplayError(ex, "", intExHandlingMode, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", intExHandlingMode, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -451,7 +451,7 @@ Imports System.Data.SqlClient
 
             End If
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", intExHandlingMode, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", intExHandlingMode, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -679,7 +679,7 @@ Imports System.Data.SqlClient
                                              intAutoSizeRowsMode)
             Return objRet
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", intExHandlingMode, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", intExHandlingMode, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -906,7 +906,7 @@ Imports System.Data.SqlClient
             Return decRet
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         Finally
             ' Finally closes the form on every path, including the early Returns above.
@@ -1007,7 +1007,7 @@ Imports System.Data.SqlClient
             Return True
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1247,7 +1247,7 @@ Imports System.Data.SqlClient
             End Using
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -1284,7 +1284,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1324,7 +1324,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1360,7 +1360,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1398,7 +1398,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1435,7 +1435,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1472,7 +1472,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1509,7 +1509,7 @@ Imports System.Data.SqlClient
             Return True
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1546,7 +1546,7 @@ Imports System.Data.SqlClient
             Return True
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1584,7 +1584,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1622,7 +1622,7 @@ Imports System.Data.SqlClient
             Return False
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -1655,7 +1655,7 @@ Imports System.Data.SqlClient
             Return objRetArr
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -1688,7 +1688,7 @@ Imports System.Data.SqlClient
             Return strRetArr
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -1719,7 +1719,7 @@ Imports System.Data.SqlClient
             Return intRetArr
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -1751,7 +1751,7 @@ Imports System.Data.SqlClient
             Return dblRetArr
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -1782,7 +1782,7 @@ Imports System.Data.SqlClient
             Return dtmRetArr
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -1859,7 +1859,7 @@ Imports System.Data.SqlClient
             Return F.DialogResult
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Windows.Forms.DialogResult.None
         End Try
     End Function
@@ -1970,7 +1970,7 @@ Imports System.Data.SqlClient
             ' changed.
             Return True
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Throw2Caller, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.Throw2Caller, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return False
         End Try
     End Function
@@ -2434,7 +2434,7 @@ Imports System.Data.SqlClient
             My.Computer.FileSystem.WriteAllText(strLogFileFullPath, sb.ToString, False)
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
         End Try
     End Sub
 
@@ -2744,7 +2744,7 @@ Imports System.Data.SqlClient
             Return intProcID
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             ' -1 separates a failure from 0, which means no matching process was found.
             Return -1
         End Try
@@ -2819,7 +2819,7 @@ Imports System.Data.SqlClient
             Return dt
 
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             Return Nothing
         End Try
     End Function
@@ -2851,7 +2851,7 @@ Imports System.Data.SqlClient
             ' the error is displayed. Wait is False, so the call returns right after starting.
             Shell(cmd, AppWinStyle.MinimizedFocus, False)
         Catch ex As Exception
-            clsErrHandler.DisplayError(ex, "", 1, 0, "", "Error-Display", True)
+            clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
         End Try
     End Sub
 
