@@ -165,7 +165,6 @@ Imports System.Data.SqlClient
                                                   ) As Object
         Try
             Dim objRetVal As Object
-            Dim strImgPath As String
             Dim F As New frmGetValueFromDialog
 
             If dt Is Nothing Then
@@ -414,7 +413,6 @@ Imports System.Data.SqlClient
             Else
                 '... mode = 1 = Load SQL-Select and Create-ValueList First on ShowForm
                 Dim F As New frmGetValueFromDialog
-                Dim strImgPath As String
 
                 ' In the delayed mode, the form receives the caller's connection and the SQL text.
                 ' In a non-modal mode, the form still holds cnn after this method returns, so the
