@@ -562,7 +562,6 @@ Public Class clsString
                                      Optional ByVal intCutXtimesOnly As Integer = -1,
                                      Optional ByRef intRet_CutCnt As Integer = 0) As String
 
-        Dim intIdx As Integer
         Dim strAuxStr As String = ""
 
         Try
