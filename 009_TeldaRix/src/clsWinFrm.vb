@@ -153,10 +153,8 @@ Public Class clsWinFrm
         Dim rdb As RadioButton
         Dim rdbPrev As RadioButton
         Dim typCheck As Type
-        Dim i As Integer
 
         rdb = Nothing
-        i = 0
         typCheck = GetType(RadioButton)
         rdbPrev = Nothing
 
