@@ -99,14 +99,14 @@ Public Class clsWinFrm
     ''' Informationen gewinnen
     ''' </summary>
     Public Shared Function ControlHasProperty(ctl As Control, strPrpName As String, Optional blnRetOnError As Boolean = False) As Boolean
-        Dim prpReadOnly As PropertyInfo
+        Dim prpFound As PropertyInfo
 
         Try
             Dim objType As Type = ctl.GetType()
             ' This matches only a public property of that name and of type Boolean. An ambiguous
             ' match goes to the catch and returns blnRetOnError.
-            prpReadOnly = objType.GetProperty(strPrpName, GetType(Boolean))
-            ControlHasProperty = Not prpReadOnly Is Nothing
+            prpFound = objType.GetProperty(strPrpName, GetType(Boolean))
+            ControlHasProperty = Not prpFound Is Nothing
         Catch ex As System.Exception
             clsErrHandler.DisplayError(ex, "", clsErrHandler.ExHandlingModeEnum.ShowMessage, clsEnums.OkProtectionLevelEnum.None, "", "Error-Display", True)
             ControlHasProperty = blnRetOnError
