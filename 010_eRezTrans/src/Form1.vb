@@ -136,7 +136,7 @@ Public Class Form1
                 ' Finally block still runs Close on a connection that was never opened.
                 Exit Sub
             End If
-            sbDBCon = clsOleDB.OpenAccessDBAsConnection(strSBDatFullpath, "DontTouch")
+            sbDBCon = clsOleDB.OpenAccessDBAsConnection(strSBDatFullpath, g_conSBPwd)
             dbCmd = sbDBCon.CreateCommand()
             dbCmd.CommandText = "SELECT ApoIK AS IK, ApoIK & ' | ' & [IdLine1] AS Bez FROM Identifikation WHERE ApoIK IS NOT NULL"
             dbAdapter.SelectCommand = dbCmd

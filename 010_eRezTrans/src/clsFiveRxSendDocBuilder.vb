@@ -719,7 +719,7 @@ Public Class clsFiveRxSendDocBuilder
                 strDBFullPath = My.Settings.SBDatFullPath
             End If
 
-            m_cnn = clsOleDB.OpenAccessDBAsConnection(strDBFullPath, "DontTouch")
+            m_cnn = clsOleDB.OpenAccessDBAsConnection(strDBFullPath, g_conSBPwd)
             Return True
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & ex.StackTrace)

@@ -165,7 +165,7 @@ Public Class clsFiveRxSender
 
             ' A failed open returns Nothing, so CreateCommand throws and the outer handler returns
             ' -1. Finally then skips Close.
-            objDBConnection = clsOleDB.OpenAccessDBAsConnection(strDBFullPath, "DontTouch")
+            objDBConnection = clsOleDB.OpenAccessDBAsConnection(strDBFullPath, g_conSBPwd)
             objdbCommand = objDBConnection.CreateCommand
 
             For Each strRezIDLine As String In RezIDList

@@ -84,7 +84,7 @@ Public Class frmPRIVABEX
             _dtPRIVABEX = CreatePRIVABEXTblStructure()
 
             'wenn noch nicht geöffnet, Conn öffnen:
-            _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, "DontTouch")
+            _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, g_conSBPwd)
 
             'Command-Objekt erzeugen und mit der Command-Line und Connection versehen:
             cmd = New OleDbCommand
@@ -462,7 +462,7 @@ Public Class frmPRIVABEX
             WB.Visible = True
 
             'wenn noch nicht geöffnet, Conn öffnen:
-            _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, "DontTouch")
+            _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, g_conSBPwd)
 
             'Command-Objekt erzeugen und mit der Command-Line und Connection versehen:
             cmd = New OleDbCommand
@@ -831,7 +831,7 @@ Public Class frmPRIVABEX
             dc.DefaultValue = False
             _dtRez.Columns.Add(dc)
 
-            _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, "DontTouch")
+            _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, g_conSBPwd)
 
             cmd = New OleDbCommand
             cmd.Connection = _cnn
@@ -901,7 +901,7 @@ Public Class frmPRIVABEX
                 ' nothing there.
                 strRezAnzeige = dgvRezList.CurrentRow.Cells("PatName").Value.ToString.Replace(vbCrLf, ", ") & vbCrLf
 
-                _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, "DontTouch")
+                _cnn = clsOleDB.OpenAccessDBAsConnection(My.Settings.SBDatFullPath, g_conSBPwd)
 
                 cmd.Connection = _cnn
 
