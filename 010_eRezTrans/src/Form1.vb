@@ -107,9 +107,8 @@ Public Class Form1
             End If
             For Each fileItem As System.IO.FileInfo In New System.IO.DirectoryInfo(strtoSendPath).GetFiles("*.*.xml")
                 ' Only names of the form date, a fixed-length middle part and ".xml" count as
-                ' send-block files. btnDeleteToSendFiles_Click uses the same pattern, so the two
-                ' must stay identical.
-                If fileItem.Name Like "####-##-##.????????????????????????????????.xml" Then
+                ' send-block files. btnDeleteToSendFiles_Click uses the same pattern.
+                If fileItem.Name Like g_conSendBlockFileNamePattern Then
                     lbxToSendFilesList.Items.Add(fileItem.FullName, blnSetToChecked)
                     intCnt += 1
                 End If
@@ -634,7 +633,7 @@ Public Class Form1
             ' Throws, and the exception is caught, when the folder does not exist. Afterwards the
             ' list is rebuilt with every file checked.
             For Each fileItem As System.IO.FileInfo In New System.IO.DirectoryInfo(strPath).GetFiles("*.*.xml")
-                If fileItem.Name Like "####-##-##.????????????????????????????????.xml" Then
+                If fileItem.Name Like g_conSendBlockFileNamePattern Then
                     fileItem.Delete()
                     intFileCnt += 1
                 End If

@@ -38,8 +38,8 @@ Public Class clsFiveRxSender
                 strFileNameOnly = IO.Path.GetFileName(strReceivedFromServerFullPath)
 
                 ' Block file names are four, two and two digits, a dot, exactly 32 more characters
-                ' and .xml. SendBlockFile checks the same pattern, so both must change together.
-                If strFileNameOnly Like "####-##-##" & "." & "????????????????????????????????" & ".xml" Then
+                ' and .xml. SendBlockFile checks the same pattern.
+                If strFileNameOnly Like g_conSendBlockFileNamePattern Then
                     Form1.lblCurSendBlockFileName.Text = strReceivedFromServerFullPath
 
                     'Den Inhalt der zu sendenden Datei laden
@@ -238,7 +238,7 @@ Public Class clsFiveRxSender
                 fiSendeFile = New IO.FileInfo(strSendFileFullName)
                 ' A name outside the block pattern returns False without a message and leaves
                 ' strLieferIdReturn unchanged.
-                If Not fiSendeFile.Name Like ("####-##-##" & "." & "????????????????????????????????" & ".xml") Then
+                If Not fiSendeFile.Name Like g_conSendBlockFileNamePattern Then
                     Return False
                 End If
             End If
