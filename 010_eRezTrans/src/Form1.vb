@@ -343,7 +343,7 @@ Public Class Form1
                 intSendBlockSize = Integer.Parse(txtSendBlockSize.Text)
                 ' The entered size is stored capped at 300. Non-numeric input leaves the stored
                 ' setting unchanged.
-                intSendBlockSize = Math.Min(intSendBlockSize, 300)  'kein Sendeblock größer als 300
+                intSendBlockSize = Math.Min(intSendBlockSize, conMaxSendBlockSizeAllowed)  'kein Sendeblock größer als 300
                 My.Settings.SendBlockSize = intSendBlockSize
                 My.Settings.Save()
             End If
@@ -372,7 +372,7 @@ Public Class Form1
             ' The block size is read back from the settings and capped again, so a larger stored
             ' value still gives at most 300 prescriptions per block.
             intSendBlockNo = My.Settings.SendBlockSize
-            intSendBlockNo = Math.Min(intSendBlockNo, 300)  'kein Sendeblock größer als 300
+            intSendBlockNo = Math.Min(intSendBlockNo, conMaxSendBlockSizeAllowed)  'kein Sendeblock größer als 300
             lngFromCnt = frm.BuildSendePRezeptBlockFiles(intSendBlockNo, "", blnTestOnly)  'Sendeblock-Größe besser vom User abfragen lassen? Ist aber vermutlich auch nicht sooo wichtig, genauso gut kann man die maximale Größe hier generell auf 300 setzen. So bekommt man die meisten Lieferungen schnell am Tag und der Server wird nur langsam belastet. Bei größeren Sende-Paketen nehmen die Bearbeitungszeiten ansonsten rapide zu
             Me.Cursor = Cursors.Default
             MsgBox(lngFromCnt & " Sendeblöcke erstellt")
