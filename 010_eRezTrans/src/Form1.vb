@@ -317,7 +317,7 @@ Public Class Form1
             End While
             Dim TransNoArray() As String = Split(strResult, " ")
             For lngCnt As Integer = 0 To UBound(TransNoArray)
-                TransNoArray(lngCnt) = "'" & Strings.Right(("000000000" & TransNoArray(lngCnt)), 9) & "',"
+                TransNoArray(lngCnt) = "'" & Strings.Right(("000000000" & TransNoArray(lngCnt)), clsFiveRxDiv.conLenTransNo) & "',"
             Next lngCnt
             strResult = String.Concat(TransNoArray).Trim(","c)
             retVal = strResult

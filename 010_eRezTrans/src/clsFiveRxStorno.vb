@@ -32,9 +32,9 @@ Public Class clsFiveRxStorno
 
             ' Left-pads to nine digits, so 12345 becomes 000012345. Numbers of nine or more
             ' characters are sent unchanged.
-            If strTransaktionsNr.Length < 9 Then
-                strTransaktionsNr = StrDup(9, "0") & strTransaktionsNr
-                strTransaktionsNr = Right(strTransaktionsNr, 9)
+            If strTransaktionsNr.Length < clsFiveRxDiv.conLenTransNo Then
+                strTransaktionsNr = StrDup(clsFiveRxDiv.conLenTransNo, "0") & strTransaktionsNr
+                strTransaktionsNr = Right(strTransaktionsNr, clsFiveRxDiv.conLenTransNo)
             End If
 
             '------------------------
