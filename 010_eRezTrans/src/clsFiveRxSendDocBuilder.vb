@@ -289,11 +289,11 @@ Public Class clsFiveRxSendDocBuilder
 
             strTemp = pPositionNode.SelectSingleNode("RpExt/Headline/CreaTimestamp").InnerText
             strTemp = FormatFiveRxTimeStampToUniversalDate(strTemp)
-            ' Prescriptions created before the cut-off literal below are rejected as a whole.
+            ' Prescriptions created before the cut-off date below are rejected as a whole.
             Dim dtmCreaTimeStamp As DateTime = DateTime.Parse(strTemp)
             'Catch any eRezept with erstell-TimeStamp prior to the cut-off date. THESE must NOT be sent with this program !!!
-            If dtmCreaTimeStamp < #8/1/2012# Then
-                MsgBox("Bei Rezept-TransNr: " & intTransactionNo.ToString & " liegt der TimeStamp vor dem " & (#8/1/2012#).ToShortDateString & " - diese Rezepte können nicht mit dieser Version des Programms nicht mehr versendet werden!")
+            If dtmCreaTimeStamp < conFiveRxStartDate_1_07 Then
+                MsgBox("Bei Rezept-TransNr: " & intTransactionNo.ToString & " liegt der TimeStamp vor dem " & conFiveRxStartDate_1_07.ToShortDateString & " - diese Rezepte können nicht mit dieser Version des Programms nicht mehr versendet werden!")
                 Return Nothing
             End If
 
@@ -659,10 +659,10 @@ Public Class clsFiveRxSendDocBuilder
             ' gives "0000123" or "00000123". For any other version, or a non-numeric PZN, the
             ' marker "$ERROR$" is returned and written into the XML as is.
             Select Case strFiveRxVersion
-                Case "01.06", "01.07"
-                    Return Microsoft.VisualBasic.Right(Integer.Parse(strPZN).ToString("0000000"), "0000000".Length)
-                Case Is >= "01.08"
-                    Return Microsoft.VisualBasic.Right(Integer.Parse(strPZN).ToString("00000000"), "00000000".Length)
+                Case conFiveRxVersion_1_06, conFiveRxVersion_1_07
+                    Return Microsoft.VisualBasic.Right(Integer.Parse(strPZN).ToString(conFormatPZN_1_07), conFormatPZN_1_07.Length)
+                Case Is >= conFiveRxVersion_1_08
+                    Return Microsoft.VisualBasic.Right(Integer.Parse(strPZN).ToString(conFormatPZN_1_08), conFormatPZN_1_08.Length)
                 Case Else
                     Return "$ERROR$"
             End Select
@@ -675,10 +675,10 @@ Public Class clsFiveRxSendDocBuilder
     Friend Shared Function FormatPZN(ByVal intPZN As Integer, ByVal strFiveRxVersion As String) As String
         Try
             Select Case strFiveRxVersion
-                Case "01.06", "01.07"
-                    Return Microsoft.VisualBasic.Right(intPZN.ToString("0000000"), "0000000".Length)
-                Case Is >= "01.08"
-                    Return Microsoft.VisualBasic.Right(intPZN.ToString("00000000"), "00000000".Length)
+                Case conFiveRxVersion_1_06, conFiveRxVersion_1_07
+                    Return Microsoft.VisualBasic.Right(intPZN.ToString(conFormatPZN_1_07), conFormatPZN_1_07.Length)
+                Case Is >= conFiveRxVersion_1_08
+                    Return Microsoft.VisualBasic.Right(intPZN.ToString(conFormatPZN_1_08), conFormatPZN_1_08.Length)
                 Case Else
                     Return "$ERROR$"
             End Select

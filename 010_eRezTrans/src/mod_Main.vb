@@ -53,10 +53,10 @@ Module mod_Main
         If dtmForDate >= Convert.ToDateTime("2022-06-01") Then
             Return conFiveRxVersion_1_10
         End If
-        If dtmForDate >= Convert.ToDateTime("2013-01-01") Then
+        If dtmForDate >= conFiveRxStartDate_1_08 Then
             Return conFiveRxVersion_1_08
         End If
-        If dtmForDate >= Convert.ToDateTime("2012-08-01") Then
+        If dtmForDate >= conFiveRxStartDate_1_07 Then
             Return conFiveRxVersion_1_07
         End If
         Return conFiveRxVersion_1_06
