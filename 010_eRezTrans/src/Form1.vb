@@ -229,10 +229,10 @@ Public Class Form1
             If cbxGKV.CheckState = CheckState.Checked Then
                 ' GKV covers type IDs 1 and 2, and PKV covers 3. If only PKV is checked the list
                 ' is ",3", and the Trim below turns it into "3".
-                strRezTyps = Convert.ToString(1) & "," & Convert.ToString(2)
+                strRezTyps = CInt(RezTypEnum.rezTypID_GKV) & "," & CInt(RezTypEnum.rezTypID_GKV_SprechBed)
             End If
             If cbxPKV.CheckState = CheckState.Checked Then
-                strRezTyps = strRezTyps & "," & Convert.ToString(3)
+                strRezTyps = strRezTyps & "," & CInt(RezTypEnum.rezTypID_PKV)
             End If
             strRezTyps = strRezTyps.Trim(","c)
             If strRezTyps.Length > 0 Then
