@@ -330,11 +330,11 @@ Public Class Form1
 
 
     Private Sub btnBuildPRezDoc_Click(sender As Object, e As EventArgs) Handles btnBuildPRezDoc.Click
-        Dim frm As New clsFiveRxSendDocBuilder
+        Dim objDocBuilder As New clsFiveRxSendDocBuilder
 
-        Dim lngFromCnt As Integer = 0
+        Dim intBlockFileCnt As Integer = 0
         Dim strCrit As String = String.Empty
-        Dim intSendBlockNo As Integer = 1
+        Dim intBlockSize As Integer = 1
         Dim blnTestOnly As Boolean
         Dim intSendBlockSize As Integer = 0
         Try
@@ -368,14 +368,14 @@ Public Class Form1
                 Exit Sub
             End If
             Me.Cursor = Cursors.WaitCursor
-            frm.LoadSendeRezeptData(strCrit)
+            objDocBuilder.LoadSendeRezeptData(strCrit)
             ' The block size is read back from the settings and capped again, so a larger stored
             ' value still gives at most 300 prescriptions per block.
-            intSendBlockNo = My.Settings.SendBlockSize
-            intSendBlockNo = Math.Min(intSendBlockNo, conMaxSendBlockSizeAllowed)  'kein Sendeblock größer als 300
-            lngFromCnt = frm.BuildSendePRezeptBlockFiles(intSendBlockNo, "", blnTestOnly)  'Sendeblock-Größe besser vom User abfragen lassen? Ist aber vermutlich auch nicht sooo wichtig, genauso gut kann man die maximale Größe hier generell auf 300 setzen. So bekommt man die meisten Lieferungen schnell am Tag und der Server wird nur langsam belastet. Bei größeren Sende-Paketen nehmen die Bearbeitungszeiten ansonsten rapide zu
+            intBlockSize = My.Settings.SendBlockSize
+            intBlockSize = Math.Min(intBlockSize, conMaxSendBlockSizeAllowed)  'kein Sendeblock größer als 300
+            intBlockFileCnt = objDocBuilder.BuildSendePRezeptBlockFiles(intBlockSize, "", blnTestOnly)  'Sendeblock-Größe besser vom User abfragen lassen? Ist aber vermutlich auch nicht sooo wichtig, genauso gut kann man die maximale Größe hier generell auf 300 setzen. So bekommt man die meisten Lieferungen schnell am Tag und der Server wird nur langsam belastet. Bei größeren Sende-Paketen nehmen die Bearbeitungszeiten ansonsten rapide zu
             Me.Cursor = Cursors.Default
-            MsgBox(lngFromCnt & " Sendeblöcke erstellt")
+            MsgBox(intBlockFileCnt & " Sendeblöcke erstellt")
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             MsgBox(ex.Message & vbNewLine & ex.StackTrace)
@@ -385,7 +385,7 @@ Public Class Form1
     Private Sub ShowRezListOnCurCrit()
         Dim strPRezCritSQL As String = ""
         Dim strCritSQL As String = ""
-        Dim frm As New clsFiveRxSendDocBuilder
+        Dim objDocBuilder As New clsFiveRxSendDocBuilder
         Dim frmRpList As frmRpListShow
         Try
             Me.Cursor = Cursors.WaitCursor
@@ -396,12 +396,12 @@ Public Class Form1
                 Me.Cursor = Cursors.Default
                 Exit Sub
             End If
-            frm.LoadSendeRezeptData(strCritSQL)
+            objDocBuilder.LoadSendeRezeptData(strCritSQL)
             frmRpList = New frmRpListShow
             With frmRpList.ctlRpList
                 ' The GesamtBrutto and GesamtZuzahl columns must exist in RpDataTable, otherwise
                 ' the lookup throws. "C" formats them as currency in the current culture.
-                .DataSource = frm.RpDataTable
+                .DataSource = objDocBuilder.RpDataTable
                 .Columns("GesamtBrutto").DefaultCellStyle.Format = "C"
                 .Columns("GesamtZuzahl").DefaultCellStyle.Format = "C"
             End With
@@ -424,9 +424,9 @@ Public Class Form1
 
     End Function
     Private Sub btnSendFilesToServer_Click(sender As Object, e As EventArgs) Handles btnSendFilesToServer.Click
-        Dim frm As New clsFiveRxSender
+        Dim objSender As New clsFiveRxSender
 
-        Dim lngFromCnt As Integer = 0
+        Dim intSentCnt As Integer = 0
         Try
             ' Confirmation is only asked for more than one checked file.
             If lbxToSendFilesList.CheckedItems.Count > 1 Then
@@ -438,9 +438,9 @@ Public Class Form1
             ' Clears the progress labels first so that values from an earlier run are not shown
             ' during this send.
             ClearProgressInfos()
-            lngFromCnt = frm.SendSelectedBlockFiles()
+            intSentCnt = objSender.SendSelectedBlockFiles()
             Me.Cursor = Cursors.Default
-            MsgBox(lngFromCnt & " Sende-Block-Files bearbeitet")
+            MsgBox(intSentCnt & " Sende-Block-Files bearbeitet")
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             MsgBox(ex.Message & vbNewLine & ex.StackTrace)
@@ -448,7 +448,7 @@ Public Class Form1
     End Sub
 
     Private Sub btnStorniereRezept_Click(sender As Object, e As EventArgs) Handles btnStorniereRezept.Click
-        Dim frm As New clsFiveRxStorno
+        Dim objStorno As New clsFiveRxStorno
 
         Try
             ClearWebBrowserControl()
@@ -462,7 +462,7 @@ Public Class Form1
                 Exit Sub
             Else
                 Me.Cursor = Cursors.WaitCursor
-                Call frm.StorniereRezept(txtStornoTransaktionsNr.Text.Trim, txtStornoErstellungsJahr.Text.Trim, "")
+                Call objStorno.StorniereRezept(txtStornoTransaktionsNr.Text.Trim, txtStornoErstellungsJahr.Text.Trim, "")
 
                 Me.Cursor = Cursors.Default
             End If
@@ -474,7 +474,7 @@ Public Class Form1
     End Sub
 
     Private Sub btnLadeStatusRezept_Click(sender As Object, e As EventArgs) Handles btnLadeStatusRezept.Click
-        Dim frm As New clsFiveRxStatus
+        Dim objStatus As New clsFiveRxStatus
         Dim strLadeStatusPer As String = String.Empty
         Dim strFilter As String = String.Empty
         Try
@@ -497,15 +497,15 @@ Public Class Form1
                 Case "perLieferID"
                     strFilter = cboLieferIDStatusFilter.Text
                     Call clsToolsDiv.GetAlternativeValue(strFilter, "", "ALLE", True)
-                    Call frm.LadeStatusRezept(strLadeStatusPer, Me.txtLieferId.Text.Trim, strFilter, "ALLE", "transaktionsNummer", "", "")
+                    Call objStatus.LadeStatusRezept(strLadeStatusPer, Me.txtLieferId.Text.Trim, strFilter, "ALLE", "transaktionsNummer", "", "")
 
                 Case "perStatus"
                     strFilter = cboStatusFilter.Text
                     Call clsToolsDiv.GetAlternativeValue(strFilter, "", "ALLE", True)
-                    Call frm.LadeStatusRezept(strLadeStatusPer, "", "ALLE", strFilter, "transaktionsNummer", "", "")
+                    Call objStatus.LadeStatusRezept(strLadeStatusPer, "", "ALLE", strFilter, "transaktionsNummer", "", "")
 
                 Case "perRezeptID"
-                    Call frm.LadeStatusRezept(strLadeStatusPer, "", "ALLE", "ALLE", "transaktionsNummer", clsFiveRxDiv.FormatTransaktionsNummer(Me.txtTransaktionsNr.Text.Trim), Me.txtStatusErstellungsJahr.Text.Trim)
+                    Call objStatus.LadeStatusRezept(strLadeStatusPer, "", "ALLE", "ALLE", "transaktionsNummer", clsFiveRxDiv.FormatTransaktionsNummer(Me.txtTransaktionsNr.Text.Trim), Me.txtStatusErstellungsJahr.Text.Trim)
 
             End Select
 
@@ -670,20 +670,20 @@ Public Class Form1
 
     Private Sub btnOpenConfigInIE_Click(sender As Object, e As EventArgs) Handles btnOpenConfigInIE.Click
         Try
-            Dim strDLLName As String = Application.ExecutablePath & ".config"
-            Call clsToolsDiv.StartIE(strDLLName)
+            Dim strConfigFullPath As String = Application.ExecutablePath & ".config"
+            Call clsToolsDiv.StartIE(strConfigFullPath)
         Catch ex As Exception
             MsgBox(ex.Message & vbNewLine & ex.StackTrace)
         End Try
     End Sub
 
     Private Sub btnOpenConfigInNotepad_Click(sender As Object, e As EventArgs) Handles btnOpenConfigInNotepad.Click
-        Dim strDLLName As String
-        Dim strLastResult As String = String.Empty
+        Dim strConfigFullPath As String
+        Dim strCmdLine As String = String.Empty
         Try
-            strDLLName = Application.ExecutablePath & ".config"
-            strLastResult = "Notepad.exe " & """" & strDLLName & """"
-            Shell(strLastResult, AppWinStyle.NormalFocus)
+            strConfigFullPath = Application.ExecutablePath & ".config"
+            strCmdLine = "Notepad.exe " & """" & strConfigFullPath & """"
+            Shell(strCmdLine, AppWinStyle.NormalFocus)
         Catch ex As Exception
             MsgBox(ex.Message & vbNewLine & ex.StackTrace)
         End Try
@@ -695,7 +695,7 @@ Public Class Form1
 
     Private Sub btnOpenFileDlgSBMainDB_Click(sender As Object, e As EventArgs) Handles btnOpenFileDlgSBMainDB.Click
         Dim strPath As String = String.Empty
-        Dim xOpenDlg As New OpenFileDialog
+        Dim dlgOpenFile As New OpenFileDialog
         Dim strTmp As String = String.Empty
         Try
             strPath = GetSBDatFullPathFromRegistry()
@@ -704,14 +704,14 @@ Public Class Form1
                 ' folder, because GetParent is applied to a directory.
                 strPath = IO.Directory.GetParent(Application.ExecutablePath).FullName
             End If
-            xOpenDlg.InitialDirectory = IO.Directory.GetParent(strPath).FullName
-            xOpenDlg.CheckFileExists = True
-            xOpenDlg.CheckPathExists = True
-            xOpenDlg.DefaultExt = ".mdb"
-            xOpenDlg.FileName = "SBDat2k.mdb"
-            Dim xChoosen As DialogResult = xOpenDlg.ShowDialog()
-            If xChoosen = DialogResult.OK Then
-                strPath = xOpenDlg.FileName
+            dlgOpenFile.InitialDirectory = IO.Directory.GetParent(strPath).FullName
+            dlgOpenFile.CheckFileExists = True
+            dlgOpenFile.CheckPathExists = True
+            dlgOpenFile.DefaultExt = ".mdb"
+            dlgOpenFile.FileName = "SBDat2k.mdb"
+            Dim dlgRes As DialogResult = dlgOpenFile.ShowDialog()
+            If dlgRes = DialogResult.OK Then
+                strPath = dlgOpenFile.FileName
                 If strPath.Length > 0 Then
                     txtSetSBDatFullPath.Text = strPath
                 End If
@@ -730,12 +730,12 @@ Public Class Form1
 
     Private Sub btnOpenFolderDlgFiveRxToSendFolderFullPath_Click(sender As Object, e As EventArgs) Handles btnOpenFolderDlgFiveRxToSendFolderFullPath.Click
         Dim strPath As String = String.Empty
-        Dim xOpenDlg As New FolderBrowserDialog
+        Dim dlgFolderBrowser As New FolderBrowserDialog
         Dim strTmp As String = String.Empty
         Try
-            Dim xChoosen As DialogResult = xOpenDlg.ShowDialog
-            If xChoosen = DialogResult.OK Then
-                strPath = xOpenDlg.SelectedPath
+            Dim dlgRes As DialogResult = dlgFolderBrowser.ShowDialog
+            If dlgRes = DialogResult.OK Then
+                strPath = dlgFolderBrowser.SelectedPath
                 If strPath.Length > 0 Then
                     ' A trailing backslash keeps the chosen path in the same form as the suggested
                     ' one.
@@ -771,11 +771,11 @@ Public Class Form1
     End Sub
 
     Private Sub btnTestWebServiceInIE_Click(sender As Object, e As EventArgs) Handles btnTestWebServiceInIE.Click
-        Dim strDLLName As String = String.Empty
+        Dim strWebServiceAdress As String = String.Empty
         Try
-            strDLLName = txtSetWebServiceAdress.Text
-            If strDLLName.Length > 0 Then
-                Call clsToolsDiv.StartIE(strDLLName)
+            strWebServiceAdress = txtSetWebServiceAdress.Text
+            If strWebServiceAdress.Length > 0 Then
+                Call clsToolsDiv.StartIE(strWebServiceAdress)
             Else
                 MsgBox("Bitte zunächst die Adresse eingeben!")
             End If
@@ -875,12 +875,12 @@ Public Class Form1
     End Sub
 
     Private Sub btnLadeVersionFiveRxService_Click(sender As Object, e As EventArgs) Handles btnLadeVersionFiveRxService.Click
-        Dim iFiveRxVersion As New clsFiveRxVersion(Me)
+        Dim objFiveRxVersion As New clsFiveRxVersion(Me)
         Dim strVersion As String = ""
         Try
             ClearWebBrowserControl()
             Me.Cursor = Cursors.WaitCursor
-            iFiveRxVersion.LadeRzVersion(strVersion)
+            objFiveRxVersion.LadeRzVersion(strVersion)
             Me.Cursor = Cursors.Default
             ' "$ERROR$" and an empty result are shown without the RESPONSE header.
             If Not String.IsNullOrEmpty(strVersion) AndAlso strVersion <> "$ERROR$" Then
