@@ -15,7 +15,7 @@ Public Class clsFiveRxSender
         Dim lngCnt As Integer = 0
         Dim blnSentSuccessfull As Boolean = False
         Dim strSendOKFullPath As String = String.Empty
-        Dim strReceivedFromServerFullPath As String = String.Empty
+        Dim strSendFileFullPath As String = String.Empty
         Dim strFileNameOnly As String = String.Empty
         Dim itm As Object = Nothing             'Eigner Typ der ListBox ist Object
         Dim iCnt As Integer = 0
@@ -25,7 +25,7 @@ Public Class clsFiveRxSender
         ' One detached element is reused for every file. SendBlockFile only replaces its content
         ' when the service returns a non-empty reply.
         Dim xmlDocServiceResponse As Xml.XmlNode = New Xml.XmlDocument().CreateElement("ServiceResponse")
-        Dim listRezSenkenIDs As List(Of String)
+        Dim listSentRezIDs As List(Of String)
 
         Try
             'Wie viele Dateien sind ausgewählt zum Senden
@@ -33,17 +33,17 @@ Public Class clsFiveRxSender
 
             For iCnt = 0 To inCheckedItemsCount - 1
                 itm = Form1.lbxToSendFilesList.CheckedItems(iCnt)
-                strReceivedFromServerFullPath = Form1.lbxToSendFilesList.CheckedItems(iCnt).ToString
+                strSendFileFullPath = Form1.lbxToSendFilesList.CheckedItems(iCnt).ToString
 
-                strFileNameOnly = IO.Path.GetFileName(strReceivedFromServerFullPath)
+                strFileNameOnly = IO.Path.GetFileName(strSendFileFullPath)
 
                 ' Block file names are four, two and two digits, a dot, exactly 32 more characters
                 ' and .xml. SendBlockFile checks the same pattern.
                 If strFileNameOnly Like g_conSendBlockFileNamePattern Then
-                    Form1.lblCurSendBlockFileName.Text = strReceivedFromServerFullPath
+                    Form1.lblCurSendBlockFileName.Text = strSendFileFullPath
 
                     'Den Inhalt der zu sendenden Datei laden
-                    xmlDocToSend.Load(strReceivedFromServerFullPath)
+                    xmlDocToSend.Load(strSendFileFullPath)
 
                     ' The request is loaded before sending because SendBlockFile rewrites and
                     ' moves the file. This unmodified copy later maps transaction numbers to
@@ -52,22 +52,22 @@ Public Class clsFiveRxSender
                     xmlDocServiceResponse.RemoveAll()
                     ' Only the last checked item asks for the browser view, so the pane ends on
                     ' the final archived file. If that item is skipped, nothing is shown.
-                    blnSentSuccessfull = SendBlockFile(strReceivedFromServerFullPath, strLieferId, xmlDocServiceResponse, CBool(iCnt = inCheckedItemsCount - 1))
+                    blnSentSuccessfull = SendBlockFile(strSendFileFullPath, strLieferId, xmlDocServiceResponse, CBool(iCnt = inCheckedItemsCount - 1))
                     Form1.lblLieferIdReturn.Text = strLieferId
 
                     If blnSentSuccessfull = True Then
                         lngCnt += 1
                         Form1.lblCurSendBlockFileCnt.Text = lngCnt.ToString
 
-                        listRezSenkenIDs = GetSuccessfullSentRezIDList(xmlDocToSend, xmlDocServiceResponse)
+                        listSentRezIDs = GetSuccessfullSentRezIDList(xmlDocToSend, xmlDocServiceResponse)
                         ' The submission date is written only after a successful send, using the
                         ' IDs confirmed in this file's reply.
-                        SetRezAbrAbgDatOnRezIDList(listRezSenkenIDs)
+                        SetRezAbrAbgDatOnRezIDList(listSentRezIDs)
 
                         Form1.Refresh()
                         Threading.Thread.Sleep(500)
                     Else
-                        If MsgBox("Das Versenden der Datei" & vbNewLine & strReceivedFromServerFullPath & vbNewLine & "war nicht erfolgreich!" & vbNewLine &
+                        If MsgBox("Das Versenden der Datei" & vbNewLine & strSendFileFullPath & vbNewLine & "war nicht erfolgreich!" & vbNewLine &
                                   "Möchten Sie den Versand weiterer anstehender Dateien unterbrechen?",
                                       MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
 
