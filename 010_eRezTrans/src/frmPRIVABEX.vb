@@ -262,7 +262,7 @@ Public Class frmPRIVABEX
                     blnMissingDataHappened = True
                 End If
 
-                strCell = GetPRIVABEXManufacturerIdFromMedikamentMap(_setPRIVABEX, intGPID.ToString, "")
+                strCell = GetPRIVABEXManufacturerIdFromBezugsquelleMap(_setPRIVABEX, intGPID.ToString, "")
                 If Not String.IsNullOrEmpty(strCell) Then
                     recNew.Item("manufacturer") = strCell
                 Else
@@ -592,7 +592,7 @@ Public Class frmPRIVABEX
                     SetWebFormFieldValue(hFrm, "LiefDat_Jahr", Convert.ToDateTime(dtVerfallSB).Year.ToString("0000"), "value")
                 End If
 
-                strCell = GetPRIVABEXManufacturerIdFromMedikamentMap(_setPRIVABEX, intGPIDLieferant.ToString, "0")
+                strCell = GetPRIVABEXManufacturerIdFromBezugsquelleMap(_setPRIVABEX, intGPIDLieferant.ToString, "0")
                 SetWebFormFieldValue(hFrm, "LieferantGPID", strCell, "value")
 
                 ' True lets the form lack this field without an error.
@@ -728,7 +728,7 @@ Public Class frmPRIVABEX
     ''' <summary>
     ''' Same rule as the medicine lookup, keyed on the supplier partner ID in BezugsquelleMap.
     ''' </summary>
-    Friend Function GetPRIVABEXManufacturerIdFromMedikamentMap(setDoc As XmlDocument, strSBLiefGPID As String, Optional strRetIfNotFound As String = "0") As String
+    Friend Function GetPRIVABEXManufacturerIdFromBezugsquelleMap(setDoc As XmlDocument, strSBLiefGPID As String, Optional strRetIfNotFound As String = "0") As String
         Dim xmlLiefID As XmlNode = Nothing
 
         Try
@@ -774,29 +774,29 @@ Public Class frmPRIVABEX
     ''' <summary>
     ''' A missing node gives form 0. A non-numeric value throws, and the Catch also returns 0.
     ''' </summary>
-    Friend Function GetWebFormIdx(x As DataContentEnum) As Integer
-        Dim strWFIdx As Integer = 0
+    Friend Function GetWebFormIdx(intDataContentID As DataContentEnum) As Integer
+        Dim intWebFormIdx As Integer = 0
         Dim xmlWebFormIdx As XmlNode = Nothing
 
         Try
-            Select Case x
+            Select Case intDataContentID
                 Case DataContentEnum.DataContent_Rezept
                     xmlWebFormIdx = _setPRIVABEX.DocumentElement.SelectSingleNode("DocFormIdx")
                     If xmlWebFormIdx IsNot Nothing Then
-                        strWFIdx = Integer.Parse(xmlWebFormIdx.InnerText)
+                        intWebFormIdx = Integer.Parse(xmlWebFormIdx.InnerText)
                     Else
-                        strWFIdx = 0
+                        intWebFormIdx = 0
                     End If
                 Case DataContentEnum.DataContent_PatStammDaten
                     xmlWebFormIdx = _setPRIVABEX.DocumentElement.SelectSingleNode("DocFormIdxPat")
                     If xmlWebFormIdx IsNot Nothing Then
-                        strWFIdx = Integer.Parse(xmlWebFormIdx.InnerText)
+                        intWebFormIdx = Integer.Parse(xmlWebFormIdx.InnerText)
                     Else
-                        strWFIdx = 0
+                        intWebFormIdx = 0
                     End If
             End Select
 
-            Return strWFIdx
+            Return intWebFormIdx
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & ex.StackTrace)
