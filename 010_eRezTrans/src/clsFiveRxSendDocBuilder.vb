@@ -225,19 +225,19 @@ Public Class clsFiveRxSendDocBuilder
 #Region "Private Class Methods"
 
     Private Sub CreateSendeRezeptDocBasicStructure(ByRef xmlDoc As XmlDocument, Optional blnMarkAsTEST As Boolean = False)
-        Dim strXMLProcessingInstruction As String = "<rzeLeistung><rzLeistungHeader><sendHeader><rzKdNr></rzKdNr><avsSw><hrst></hrst><nm></nm><vs></vs></avsSw><apoIk></apoIk><test>0</test><pw></pw></sendHeader><sndId>0</sndId></rzLeistungHeader></rzeLeistung>"
+        Dim strXMLBasicStructure As String = "<rzeLeistung><rzLeistungHeader><sendHeader><rzKdNr></rzKdNr><avsSw><hrst></hrst><nm></nm><vs></vs></avsSw><apoIk></apoIk><test>0</test><pw></pw></sendHeader><sndId>0</sndId></rzLeistungHeader></rzeLeistung>"
 
         If blnMarkAsTEST = True Then
             ' The count -1 replaces every match and CompareMethod.Text ignores case. The skeleton
             ' holds one test element.
-            strXMLProcessingInstruction = Replace(strXMLProcessingInstruction, "<test>0</test>", "<test>1</test>", 1, -1, CompareMethod.Text)
+            strXMLBasicStructure = Replace(strXMLBasicStructure, "<test>0</test>", "<test>1</test>", 1, -1, CompareMethod.Text)
         End If
 
-        xmlDoc.LoadXml(clsFiveRxDiv.GetFiveRxXMLProcessingInstruction() & vbCrLf & strXMLProcessingInstruction)
+        xmlDoc.LoadXml(clsFiveRxDiv.GetFiveRxXMLProcessingInstruction() & vbCrLf & strXMLBasicStructure)
     End Sub
 
     Private Sub CreatePRezeptBasicStructure(ByRef xmlDoc As XmlDocument)
-        Dim strXMLProcessingInstruction As String = "<rzLeistungInhalt>" & vbCrLf & _
+        Dim strXMLBasicStructure As String = "<rzLeistungInhalt>" & vbCrLf & _
                                                     "<eLeistungHeader>" & vbCrLf & _
                                                     "<avsId>0</avsId>" & vbCrLf & _
                                                     "</eLeistungHeader>" & vbCrLf & _
@@ -247,7 +247,7 @@ Public Class clsFiveRxSendDocBuilder
                                                     "</eLeistungBody>" & vbCrLf & _
                                                     "</rzLeistungInhalt>"
 
-        xmlDoc.LoadXml(clsFiveRxDiv.GetFiveRxXMLProcessingInstruction() & vbCrLf & strXMLProcessingInstruction)
+        xmlDoc.LoadXml(clsFiveRxDiv.GetFiveRxXMLProcessingInstruction() & vbCrLf & strXMLBasicStructure)
     End Sub
 
     Private Function CreatePRezeptForCurDataRow(ByRef dr As DataRow) As XmlDocument
@@ -256,7 +256,7 @@ Public Class clsFiveRxSendDocBuilder
         Dim pPositionParentNode As XmlNode
         Dim intRezID As Integer, strTemp As String
         Dim intTransactionNo As Integer, strERezDoc As String
-        Dim xmlDocEXRxDoc As New XmlDocument
+        Dim xmlERezDoc As New XmlDocument
         Dim pPositionNode As XmlNode, pWirkstoffNode As XmlNode, pWirkstoffParentNode As XmlNode, chargeNode As XmlNode
         Dim pPosCount As Integer = 0
 
@@ -278,10 +278,10 @@ Public Class clsFiveRxSendDocBuilder
             intTransactionNo = dr("eRezTransNo")
             strERezDoc = dr("eRezXML").ToString
             If strERezDoc.Length > 0 Then
-                xmlDocEXRxDoc.LoadXml(clsFiveRxDiv.GetFiveRxXMLProcessingInstruction() & vbCrLf & strERezDoc)
+                xmlERezDoc.LoadXml(clsFiveRxDiv.GetFiveRxXMLProcessingInstruction() & vbCrLf & strERezDoc)
                 ' Only position 1 is sent. Without it the next lookup throws and the prescription
                 ' is skipped.
-                pPositionNode = xmlDocEXRxDoc.SelectSingleNode("eRez/PosList/Pos[PosNo=1]")
+                pPositionNode = xmlERezDoc.SelectSingleNode("eRez/PosList/Pos[PosNo=1]")
             Else
                 MsgBox("Bei Rezept-ID: " & intRezID & " Fehlen die eRezept-Daten!")
                 Return Nothing
