@@ -18,7 +18,7 @@ Public Class clsFiveRxStorno
         Dim xmlDoc As New Xml.XmlDocument
         Dim xmlStorno_Resp_ReturnDoc As New Xml.XmlDocument
         Dim xmlNode As Xml.XmlNode
-        Dim strStornoMovedFilePath As String
+        Dim strStornoFilePath As String
         Dim blnStornoKonnteKorrektAusgeführtWerden As Boolean = False
 
         Try
@@ -27,7 +27,7 @@ Public Class clsFiveRxStorno
 
             '-----------------------------------------------------------------------------
             'Festlegen, in welches File die Request-Anfrage abgelegt werden soll
-            strStornoMovedFilePath = IO.Path.Combine(My.Settings.FiveRxToSendFolderFullPath(),
+            strStornoFilePath = IO.Path.Combine(My.Settings.FiveRxToSendFolderFullPath(),
                                                      "storno_" & strTransaktionsNr & ".xml")
 
             ' Left-pads to nine digits, so 12345 becomes 000012345. Numbers of nine or more
@@ -103,14 +103,14 @@ Public Class clsFiveRxStorno
             ' is moved to the archive; otherwise the file stays in the send folder. Its storno_
             ' name never matches the block file pattern in clsFiveRxSender, so it is not sent as
             ' prescriptions.
-            xmlDoc.Save(strStornoMovedFilePath)
+            xmlDoc.Save(strStornoFilePath)
 
 
             If blnStornoKonnteKorrektAusgeführtWerden = True Then
                 'Die Request XML-Datei in das Archive-Verzeichnis verschieben.
                 Dim strBrowserFilePath As String
                 ' Archive subfolders are grouped by the year and month of the cancellation.
-                strBrowserFilePath = clsToolsDiv.MoveFileToSubfolder(strStornoMovedFilePath, "Archiv/" & DateTime.Now.ToString("yyyy-MM"))
+                strBrowserFilePath = clsToolsDiv.MoveFileToSubfolder(strStornoFilePath, "Archiv/" & DateTime.Now.ToString("yyyy-MM"))
 
                 'Im Browser das verschobene File öffnen
                 Form1.WebBrowser1.Navigate(strBrowserFilePath)
