@@ -144,7 +144,7 @@ Public Class clsToolsDiv
 
 	Public Shared Function MoveFileToSubfolder(ByVal strFileFullPath As String, Optional ByVal strSubFolderName As String = "Archiv") As String
 		Dim strNewPath As String
-		Dim NewFile As FileInfo
+		Dim fiFile As FileInfo
 		Dim strSubPath As String
 		Dim strSubFileNameSuffix As String
 		Dim lngCounter As Integer = 0
@@ -154,10 +154,10 @@ Public Class clsToolsDiv
 				Return "$ERROR$"
 			End If
 
-			NewFile = New FileInfo(strFileFullPath)
+			fiFile = New FileInfo(strFileFullPath)
 
 			'Pfad zum Archivordner festlegen
-			strSubPath = System.IO.Path.Combine(NewFile.Directory.FullName, strSubFolderName)
+			strSubPath = System.IO.Path.Combine(fiFile.Directory.FullName, strSubFolderName)
 			'Archivordner erstellen falls dieser nicht existiert
 			If Not Directory.Exists(strSubPath) Then
 				Directory.CreateDirectory(strSubPath)
@@ -178,7 +178,7 @@ Public Class clsToolsDiv
 			Loop
 
 			'Datei mit bestehendem Namen verschieben
-			NewFile.MoveTo(strNewPath)
+			fiFile.MoveTo(strNewPath)
 
 			Return strNewPath
 		Catch ex As Exception
