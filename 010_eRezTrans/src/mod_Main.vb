@@ -122,21 +122,21 @@ Module mod_Main
     Public Sub LoadAutoConfigByRegistry()
         Dim strSBDatFullPath As String = String.Empty
         Dim strFiveRxToSendFolderFullPath As String = String.Empty
-        Dim OpenFileDialog1 As New OpenFileDialog
+        Dim dlgOpenFile As New OpenFileDialog
         Dim dlgRes As DialogResult
         Dim strInfo As String = String.Empty
 
         Try
             strSBDatFullPath = GetSBDatFullPathFromRegistry()
             If strSBDatFullPath.Length = 0 Then
-                OpenFileDialog1.CheckFileExists = True
-                OpenFileDialog1.CheckPathExists = True
-                OpenFileDialog1.DefaultExt = ".mdb"
-                OpenFileDialog1.FileName = "SBDat2k.mdb"
+                dlgOpenFile.CheckFileExists = True
+                dlgOpenFile.CheckPathExists = True
+                dlgOpenFile.DefaultExt = ".mdb"
+                dlgOpenFile.FileName = "SBDat2k.mdb"
 
-                dlgRes = OpenFileDialog1.ShowDialog
+                dlgRes = dlgOpenFile.ShowDialog
                 If dlgRes = DialogResult.OK Then
-                    strSBDatFullPath = OpenFileDialog1.FileName
+                    strSBDatFullPath = dlgOpenFile.FileName
                 Else
                     strSBDatFullPath = String.Empty
                 End If
@@ -214,7 +214,7 @@ Module mod_Main
         End Try
     End Sub
 
-    Public Function SetConfigValue(ByVal strSetName As String, ByVal strValue As String, Optional ByRef Dcfg As XmlDocument = Nothing, Optional blnSaveToFile As Boolean = True) As Boolean
+    Public Function SetConfigValue(ByVal strSetName As String, ByVal strValue As String, Optional ByRef xmlCfg As XmlDocument = Nothing, Optional blnSaveToFile As Boolean = True) As Boolean
 
         Dim xmlnodValue As XmlNode
         Dim strXMLLookupFilter As String = String.Empty
@@ -223,18 +223,18 @@ Module mod_Main
         Try
             ' When no document is passed, one is loaded here and handed back through the ByRef
             ' parameter.
-            If Dcfg Is Nothing Then
-                Dcfg = New XmlDocument
-                GetApplConfigAsXMLDoc(Dcfg)
+            If xmlCfg Is Nothing Then
+                xmlCfg = New XmlDocument
+                GetApplConfigAsXMLDoc(xmlCfg)
             End If
             ' The name is placed inside double quotes in the XPath, so it must not contain a
             ' quote. Only settings in the applicationSettings section are found. An unknown name
             ' yields Nothing, the next line throws, and the function returns False.
             strXMLLookupFilter = "applicationSettings/eRezTrans.My.MySettings/setting[@name=""" & strSetName & """]/value"
-            xmlnodValue = Dcfg.DocumentElement.SelectSingleNode(strXMLLookupFilter)
+            xmlnodValue = xmlCfg.DocumentElement.SelectSingleNode(strXMLLookupFilter)
             xmlnodValue.InnerText = strValue
 
-            If blnSaveToFile Then Dcfg.Save(GetApplConfigFullPath())
+            If blnSaveToFile Then xmlCfg.Save(GetApplConfigFullPath())
 
             Return True
 
@@ -267,7 +267,7 @@ Module mod_Main
         End Try
     End Function
 
-    Public Sub GetApplConfigAsXMLDoc(ByRef Dcfg As XmlDocument)
+    Public Sub GetApplConfigAsXMLDoc(ByRef xmlCfg As XmlDocument)
         Dim strCurConfigFullPath As String = String.Empty
 
         Try
@@ -275,7 +275,7 @@ Module mod_Main
             strCurConfigFullPath = GetApplConfigFullPath()
             ' On failure the message is shown and nothing is thrown, so the caller keeps an empty
             ' document whose DocumentElement is Nothing.
-            Dcfg.Load(strCurConfigFullPath)
+            xmlCfg.Load(strCurConfigFullPath)
 
         Catch ex As Exception
             MsgBox(String.Concat(ex.Message, vbCrLf, ex.StackTrace))
