@@ -125,7 +125,6 @@ Public Class Form1
         Dim sbDBCon As New System.Data.OleDb.OleDbConnection
 
         Dim dbCmd As System.Data.OleDb.OleDbCommand
-        Dim strSQL As String
         Dim dbTbl As New DataTable("LAList")
         Dim dbAdapter As New System.Data.OleDb.OleDbDataAdapter
         Try
@@ -383,7 +382,6 @@ Public Class Form1
     End Sub
 
     Private Sub ShowRezListOnCurCrit()
-        Dim strPRezCritSQL As String = ""
         Dim strCritSQL As String = ""
         Dim objDocBuilder As New clsFiveRxSendDocBuilder
         Dim frmRpList As frmRpListShow
@@ -696,7 +694,6 @@ Public Class Form1
     Private Sub btnOpenFileDlgSBMainDB_Click(sender As Object, e As EventArgs) Handles btnOpenFileDlgSBMainDB.Click
         Dim strPath As String = String.Empty
         Dim dlgOpenFile As New OpenFileDialog
-        Dim strTmp As String = String.Empty
         Try
             strPath = GetSBDatFullPathFromRegistry()
             If strPath.Length = 0 Then
@@ -731,7 +728,6 @@ Public Class Form1
     Private Sub btnOpenFolderDlgFiveRxToSendFolderFullPath_Click(sender As Object, e As EventArgs) Handles btnOpenFolderDlgFiveRxToSendFolderFullPath.Click
         Dim strPath As String = String.Empty
         Dim dlgFolderBrowser As New FolderBrowserDialog
-        Dim strTmp As String = String.Empty
         Try
             Dim dlgRes As DialogResult = dlgFolderBrowser.ShowDialog
             If dlgRes = DialogResult.OK Then

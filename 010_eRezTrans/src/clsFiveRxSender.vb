@@ -14,10 +14,8 @@ Public Class clsFiveRxSender
         'Angepasst am: 30.07.2015  Sub SetRezAbrAbgDatOnRezIDList wird nun nach erfolgreichem Senden aufgerufen.
         Dim lngCnt As Integer = 0
         Dim blnSentSuccessfull As Boolean = False
-        Dim strSendOKFullPath As String = String.Empty
         Dim strSendFileFullPath As String = String.Empty
         Dim strFileNameOnly As String = String.Empty
-        Dim itm As Object = Nothing             'Eigner Typ der ListBox ist Object
         Dim iCnt As Integer = 0
         Dim inCheckedItemsCount As Integer = 0
         Dim strLieferId As String = String.Empty
@@ -32,7 +30,6 @@ Public Class clsFiveRxSender
             inCheckedItemsCount = Form1.lbxToSendFilesList.CheckedItems.Count()
 
             For iCnt = 0 To inCheckedItemsCount - 1
-                itm = Form1.lbxToSendFilesList.CheckedItems(iCnt)
                 strSendFileFullPath = Form1.lbxToSendFilesList.CheckedItems(iCnt).ToString
 
                 strFileNameOnly = IO.Path.GetFileName(strSendFileFullPath)

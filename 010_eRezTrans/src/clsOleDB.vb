@@ -7,7 +7,6 @@ Friend Class clsOleDB
         ' Öffnet die gewünscht DB
 
         Dim objConnection As New OleDb.OleDbConnection
-        Dim oleDbCmd As New OleDb.OleDbCommand
         Dim oleDbConnStr As String = String.Empty
 
         Try

@@ -71,7 +71,6 @@ Public Class frmPRIVABEX
         Dim strCell As String = ""
         Dim dtHerstellSB As Date
         Dim dtVerfallSB As Object = DBNull.Value
-        Dim intStID As Integer = 0
         Dim intArtID As Integer = 0
         Dim intArtLagerID As Integer = 0
         Dim strPatNachName As String = "", strPatVorName As String = ""
@@ -451,7 +450,6 @@ Public Class frmPRIVABEX
         Dim intGPIDLieferant As Integer
         Dim dtHerstellSB As Date
         Dim dtVerfallSB As Object = DBNull.Value
-        Dim intStID As Integer = 0
         Dim intArtID As Integer = 0, intArtLagerID As Integer = 0
         Dim strPatNachName As String = "", strPatVorName As String = ""
         Dim dtPatGebDat As Object = DBNull.Value, strPatKvNr As String = ""
@@ -882,10 +880,7 @@ Public Class frmPRIVABEX
     Public Sub ShowRezDetails()
         Dim intRezID As Integer = 0
         Dim strRezAnzeige As String = ""
-        Dim docR As XmlDocument = New XmlDocument
-        Dim strSQL As String = ""
         Dim strInfo1 As String = ""
-        Dim nodeXML As XmlNode = Nothing
         Dim cmd As New OleDbCommand
 
         Try

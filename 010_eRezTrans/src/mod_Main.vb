@@ -124,7 +124,6 @@ Module mod_Main
         Dim strFiveRxToSendFolderFullPath As String = String.Empty
         Dim dlgOpenFile As New OpenFileDialog
         Dim dlgRes As DialogResult
-        Dim strInfo As String = String.Empty
 
         Try
             strSBDatFullPath = GetSBDatFullPathFromRegistry()
