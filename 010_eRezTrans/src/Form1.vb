@@ -192,7 +192,7 @@ Public Class Form1
                     ' IN(123456789, 3456789).
                     If strIK.Length = 9 Then
                         'als PRez-Document-Empfänger prüfen wir sowohl auf die 9 stellige wie auch auf die 7-stellige Version
-                        strResult = strResult & " AND RezHead.RezAbrIK IN(" & strIK & ", " & strIK.Substring(2).ToString & ")"
+                        strResult = strResult & " AND RezHead.RezAbrIK IN(" & strIK & ", " & strIK.Substring(2) & ")"
                     Else
                         ' A 7-digit IK also matches the 9-digit form that FormatIKNrToLen9 builds
                         ' with "30".

@@ -339,7 +339,7 @@ Public Class clsFiveRxSendDocBuilder
             ' pRezept, not under pPosition1.
             pPositionParentNode = AppendXMLNodeWithValue(xmlDoc, pRezeptNode, "pPosition1", "")
             strTemp = pPositionNode.SelectSingleNode("PZN").InnerText
-            strTemp = FormatPZN(strTemp, (GetFiveRxVersion(dtmCreaTimeStamp)))
+            strTemp = FormatPZN(strTemp, GetFiveRxVersion(dtmCreaTimeStamp))
             AppendXMLNodeWithValue(xmlDoc, pPositionParentNode, "pzn", strTemp)
 
             AppendXMLNodeWithValue(xmlDoc, pPositionParentNode, "faktor", "1")
@@ -371,7 +371,7 @@ Public Class clsFiveRxSendDocBuilder
                 For Each pWirkstoffNode In chargeNode.SelectNodes("DokuArt")
                     pPosCount += 1
                     pWirkstoffParentNode = AppendXMLNodeWithValue(xmlDoc, pPositionParentNode, "pWirkstoff", "")
-                    strTemp = FormatPZN(pWirkstoffNode.SelectSingleNode("ArtPZN").InnerText, (GetFiveRxVersion(dtmCreaTimeStamp)))
+                    strTemp = FormatPZN(pWirkstoffNode.SelectSingleNode("ArtPZN").InnerText, GetFiveRxVersion(dtmCreaTimeStamp))
                     AppendXMLNodeWithValue(xmlDoc, pWirkstoffParentNode, "pzn", strTemp)
 
                     AppendXMLNodeWithValue(xmlDoc, pWirkstoffParentNode, "pPosNr", pPosCount.ToString)
@@ -604,7 +604,7 @@ Public Class clsFiveRxSendDocBuilder
         Dim strRet As String = ""
         Try
             strRet = strPatVersNr
-            strRet = System.Text.RegularExpressions.Regex.Replace(strRet, "\W", "", System.Text.RegularExpressions.RegexOptions.Multiline).ToString
+            strRet = System.Text.RegularExpressions.Regex.Replace(strRet, "\W", "", System.Text.RegularExpressions.RegexOptions.Multiline)
             If System.Text.RegularExpressions.Regex.IsMatch(strRet, "^\w{5,12}$", System.Text.RegularExpressions.RegexOptions.Multiline) = True Then
                 Return strRet
             Else

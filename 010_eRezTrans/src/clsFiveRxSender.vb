@@ -49,7 +49,7 @@ Public Class clsFiveRxSender
                     xmlDocServiceResponse.RemoveAll()
                     ' Only the last checked item asks for the browser view, so the pane ends on
                     ' the final archived file. If that item is skipped, nothing is shown.
-                    blnSentSuccessfull = SendBlockFile(strSendFileFullPath, strLieferId, xmlDocServiceResponse, CBool(iCnt = inCheckedItemsCount - 1))
+                    blnSentSuccessfull = SendBlockFile(strSendFileFullPath, strLieferId, xmlDocServiceResponse, iCnt = inCheckedItemsCount - 1)
                     Form1.lblLieferIdReturn.Text = strLieferId
 
                     If blnSentSuccessfull = True Then

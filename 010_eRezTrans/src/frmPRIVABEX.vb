@@ -247,7 +247,7 @@ Public Class frmPRIVABEX
                 End If
 
                 ' In a custom format string, ":" is the current culture's time separator.
-                strCell = Convert.ToDateTime(dtHerstellSB).ToString("yyyy-MM-dd HH:mm:ss")
+                strCell = dtHerstellSB.ToString("yyyy-MM-dd HH:mm:ss")
                 If Not String.IsNullOrEmpty(strCell) Then
                     recNew.Item("manufacture_date") = strCell
                 Else
@@ -282,7 +282,7 @@ Public Class frmPRIVABEX
                     blnMissingDataHappened = True
                 End If
 
-                strCell = (intCharge).ToString
+                strCell = intCharge.ToString
                 If Not String.IsNullOrEmpty(strCell) Then
                     ' HerstSchl 2 becomes "1"; any other key becomes "0". For example, 1 gives
                     ' "0".
