@@ -41,7 +41,7 @@ Public Class DataSQLToolsTests
         Assert.Equal(4, intParams)
         Assert.Equal(Placeholders(strCrit), cmd.Parameters.Cast(Of DbParameter).Select(Function(p) p.ParameterName).ToList)
 
-        ' Triples carry their operator (step 3); a null key value matches nothing and adds no parameter.
+        ' Triples of name, value and operator carry their operator; a null key value matches nothing and adds no parameter.
         Dim objTriples() As Object = {"Menge", 5, ">=", "Ort", Nothing, "<>"}
         strCrit = SQLTools.BuildCritString("ID", DBNull.Value, SQLTools.conPrimKeyValParamName, objTriples, "", Nothing,
                                            blnOps, blnUsePk, intCnt, blnUseMore, blnError, "1=2", False)
