@@ -3,10 +3,10 @@ Imports System.IO
 Imports Xunit
 Imports SQLTools = TeldaRix.clsDataSQLTools
 
-' One short test a job group of 009's data layer, on the example database (ExampleDb).
+' Short tests of 009's data layer, on the example database (ExampleDb).
 Public Class DataLayerJobTests
 
-    ' Job 1: connections and SQL.
+    ' Connections and SQL.
     <Fact>
     Public Sub AccessConnectionScriptAndLookups()
         Dim intCmds As Integer
@@ -45,7 +45,7 @@ Public Class DataLayerJobTests
         End Using
     End Sub
 
-    ' Job 2: loading DataTables, with key and defaults from the schema.
+    ' Loading DataTables, with key and defaults from the schema.
     <Fact>
     Public Sub DataTablesWithSchemaAndChildRows()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -62,7 +62,7 @@ Public Class DataLayerJobTests
         End Using
     End Sub
 
-    ' Job 3: write-back of single records (SaveDataTableToDB and InsertRecordToDB: DataSQLToolsTests).
+    ' Write-back of single records (SaveDataTableToDB and InsertRecordToDB: DataSQLToolsTests).
     <Fact>
     Public Sub UpdateDeleteAndSyncRecords()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -85,7 +85,7 @@ Public Class DataLayerJobTests
         End Using
     End Sub
 
-    ' Job 4: structure read through GetOleDbSchemaTable.
+    ' Structure read through GetOleDbSchemaTable.
     <Fact>
     Public Sub RelationsInsertOrderTablesAndKeys()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -100,7 +100,7 @@ Public Class DataLayerJobTests
         End Using
     End Sub
 
-    ' Job 6: CSV out and CSV to XML (GetCsvFileAsDataTable needs the Jet text driver: README).
+    ' CSV out and CSV to XML (GetCsvFileAsDataTable needs the Jet text driver: README).
     <Fact>
     Public Sub CsvFileAndCsvToXml()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -119,7 +119,7 @@ Public Class DataLayerJobTests
         End Using
     End Sub
 
-    ' Job 7: DAO-style recordset.
+    ' DAO-style recordset.
     <Fact>
     Public Sub DaoRecordsetSnapshotAndDynaset()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -156,7 +156,7 @@ Public Class DataLayerJobTests
         End Using
     End Sub
 
-    ' Job 8: COM wrappers on an Access connection (the SQL Server helpers: SqlServerStandInPathsTests).
+    ' COM wrappers on an Access connection (the SQL Server helpers: SqlServerStandInPathsTests).
     <Fact>
     Public Sub ComCommandDataTableAndDictionary()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -220,7 +220,7 @@ Public Class DataLayerJobTests
 
 End Class
 
-' Job 8: clsCOMcnn's SQL-Server-only helpers against the SQL Server stand-in.
+' clsCOMcnn's SQL-Server-only helpers against the SQL Server stand-in.
 Public Class ComCnnSqlServerJobTests
     Implements IClassFixture(Of SqlServerStandInProcess)
 

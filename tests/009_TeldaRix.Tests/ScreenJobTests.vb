@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports Xunit
 Imports SQLTools = TeldaRix.clsDataSQLTools
 
-' One short test a job group of 009's screens, each driven the way its caller drives it. A modal
+' Short tests of 009's screens, each driven the way its caller drives it. A modal
 ' dialog is answered from a timer that runs inside its message loop (Answer).
 Public Class ScreenJobTests
 
@@ -35,7 +35,7 @@ Public Class ScreenJobTests
         Answer(Of Global.TeldaRix.frmGetValueFromDialog)(Sub(f) f.btnOK.PerformClick())
     End Sub
 
-    ' Job 5: grid editor (edit and save a table, child manager on its own grid) and data viewer.
+    ' Grid editor (edit and save a table, child manager on its own grid) and data viewer.
     <Fact>
     Public Sub GridEditorSavesAndViewerExportsToExcel()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -88,7 +88,7 @@ Public Class ScreenJobTests
         End Using
     End Sub
 
-    ' Job 12: date dialog.
+    ' Date dialog.
     <Fact>
     Public Sub DateDialogReturnsThePickedDate()
         Answer(Of Global.TeldaRix.frmGetDateDlg)(Sub(f)
@@ -101,7 +101,7 @@ Public Class ScreenJobTests
         Assert.Equal(#5/7/2024#, dtm)
     End Sub
 
-    ' Job 13: XML editor (open, edit, save a file).
+    ' XML editor (open, edit, save a file).
     <Fact>
     Public Sub XmlEditorOpensEditsAndSaves()
         Dim strIn As String = ExampleDb.NewTempPath(".xml")
@@ -123,7 +123,7 @@ Public Class ScreenJobTests
         Assert.Equal("<Kunden><Kunde Nr=""2"">Stern</Kunde><Ort>Kiel</Ort></Kunden>", xml.DocumentElement.OuterXml)
     End Sub
 
-    ' Job 16: 7-Zip form with Debian's 7za.
+    ' 7-Zip form with Debian's 7za.
     <Fact>
     Public Sub SevenZipFormZipsAndUnzips()
         Dim strSrc As String = ExampleDb.NewTempPath(".txt")
@@ -144,7 +144,7 @@ Public Class ScreenJobTests
         f.Close()
     End Sub
 
-    ' Job 17: copy jobs for a file and a folder.
+    ' Copy jobs for a file and a folder.
     <Fact>
     Public Sub FileCopyJobCopiesFileAndFolder()
         Dim strDir As String = ExampleDb.NewTempPath("")
@@ -163,7 +163,7 @@ Public Class ScreenJobTests
         Assert.Equal("b", File.ReadAllText(Path.Combine(strDest, "Sub", "b.txt")))
     End Sub
 
-    ' Job 18: the mail form sends through SMTP.
+    ' The mail form sends through SMTP.
     <Fact>
     Public Sub MailFormSendsBySmtp()
         Using sink As New ToolJobTests.SmtpSink
@@ -182,7 +182,7 @@ Public Class ScreenJobTests
         End Using
     End Sub
 
-    ' Job 20: the culture dialog (clsGlobalization) on OK and on cancel.
+    ' The culture dialog (clsGlobalization) on OK and on cancel.
     <Fact>
     Public Sub CultureDialogGivesTheChosenCultureOrTheCancelValue()
         Answer(Of Global.TeldaRix.frmGetValueFromDialog)(Sub(f) f.btnCancel.PerformClick())
@@ -209,7 +209,7 @@ Public Class ScreenJobTests
         End Using
     End Sub
 
-    ' Job 21: the dialogs, each answered as a user would.
+    ' The dialogs, each answered as a user would.
     <Fact>
     Public Sub DialogsReturnTheUsersAnswer()
         Dim fIb As New Global.TeldaRix.frmInputBox
@@ -285,7 +285,7 @@ Public Class ScreenJobTests
         Assert.Matches("^\d{3}$", strShownCode)
     End Sub
 
-    ' Job 17: a file row whose destination was edited in the grid to its own source keeps the file.
+    ' A file row whose destination was edited in the grid to its own source keeps the file.
     <Fact>
     Public Sub FileCopyJobKeepsAFileWhoseDestinationIsItsSource()
         Dim strFile As String = ExampleDb.NewTempPath(".txt")
@@ -301,7 +301,7 @@ Public Class ScreenJobTests
         Assert.Equal("a", File.ReadAllText(strFile))
     End Sub
 
-    ' Job 16: an archive chosen while no source file is set gets the extract folder beside it.
+    ' An archive chosen while no source file is set gets the extract folder beside it.
     <Fact>
     Public Sub SevenZipFormTakesTheExtractFolderFromTheArchive()
         Dim strOld As String = Environment.GetEnvironmentVariable("ProgramFiles")

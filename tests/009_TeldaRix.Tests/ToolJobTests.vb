@@ -8,10 +8,10 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 Imports SQLTools = TeldaRix.clsDataSQLTools
 
-' One short test a job group of 009's tools (no windows).
+' Short tests of 009's tools (no windows).
 Public Class ToolJobTests
 
-    ' Job 9: text utilities.
+    ' Text utilities.
     <Fact>
     Public Sub StringRegExEncodingAndFormat()
         Assert.Equal({"a", "b", "c"}, Global.TeldaRix.clsString.ValueListStringToList(" a; b;;c ", ";", True, False, True).ToArray)
@@ -27,7 +27,7 @@ Public Class ToolJobTests
         Assert.Equal("ORDER BY Name ASC, Ort DESC", SQLTools.CreateSQLOrderByTrimmed("ORDER BY Name, Ort desc, Name DESC"))
     End Sub
 
-    ' Job 10: checks and codes.
+    ' Checks and codes.
     <Fact>
     Public Sub PznMd5RandomAndPasswords()
         Dim intPZN As Integer
@@ -45,7 +45,7 @@ Public Class ToolJobTests
         Assert.True(Global.TeldaRix.clsPWD.CheckPasswordCompexityRule("abcdefg1", "L:8;N:1"))
     End Sub
 
-    ' Job 11: clsMath.
+    ' clsMath.
     <Fact>
     Public Sub MathBigNumbersRangesAndRounding()
         Assert.Equal("100000000000000000000", Global.TeldaRix.clsMath.BigPlus("99999999999999999999", "1"))
@@ -63,7 +63,7 @@ Public Class ToolJobTests
         End Using
     End Sub
 
-    ' Job 12: date formats (the dialog: ScreenJobTests).
+    ' Date formats (the dialog: ScreenJobTests).
     <Fact>
     Public Sub DateTimeFormatStrings()
         Dim f = Global.TeldaRix.clsDateTime.DateTimeFormatEnum.DateWithTimeOnHourInternat
@@ -73,7 +73,7 @@ Public Class ToolJobTests
         Assert.Equal("2024-03-05 14:00", Global.TeldaRix.clsDateTime.FormatDateTimeIXLARO(#3/5/2024 2:17:00 PM#, Global.TeldaRix.clsDateTime.GetDateFormatString(f)))
     End Sub
 
-    ' Job 13: XML helpers and object (de)serialisation (the editor: ScreenJobTests).
+    ' XML helpers and object (de)serialisation (the editor: ScreenJobTests).
     <Fact>
     Public Sub XmlDocumentsAndInterop()
         Dim xml As Xml.XmlDocument = Global.TeldaRix.clsXML.CreateXmlDocWithRootNode("1.0", "utf-8", "Kunden")
@@ -92,7 +92,7 @@ Public Class ToolJobTests
         Assert.Equal({"a", "b"}, CType(obj, List(Of String)).ToArray)
     End Sub
 
-    ' Job 14: HTML pages (clsWAEIBTools reads its CSV through the Jet text driver: README).
+    ' HTML pages (clsWAEIBTools reads its CSV through the Jet text driver: README).
     <Fact>
     Public Sub HtmlTableAndPageFile()
         Using cnn As DbConnection = ExampleDb.Create()
@@ -107,7 +107,7 @@ Public Class ToolJobTests
         End Using
     End Sub
 
-    ' Job 15: text files, ZIP and images.
+    ' Text files, ZIP and images.
     <Fact>
     Public Sub TextFilesZipAndImages()
         Dim tf As New Global.TeldaRix.clsTextFiles
@@ -134,7 +134,7 @@ Public Class ToolJobTests
         End Using
     End Sub
 
-    ' Job 18: e-mail over SMTP to a sink on this machine, and through the Outlook stand-in.
+    ' E-mail over SMTP to a sink on this machine, and through the Outlook stand-in.
     <Fact>
     Public Sub EmailBySmtpAndOutlook()
         Using sink As New SmtpSink
@@ -158,7 +158,7 @@ Public Class ToolJobTests
         End Try
     End Sub
 
-    ' Job 19: downloads from an HTTP server on this machine.
+    ' Downloads from an HTTP server on this machine.
     <Fact>
     Public Sub WebClientDownloads()
         Using srv As New HttpFileServer("Lieferliste 3 Positionen")
@@ -177,7 +177,7 @@ Public Class ToolJobTests
         End Using
     End Sub
 
-    ' Job 20: helpers for environment, processes, reflection and enums.
+    ' Helpers for environment, processes, reflection and enums.
     <Fact>
     Public Sub EnvironmentDiagnosticsReflectionAndEnums()
         Assert.Equal(Environment.UserName, Global.TeldaRix.clsEnvironmet.GetUserName)
@@ -208,7 +208,7 @@ Public Class ToolJobTests
         End Using
     End Sub
 
-    ' Job 22: the error handler's modes.
+    ' The error handler's modes.
     <Fact>
     Public Sub ErrHandlerRethrowsOrStores()
         Dim ex As New InvalidOperationException("kaputt")
