@@ -6,7 +6,7 @@ Imports SQLTools = TeldaRix.clsDataSQLTools
 
 ' Short tests of 009's screens, each driven the way its caller drives it. A modal
 ' dialog is answered from a timer that runs inside its message loop (Answer).
-Public Class ScreenJobTests
+Public Class ScreenTests
 
     ''' <summary>Runs act on the first visible form of type T once a modal loop shows it.</summary>
     Private Shared Sub Answer(Of T As Form)(act As Action(Of T), Optional strTypeName As String = "")
@@ -166,7 +166,7 @@ Public Class ScreenJobTests
     ' The mail form sends through SMTP.
     <Fact>
     Public Sub MailFormSendsBySmtp()
-        Using sink As New ToolJobTests.SmtpSink
+        Using sink As New ToolTests.SmtpSink
             Dim f As New Global.TeldaRix.frmMailSend
             With f.FormData
                 .AdrTo = "kunde@example.org"

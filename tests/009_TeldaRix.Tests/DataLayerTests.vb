@@ -4,7 +4,7 @@ Imports Xunit
 Imports SQLTools = TeldaRix.clsDataSQLTools
 
 ' Short tests of 009's data layer, on the example database (ExampleDb).
-Public Class DataLayerJobTests
+Public Class DataLayerTests
 
     ' Connections and SQL.
     <Fact>
@@ -221,7 +221,7 @@ Public Class DataLayerJobTests
 End Class
 
 ' clsCOMcnn's SQL-Server-only helpers against the SQL Server stand-in.
-Public Class ComCnnSqlServerJobTests
+Public Class ComCnnSqlServerTests
     Implements IClassFixture(Of SqlServerStandInProcess)
 
     Private ReadOnly _srv As SqlServerStandInProcess

@@ -9,7 +9,7 @@ Imports Xunit
 Imports SQLTools = TeldaRix.clsDataSQLTools
 
 ' Short tests of 009's tools (no windows).
-Public Class ToolJobTests
+Public Class ToolTests
 
     ' Text utilities.
     <Fact>
@@ -63,7 +63,7 @@ Public Class ToolJobTests
         End Using
     End Sub
 
-    ' Date formats (the dialog: ScreenJobTests).
+    ' Date formats (the dialog: ScreenTests).
     <Fact>
     Public Sub DateTimeFormatStrings()
         Dim f = Global.TeldaRix.clsDateTime.DateTimeFormatEnum.DateWithTimeOnHourInternat
@@ -73,7 +73,7 @@ Public Class ToolJobTests
         Assert.Equal("2024-03-05 14:00", Global.TeldaRix.clsDateTime.FormatDateTimeIXLARO(#3/5/2024 2:17:00 PM#, Global.TeldaRix.clsDateTime.GetDateFormatString(f)))
     End Sub
 
-    ' XML helpers and object (de)serialisation (the editor: ScreenJobTests).
+    ' XML helpers and object (de)serialisation (the editor: ScreenTests).
     <Fact>
     Public Sub XmlDocumentsAndInterop()
         Dim xml As Xml.XmlDocument = Global.TeldaRix.clsXML.CreateXmlDocWithRootNode("1.0", "utf-8", "Kunden")
