@@ -16,7 +16,7 @@ Public Module ExampleDb
     End Property
 
     Public Function NewTempPath(strExt As String) As String
-        Return Path.Combine(Path.GetTempPath(), "TeldaRixJob-" & Guid.NewGuid().ToString("N") & strExt)
+        Return Path.Combine(Path.GetTempPath(), "TeldaRixTest-" & Guid.NewGuid().ToString("N") & strExt)
     End Function
 
     Public Function Create(Optional ByRef intCmdCount As Integer = 0) As DbConnection
