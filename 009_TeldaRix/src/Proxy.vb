@@ -48,7 +48,7 @@ Public Class Proxy
                 End If
                 ' Credentials are attached even when the user name is empty.
                 objWebProxy.Credentials = New NetworkCredential(Me.ProxyParameters.UserName,
-                                                        Me.ProxyParameters.UserPwd)
+                                                                Me.ProxyParameters.UserPwd)
                 p = objWebProxy
             Case Else
                 ' Unknown modes fall back to the system proxy rather than Nothing.
