@@ -674,7 +674,6 @@ Public Class frm7zipCmdLine
             objDirInfo = New DirectoryInfo(strSearchPath)
             arrFileInfo = objDirInfo.GetFiles(_SevenZipExeFileName, SearchOption.AllDirectories)
             If arrFileInfo.Length > 0 Then
-                Me.Cursor = Cursors.Default
                 strSevenZipExeFullPath = arrFileInfo(0).FullName
                 Return strSevenZipExeFullPath
             End If
