@@ -151,7 +151,8 @@ Partial Public Class frm_MM
             End If
 
             If intTransferMode = TransferModeEnum.HistoryRecover And Not blnSkipPrepareHistroyDB Then
-                PrepareHistoryDB(cnnSql, cnnAcc, dtSql)
+                ' PrepareHistoryDB has shown its error; without the recover marks nothing is copied.
+                If Not PrepareHistoryDB(cnnSql, cnnAcc, dtSql) Then Return
             End If
 
             ' KeepIdentity keeps the source identity values, so keys that other tables refer to
