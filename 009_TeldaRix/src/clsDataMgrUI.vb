@@ -455,8 +455,8 @@ Public Class clsDataMgrUI : Inherits clsDataMgr
                 End If
 
             Else
-                '--- Übergebenen Datensatz löschen
-                Me.MyBndSrc.Remove(dr)
+                '--- Übergebenen Datensatz löschen (the BindingSource list holds row views, not rows)
+                dr.Delete()
             End If
 
         Catch ex As Exception

@@ -58,6 +58,12 @@ Public Class ScreenTests
             Assert.Same(f, f.DataMgr.MyForm)
             Assert.Same(f.dgvMyGrid, f.DataMgr.MyDataGridView)
             Assert.Equal(3, child.MyDataTable.Rows.Count)
+            Dim drDel As DataRow = f.MyDataTable.Rows.Find(3)
+            Using box As New MsgBoxCatcher
+                f.DataMgr.DeleteRecord(drDel)
+                Assert.Empty(box.Texts)
+            End Using
+            Assert.Equal(DataRowState.Deleted, drDel.RowState)
             f.Close()
 
             Dim v As New Global.TeldaRix.frmDataViewer
