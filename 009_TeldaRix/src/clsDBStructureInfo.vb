@@ -439,8 +439,12 @@ Public Class clsDBStructureInfo
                 End If
 
             Loop Until LvlNext_0_TblNameList.Count = 0 Or intLvl > DBRelationsInfoTable.Rows.Count
+            ' Tables that reference each other are never freed by the passes; they follow the
+            ' placed ones, so they too get an insert order after their other parents.
+            AllLvlTblNameList.AddRange(Lvl_nn_TblNameList)
 
-            ' Final order: level-0 tables, then the tables placed pass by pass, then the leaves.
+            ' Final order: level-0 tables, then the tables placed pass by pass and any left in a
+            ' cycle, then the leaves.
             ' Level 0 and the leaves stay in name order, because rows were added from the sorted
             ' list.
             lvlDataTblNameList0 = New List(Of String)

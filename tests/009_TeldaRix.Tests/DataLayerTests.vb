@@ -97,6 +97,15 @@ Public Class DataLayerTests
             Assert.True(lstOrder.IndexOf("Kunden") < lstOrder.IndexOf("Bestellungen"))
             Assert.Equal({"Artikel", "Bestellungen", "Kunden"}, Global.TeldaRix.clsDBStructureInfo.GetDBTblNameList(cnn).OrderBy(Function(s) s).ToArray)
             Assert.Equal({"PZN"}, Global.TeldaRix.clsDBStructureInfo.GetDBTablePrimKeyColumnNames(cnn, "Artikel").ToArray)
+
+            ' Two tables that reference each other still come after their other parents.
+            Dim dtCycle As New DataTable
+            dtCycle.Columns.Add("PK_TABLE_NAME")
+            dtCycle.Columns.Add("FK_TABLE_NAME")
+            For Each strRel As String In {"Mandant>Auftrag", "Rechnung>Auftrag", "Auftrag>Rechnung", "Rechnung>Zahlung"}
+                dtCycle.Rows.Add(strRel.Split(">"c))
+            Next
+            Assert.Equal({"Mandant", "Auftrag", "Rechnung", "Zahlung"}, Global.TeldaRix.clsDBStructureInfo.GetDataInsertOrderTblNameList(Global.TeldaRix.clsDBStructureInfo.CreateDBRelationsInfoTable(dtCycle)).ToArray)
         End Using
     End Sub
 
