@@ -459,10 +459,13 @@ Partial Public Class clsDataSQLTools
                 strTblName = dt.TableName
             End If
             'Primary Key nur, wenn notwendig aus RowTable holen!
-            If String.IsNullOrEmpty(strPrimKeyFldName) Then
-                ' Key columns are joined with commas and the trailing comma is cut off. If the
-                ' table defines no key, Substring gets a length of -1, throws, and the method
-                ' returns -1.
+            Dim objPrimKeyCrit() As Object = Nothing
+            If String.IsNullOrEmpty(strPrimKeyFldName) AndAlso dt.PrimaryKey.Length > 1 Then
+                ' A key of several columns becomes name/value criteria, one pair per key column.
+                objPrimKeyCrit = dt.PrimaryKey.SelectMany(Function(c) New Object() {c.ColumnName, dr(c, DataRowVersion.Original)}).ToArray
+            ElseIf String.IsNullOrEmpty(strPrimKeyFldName) Then
+                ' If the table defines no key, Substring gets a length of -1, throws, and the
+                ' method returns -1.
                 For Each tblColumn In dt.PrimaryKey
                     strPrimKeyFldName = strPrimKeyFldName & tblColumn.ColumnName & ","
                 Next
@@ -471,14 +474,14 @@ Partial Public Class clsDataSQLTools
             ' The Original version is read so that a key changed in the row still finds the stored
             ' record. A row in the Added state has no Original version, so the read throws and the
             ' method returns -1.
-            Dim objPrimKeyValue As Object = dr.Item(strPrimKeyFldName, DataRowVersion.Original)
+            Dim objPrimKeyValue As Object = If(objPrimKeyCrit Is Nothing, dr.Item(strPrimKeyFldName, DataRowVersion.Original), Nothing)
 
             'Geänderte Felder und die geänderten Values zurückholen
             FieldNameAndValueList = clsDataSQLTools.GetDataRowChangedColumNamesAndValues(dr, DataRowChangedColumnValuesRetModeEnum.ColNameCurrentValue, SkipColumnNameList)
             objUpdValList = FieldNameAndValueList.ToArray
 
             'Update direkt in der DB
-            Dim intDbRow As Integer = clsDataSQLTools.UpdateRecordToDB(cnn, objUpdValList, strTblName, strPrimKeyFldName, objPrimKeyValue, ta:=ta)
+            Dim intDbRow As Integer = clsDataSQLTools.UpdateRecordToDB(cnn, objUpdValList, strTblName, strPrimKeyFldName, objPrimKeyValue, objPrimKeyCrit, ta:=ta)
 
             ' The sync runs whatever the update returned, including 0 or -1.
             If blnSyncDataRowToDBValuesAfterUpd = True Then

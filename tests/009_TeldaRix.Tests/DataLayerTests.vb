@@ -75,6 +75,19 @@ Public Class DataLayerTests
             Assert.Equal(1, SQLTools.UpdateRecordToDB(cnn, dr, "Kunden", "KundenID"))
             Assert.Equal("Linden-Apotheke Süd", SQLTools.DLookup(cnn, "Kunden", "Name", "KundenID", 3))
 
+            ' With no key name given, each column of a two-column key selects the record.
+            SQLTools.ExecuteSqlText(cnn, "CREATE TABLE Pos (BestNr INTEGER, PosNr INTEGER, Menge INTEGER, PRIMARY KEY (BestNr, PosNr))")
+            SQLTools.ExecuteSqlText(cnn, "INSERT INTO Pos VALUES (1, 1, 5)")
+            SQLTools.ExecuteSqlText(cnn, "INSERT INTO Pos VALUES (1, 2, 7)")
+            Dim dtPos As DataTable = SQLTools.GetDataTable(cnn, "SELECT * FROM Pos ORDER BY PosNr")
+            dtPos.TableName = "Pos"
+            dtPos.PrimaryKey = {dtPos.Columns("BestNr"), dtPos.Columns("PosNr")}
+            dtPos.Rows(1)("Menge") = 9
+            Using box As New MsgBoxCatcher
+                Assert.Equal(1, SQLTools.UpdateRecordToDB(cnn, dtPos.Rows(1)))
+            End Using
+            Assert.Equal({5, 9}, SQLTools.GetListOfValuesInteger(cnn, "Menge", "Pos").OrderBy(Function(i) i).ToArray)
+
             SQLTools.ExecuteSqlText(cnn, "UPDATE Kunden SET Ort = 'Ulm' WHERE KundenID = 3")
             Assert.Equal(1, SQLTools.SyncDataRowToDBValues(cnn, dr, "Kunden", "KundenID"))
             Assert.Equal("Ulm", dr("Ort"))
