@@ -488,7 +488,7 @@ Partial Public Class clsDataSQLTools
                 End If
             End If
             If blnSyncDataRowToDBValuesAfterIns AndAlso Not String.IsNullOrEmpty(strPrimKeyFldName) Then
-                SyncDataRowToDBValues(cnn, dr, strTblName, strPrimKeyFldName)
+                SyncDataRowToDBValues(cnn, dr, strTblName, strPrimKeyFldName, ta:=ta)
             End If
             If blnDoAcceptChanges AndAlso dr.RowState <> DataRowState.Detached Then dr.AcceptChanges()
         Catch ex As Exception

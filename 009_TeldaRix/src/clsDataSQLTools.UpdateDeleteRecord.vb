@@ -485,7 +485,7 @@ Partial Public Class clsDataSQLTools
 
             ' The sync runs whatever the update returned, including 0 or -1.
             If blnSyncDataRowToDBValuesAfterUpd = True Then
-                clsDataSQLTools.SyncDataRowToDBValues(cnn, dr, strTblName, strPrimKeyFldName)
+                clsDataSQLTools.SyncDataRowToDBValues(cnn, dr, strTblName, strPrimKeyFldName, ta:=ta)
             End If
 
             ' This is the update's result: rows changed, or -1 on error.
@@ -676,7 +676,8 @@ Partial Public Class clsDataSQLTools
                                                             dr As DataRow, Optional strTblName As String = "", Optional strPrimKeyFldName As String = "",
                                                             Optional ByVal SkipColumnNameList As List(Of String) = Nothing,
                                                             Optional ByVal blnDoAcceptChanges As Boolean = False,
-                                                            Optional ByVal intDataRowVersionToUseForPrimKeyVal As DataRowVersion = DataRowVersion.Current) As Integer
+                                                            Optional ByVal intDataRowVersionToUseForPrimKeyVal As DataRowVersion = DataRowVersion.Current,
+                                                            Optional ta As System.Data.Common.DbTransaction = Nothing) As Integer
         Dim cmd As System.Data.Common.DbCommand
         Dim reader As System.Data.Common.DbDataReader
         'WICHTIG!!! Nicht mehr öffnen, sondern Open-Vermerk aus Connection abfragen!
@@ -700,6 +701,8 @@ Partial Public Class clsDataSQLTools
             End If
 
             cmd = cnn.CreateCommand
+            ' A pending transaction must be handed to every command on its connection.
+            cmd.Transaction = ta
             ' Table and key names are inserted unbracketed as given. Only the key value is passed
             ' as a parameter.
             cmd.CommandText = "SELECT * FROM " & strTblName & " WHERE " & strPrimKeyFldName & " = " & conPrimKeyValParamName 'SELECT * FROM T_Abfahrtstelle WHERE [AbfahrtstelleID] = @AbfahrtstelleID

@@ -88,6 +88,21 @@ Public Class SqlServerStandInPathsTests
 
         Dim dtDB As DataTable = SQLTools.GetDataTable(cnn, "SELECT ArtID, Name, Preis FROM Artikel ORDER BY ArtID")
         Assert.Equal({"1:Alt:7.25", "3:Neu:"}, dtDB.Rows.Cast(Of DataRow).Select(Function(r) r("ArtID").ToString() & ":" & r("Name").ToString() & ":" & If(r.IsNull("Preis"), "", CDec(r("Preis")).ToString("0.##", Globalization.CultureInfo.InvariantCulture))).ToArray())
+
+        ' inside a transaction the row is read back through that transaction after its update
+        dt.Rows.Find(1)("Preis") = 8D
+        cnn.Open()
+        Using box As New MsgBoxCatcher, ta As DbTransaction = cnn.BeginTransaction()
+            Dim cmdTa As DbCommand = cnn.CreateCommand()
+            cmdTa.Transaction = ta
+            cmdTa.CommandText = "UPDATE Artikel SET Stand = '2024-04-01T00:00:00' WHERE ArtID = 1"
+            cmdTa.ExecuteNonQuery()
+            Assert.Equal(1, SQLTools.UpdateRecordToDB(cnn, dt.Rows.Find(1), "Artikel", "ArtID", Nothing, True, ta))
+            ta.Commit()
+            Assert.Empty(box.Texts)
+        End Using
+        cnn.Close()
+        Assert.Equal(New Date(2024, 4, 1), dt.Rows.Find(1)("Stand"))
     End Sub
 
     <Fact>
