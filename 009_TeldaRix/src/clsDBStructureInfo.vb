@@ -684,9 +684,10 @@ Public Class clsDBStructureInfo
             objCnnOpenRet = OpenCnn(cnn)
 
             ' The restriction slots are catalog, schema, table name and table type; only the type
-            ' is set. Column 2 of the result is the table name. The connection can close before
-            ' the loop, because the schema table is already in memory.
-            TblSchemTbl = cnn.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, "Table"})
+            ' is set, and SQL Server names its tables "BASE TABLE". Column 2 of the result is the
+            ' table name. The connection can close before the loop, because the schema table is
+            ' already in memory.
+            TblSchemTbl = cnn.GetSchema("Tables", New String() {Nothing, Nothing, Nothing, If(TypeOf cnn Is SqlConnection, "BASE TABLE", "Table")})
 
             CloseCnnIfOpenedBefore(cnn, objCnnOpenRet, False)
             For i = 0 To TblSchemTbl.Rows.Count - 1

@@ -142,6 +142,7 @@ Public Class SqlServerStandInPathsTests
         Dim relations As Func(Of DataTable, String()) = Function(dt) dt.Rows.Cast(Of DataRow).Select(Function(r) r("FK_TABLE_NAME").ToString() & "." & r("FK_COLUMN_NAME").ToString() & ">" & r("PK_TABLE_NAME").ToString()).ToArray()
         Assert.Equal({"Bestand.LagerID>Lager"}, relations(Global.TeldaRix.clsDBStructureInfo.GetDBRelationsTbl(cnn, "Lager")))
         Assert.Equal({"Bestand.ArtID>Artikel"}, relations(Global.TeldaRix.clsDBStructureInfo.GetDBRelationsTbl(cnn, "", "Bestand", "", "ArtID")))
+        Assert.Equal({"Artikel", "Bestand", "Lager"}, Global.TeldaRix.clsDBStructureInfo.GetDBTblNameList(cnn).OrderBy(Function(s) s).ToArray())
     End Sub
 
     <Fact>
