@@ -34,12 +34,12 @@ Public Class frmShowDataSetMSGrid
         _strCurMasterTblName = CStr(cboSelectMainTable.SelectedItem)
         ' The empty entry leaves the master grid bound to the table shown before.
         If _strCurMasterTblName = "" Then Exit Sub
-        ' The main table needs a primary key. Only its first key column is highlighted and used
-        ' for matching.
-        _strCurMasterPKColName = _ds.Tables(_strCurMasterTblName).PrimaryKey(0).ColumnName
+        ' Only the first key column is highlighted and used for matching; a table without a
+        ' primary key is shown with no highlight.
+        _strCurMasterPKColName = If(_ds.Tables(_strCurMasterTblName).PrimaryKey.Length > 0, _ds.Tables(_strCurMasterTblName).PrimaryKey(0).ColumnName, "")
         SetGridDataMember(dgvMaster, _strCurMasterTblName)
         dgvMaster.EnableHeadersVisualStyles = False
-        dgvMaster.Columns(_strCurMasterPKColName).HeaderCell.Style.BackColor = Color.Orange
+        If _strCurMasterPKColName <> "" Then dgvMaster.Columns(_strCurMasterPKColName).HeaderCell.Style.BackColor = Color.Orange
         LoadTablesToChildTablesCbo(_strCurMasterTblName)
         ' Resets the child selection to the empty entry after the list has been rebuilt.
         cboSelectChildTable.SelectedItem = ""
@@ -106,6 +106,7 @@ Public Class frmShowDataSetMSGrid
         Dim tmpPK_Value As Object
         dt = _ds.Tables(dgvMaster.DataMember)
         'Nur einen PK - Fall implementieren, also 1-Master <-> n Child
+        If dt.PrimaryKey.Length = 0 Then Exit Sub
         tmpPKColName = dt.PrimaryKey(0).ColumnName
         tmpPK_Value = dgvMaster.Rows(e.RowIndex).Cells(tmpPKColName).Value
         For Each dgvr As DataGridViewRow In dgvChild.Rows

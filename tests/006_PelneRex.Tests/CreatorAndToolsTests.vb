@@ -49,11 +49,16 @@ Public Class CreatorAndToolsTests
 
     <Fact>
     Public Sub ShowDataSetMSGrid_OffersTablesAndTheChildrenOfTheMainTable()
+        Dim ds As DataSet = NewParentChildDataSet()
+        ds.Tables.Add("Notiz").Columns.Add("Text")
         Using frm As New frmShowDataSetMSGrid
-            frm.LoadDataSet(NewParentChildDataSet(), "Auftrag", False)
-            Assert.Equal({"", "Auftrag", "Pos"}, frm.cboSelectMainTable.Items.Cast(Of String).ToArray)
+            frm.LoadDataSet(ds, "Auftrag", False)
+            Assert.Equal({"", "Auftrag", "Notiz", "Pos"}, frm.cboSelectMainTable.Items.Cast(Of String).ToArray)
             Assert.Equal("Auftrag", frm.dgvMaster.DataMember)
             Assert.Equal({"", "Pos.AuftrID"}, frm.cboSelectChildTable.Items.Cast(Of String).ToArray)
+            ' A table without a primary key is shown too.
+            frm.cboSelectMainTable.SelectedItem = "Notiz"
+            Assert.Equal("Notiz", frm.dgvMaster.DataMember)
         End Using
         Assert.Equal("Auftrag_Pos" & vbCrLf, clsTools.ListDataSetRelationNames(NewParentChildDataSet()))
     End Sub
