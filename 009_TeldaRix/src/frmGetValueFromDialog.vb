@@ -297,6 +297,8 @@ Partial Public Class frmGetValueFromDialog
                     strSQLCreateValueList &= " WHERE " & strFilter
                 End If
                 _dt = clsDataSQLTools.GetDataTableByReader(cnn, strSQLCreateValueList)
+                ' The query's table gets the flag column that SetDataByDataTable adds to a given one.
+                If MultiSelect Then _dt.Columns.Add(New DataColumn(conMultiSelectColName, GetType(Boolean)) With {.AllowDBNull = False, .DefaultValue = False})
             Else
                 If _dt Is Nothing OrElse _dt.Columns.Count = 0 Then
                     Throw New Exception("Es wurde noch keine Datentabelle übergeben bzw. die Tabelle hat keine Spalten!")
@@ -333,8 +335,8 @@ Partial Public Class frmGetValueFromDialog
 
             SetValueListDftVal()
 
-            ' The flag column is added only by SetDataByDataTable, so MultiSelect must be set
-            ' before that call.
+            ' The flag column is added by SetDataByDataTable or by the query above, so MultiSelect
+            ' must be set before either.
             If MultiSelect Then
                 Dim dgvCol As DataGridViewColumn = dgvValueList.Columns(conMultiSelectColName)
                 dgvCol.HeaderText = "Auswahl"

@@ -239,6 +239,15 @@ Public Class ScreenTests
             Assert.Equal(2, CInt(Global.TeldaRix.clsToolsDiv.GetValueFromDialog(cnn, "SELECT KundenID, Name FROM Kunden ORDER BY KundenID")))
             Answer(pick)
             Assert.Equal(20, CInt(Global.TeldaRix.clsToolsDiv.GetValueFromDialog(New Object() {10, "zehn", 20, "zwanzig", 30, "dreißig"})))
+            ' Multi-select on a query gets its flag column too.
+            Dim fMulti As New Global.TeldaRix.frmGetValueFromDialog With {.MultiSelect = True, .cnn = cnn, .SQLSelect = "SELECT KundenID, Name FROM Kunden",
+                .CreateValueListMode = Global.TeldaRix.frmGetValueFromDialog.GetValueFromDialogCreateValueListModeEnum.FromSqlOnFormLoad, .ShowFormMode = Global.TeldaRix.clsEnums.ShowFormMode.show}
+            Using box As New MsgBoxCatcher
+                fMulti.ShowForm()
+                Assert.Empty(box.Texts)
+            End Using
+            Assert.NotNull(fMulti.dgvValueList.Columns("DLG_MULTISELECT_FLAG"))
+            fMulti.Close()
         End Using
 
         Dim fBtn As New Global.TeldaRix.frmGetValueFromDialogButtons
