@@ -205,7 +205,8 @@ Public Class frmMailSend
 
 
 
-        strNewData = clsToolsDiv.GetValueFromDialog(clsDataSQLTools.CreateCnn(FormData.SearchEmail_DBDysID, FormData.SearchEmail_CnnStr), FormData.SearchEmail_SQLSelect, "Bitte email-Adresse auswählen.", "email Auswählen", 0, Nothing, "", False, "", "", clsEnums.ShowFormMode.showDialog, frmGetValueFromDialog.GetValueFromDialogCreateValueListModeEnum.FromSqlOnFormLoad, False, clsErrHandler.ExHandlingModeEnum.ShowMsgAndReThrow, clsDataGrid.DataGridViewAutoSizeRowsModeEnum.None).ToString.Trim
+        ' An error is shown by the dialog's caller and gives Nothing, so no address is added.
+        strNewData = If(clsToolsDiv.GetValueFromDialog(clsDataSQLTools.CreateCnn(FormData.SearchEmail_DBDysID, FormData.SearchEmail_CnnStr), FormData.SearchEmail_SQLSelect, "Bitte email-Adresse auswählen.", "email Auswählen", 0, Nothing, "", False, "", "", clsEnums.ShowFormMode.showDialog, frmGetValueFromDialog.GetValueFromDialogCreateValueListModeEnum.FromSqlOnFormLoad, False, clsErrHandler.ExHandlingModeEnum.ShowMsg, clsDataGrid.DataGridViewAutoSizeRowsModeEnum.None), "").ToString.Trim
 
 
         ' Nothing was chosen, so all address fields stay unchanged.
