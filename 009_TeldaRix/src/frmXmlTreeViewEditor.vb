@@ -284,7 +284,11 @@ Public Class frmXmlTreeViewEditor
       ' The first Text tree node, also after attribute nodes, becomes the element's value. Text
       ' tree nodes fall into the empty Text case below and create nothing.
       Case XmlNodeType.Element
-        nXmlCur = xmlDoc.CreateElement(nTree.Text)
+        ' The element takes the namespace that its own xmlns attribute node declares for its
+        ' prefix, else the one in scope at the parent, so the copied declaration agrees with it.
+        Dim strPrefix As String = If(nTree.Text.Contains(":"), nTree.Text.Split(":"c)(0), "")
+        Dim nTreeNs As TreeNode = nTree.Nodes.Cast(Of TreeNode).FirstOrDefault(Function(n) DirectCast(n.Tag, XmlNodeType) = XmlNodeType.Attribute AndAlso n.Text = If(strPrefix = "", "xmlns", "xmlns:" & strPrefix) AndAlso n.FirstNode IsNot Nothing)
+        nXmlCur = xmlDoc.CreateElement(nTree.Text, If(nTreeNs IsNot Nothing, nTreeNs.FirstNode.Text, nXmlParent.GetNamespaceOfPrefix(strPrefix)))
         Dim nTreeData As TreeNode = Nothing
         If ElementHasTextNode(nTree, nTreeData) Then
           If Not String.IsNullOrEmpty(nTreeData.Text) Then
