@@ -55,18 +55,18 @@ Public Class frmXmlTreeViewEditor
   Public Event PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs) Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
 
   ''' <summary>
-  ''' Order matters: the path is stored and announced, then the file is loaded, and only then does
-  ''' the out path default to it. A load failure throws after the path is already stored. The tree
-  ''' is not refreshed here.
+  ''' Order matters: the file is loaded, then the path is stored and announced, and only then does
+  ''' the out path default to it. A load failure throws with the path and document unchanged. The
+  ''' tree is not refreshed here.
   ''' </summary>
   Public Property XmlFileFullPathIn() As String
     Get
       Return _XmlFileFullPathIn
     End Get
     Set(value As String)
+      LoadXmlFromXmlFile(value)
       _XmlFileFullPathIn = value
       RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("XmlFileFullPathIn"))
-      LoadXmlFromXmlFile(_XmlFileFullPathIn)
       If String.IsNullOrEmpty(_XmlFileFullPathOut) Then
         XmlFileFullPathOut = _XmlFileFullPathIn
       End If
@@ -102,11 +102,12 @@ Public Class frmXmlTreeViewEditor
       Return _XmlStrIn
     End Get
     Set(value As String)
+      ' The text is parsed first, so invalid XML throws an XmlException with the previous
+      ' document still in place.
+      Dim xmlDocIn As New XmlDocument
+      xmlDocIn.LoadXml(value)
       _XmlStrIn = value
-      ' The new document is assigned before parsing. Invalid XML therefore throws an XmlException
-      ' with _XmlDocIn no longer holding the previous document.
-      _XmlDocIn = New XmlDocument
-      _XmlDocIn.LoadXml(_XmlStrIn)
+      _XmlDocIn = xmlDocIn
     End Set
   End Property
   ''' <summary>
@@ -165,9 +166,11 @@ Public Class frmXmlTreeViewEditor
     MyBase.Close()
   End Sub
   Private Sub LoadXmlFromXmlFile(strXmlFileFullPath As String)
+    ' A file that is not valid XML throws before the path or the document is replaced.
+    Dim xmlDocIn As New XmlDocument
+    xmlDocIn.Load(strXmlFileFullPath)
     _XmlFileFullPathIn = strXmlFileFullPath
-    _XmlDocIn = New XmlDocument
-    _XmlDocIn.Load(strXmlFileFullPath)
+    _XmlDocIn = xmlDocIn
   End Sub
 #End Region
 #Region "basic print (show) in treeview"
@@ -515,11 +518,15 @@ MarkNodeChanged:
         Dim MyFileDialogs As New clsFileDialogs
         MyFileDialogs.OpenFileFromDialog("", "XML-Datei auswählen...", "", "All files (*.*)|*.*", False, "")
         If Not String.IsNullOrEmpty(MyFileDialogs.DialogReturn) Then
-          ' Clearing the out path first lets the XmlFileFullPathIn setter adopt the newly opened
-          ' file as the save target.
-          XmlFileFullPathOut = ""
-          XmlFileFullPathIn = MyFileDialogs.DialogReturn
-          blnLoaded = True
+          ' A file that is not valid XML is reported and changes nothing; a loaded one becomes the
+          ' save target too.
+          Try
+            XmlFileFullPathIn = MyFileDialogs.DialogReturn
+            XmlFileFullPathOut = XmlFileFullPathIn
+            blnLoaded = True
+          Catch ex As Exception
+            clsErrHandler.DisplayError(ex)
+          End Try
         End If
       Case 2
         Dim frmIb As New frmInputBox
@@ -528,9 +535,13 @@ MarkNodeChanged:
         If res = Windows.Forms.DialogResult.OK Then
           If Not String.IsNullOrEmpty(frmIb.txtInput.Text) Then
             ' Loading from text leaves both paths unchanged, so a save still targets the
-            ' previously set out path.
-            XmlStrIn = frmIb.txtInput.Text
-            blnLoaded = True
+            ' previously set out path. Invalid XML is reported and changes nothing.
+            Try
+              XmlStrIn = frmIb.txtInput.Text
+              blnLoaded = True
+            Catch ex As Exception
+              clsErrHandler.DisplayError(ex)
+            End Try
           End If
         End If
     End Select
