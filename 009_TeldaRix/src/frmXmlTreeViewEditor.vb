@@ -649,9 +649,9 @@ MarkNodeChanged:
     If intAuswahl = 0 Then Exit Function
     'get top parent element
     Dim nTreeSel As TreeNode = TV1.SelectedNode
-    ' A selected node is required. From it the search walks up to the nearest Element, the
-    ' selection itself included.
-    Dim _nodeType As XmlNodeType = DirectCast(nTreeSel.Tag, XmlNodeType)
+    ' From the selected node the search walks up to the nearest Element, the selection itself
+    ' included. With no selection the loop is skipped and the message below is shown.
+    Dim _nodeType As XmlNodeType = If(nTreeSel Is Nothing, XmlNodeType.Element, DirectCast(nTreeSel.Tag, XmlNodeType))
     Do Until _nodeType = XmlNodeType.Element
       nTreeSel = nTreeSel.Parent
       If nTreeSel Is Nothing Then
@@ -745,6 +745,7 @@ MarkNodeChanged:
   Private Function CloneElementNodeDlg() As TreeNode
     If Not _AllowEdits Then Return Nothing
     Dim nTreeSel As TreeNode = TV1.SelectedNode
+    If nTreeSel Is Nothing Then Return Nothing
     ' A selected Text node stands for its element.
     If DirectCast(nTreeSel.Tag, XmlNodeType) = XmlNodeType.Text Then
       nTreeSel = nTreeSel.Parent
@@ -778,6 +779,7 @@ MarkNodeChanged:
   Public Function MoveNodeUp() As Boolean
     If Not _AllowEdits Then Return False
     Dim nTreeSel As TreeNode = TV1.SelectedNode
+    If nTreeSel Is Nothing Then Return False
     Select Case DirectCast(nTreeSel.Tag, XmlNodeType)
       Case XmlNodeType.Text
         nTreeSel = nTreeSel.Parent
@@ -810,6 +812,7 @@ MarkNodeChanged:
   Public Function MoveNodeDown() As Boolean
     If Not _AllowEdits Then Return False
     Dim nTreeSel As TreeNode = TV1.SelectedNode
+    If nTreeSel Is Nothing Then Return False
     Select Case DirectCast(nTreeSel.Tag, XmlNodeType)
       Case XmlNodeType.Text
         nTreeSel = nTreeSel.Parent
@@ -836,6 +839,7 @@ MarkNodeChanged:
   Public Function MoveNodeParentLevelUp() As Boolean
     If Not _AllowEdits Then Return False
     Dim nTreeSel As TreeNode = TV1.SelectedNode
+    If nTreeSel Is Nothing Then Return False
     Select Case DirectCast(nTreeSel.Tag, XmlNodeType)
       Case XmlNodeType.Text
         nTreeSel = nTreeSel.Parent
@@ -862,6 +866,7 @@ MarkNodeChanged:
   Public Function CutNode() As Boolean
     If Not _AllowEdits Then Return False
     Dim nTreeSel As TreeNode = TV1.SelectedNode
+    If nTreeSel Is Nothing Then Return False
     Select Case DirectCast(nTreeSel.Tag, XmlNodeType)
       Case XmlNodeType.Text, XmlNodeType.XmlDeclaration
         MsgBox("declarations and text-nodes can not be cutted!")
@@ -877,6 +882,7 @@ MarkNodeChanged:
   Public Function CopyNode() As Boolean
     ' Copy does not change the tree, so it runs even when AllowEdits is False.
     Dim nTreeSel As TreeNode = TV1.SelectedNode
+    If nTreeSel Is Nothing Then Return False
     Select Case DirectCast(nTreeSel.Tag, XmlNodeType)
       Case XmlNodeType.Text, XmlNodeType.XmlDeclaration
         MsgBox("declarations and text-nodes can not be copied!")
@@ -893,6 +899,7 @@ MarkNodeChanged:
       Return False
     End If
     Dim nTreeSel As TreeNode = TV1.SelectedNode
+    If nTreeSel Is Nothing Then Return False
     Dim nodeType As XmlNodeType = DirectCast(nTreeSel.Tag, XmlNodeType)
     ' Only Element nodes accept a paste; the pasted node is appended as their last child.
     If nodeType <> XmlNodeType.Element Then '<-- node zwischen Elementen (auch texte in neue Elemente oder nicht einfügen!)
@@ -955,6 +962,7 @@ MarkNodeChanged:
   Private Sub TV1_DoubleClick(sender As Object, e As EventArgs) Handles TV1.DoubleClick
     Dim sndr As TreeView = CType(sender, TreeView)
     Dim nTreeNode As TreeNode = sndr.SelectedNode
+    If nTreeNode Is Nothing Then Exit Sub
     Dim nodeType As XmlNodeType = DirectCast(nTreeNode.Tag, XmlNodeType)
 
     Select Case nodeType
