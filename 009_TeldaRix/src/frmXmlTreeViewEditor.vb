@@ -788,6 +788,12 @@ MarkNodeChanged:
     End Select
     ' Declared As Object, so Nodes is resolved by late binding at run time.
     Dim nParent As Object = nTreeSel.Parent
+    ' Top-level nodes keep their place: only the declaration and the root element before any
+    ' other are written, in that order.
+    If nParent Is Nothing Then
+      MsgBox("top-level nodes can not be moved!")
+      Return False
+    End If
     Dim minPosIdx As Integer = nTreeSel.Index
     If minPosIdx > 0 Then
       nParent.Nodes.Remove(nTreeSel)
@@ -820,6 +826,10 @@ MarkNodeChanged:
         Return False
     End Select
     Dim nParent As Object = nTreeSel.Parent
+    If nParent Is Nothing Then
+      MsgBox("top-level nodes can not be moved!")
+      Return False
+    End If
     Dim minPosIdx As Integer = nTreeSel.Index
     ' Example: with four siblings (0 to 3), a node at index 1 is removed, leaving three, and
     ' reinserted at 2, just after its former lower sibling. The last node, at index 3, is refused.
