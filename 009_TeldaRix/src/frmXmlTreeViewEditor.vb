@@ -770,9 +770,10 @@ MarkNodeChanged:
     If Not _AllowEdits Then Return Nothing
     Dim nTreeSel As TreeNode = TV1.SelectedNode
     If nTreeSel IsNot Nothing Then
-      ' TreeNodeCollection.Remove detaches the node from its own parent, so calling it on
-      ' TV1.Nodes also removes nested nodes.
-      TV1.Nodes.Remove(nTreeSel)
+      ' The node detaches itself from its own parent; TV1.Nodes.Remove finds only top-level
+      ' nodes under Mono.
+      nTreeSel.Remove()
+      _Dirty = True
     End If
     Return nTreeSel
   End Function
@@ -868,7 +869,7 @@ MarkNodeChanged:
       MsgBox("this node is on highest level position yet!")
       Return False
     End If
-    TV1.Nodes.Remove(nTreeSel)
+    nTreeSel.Remove()
     nLevelUp.Nodes.Add(nTreeSel)
     TV1.SelectedNode = nTreeSel
     Return True
@@ -884,7 +885,7 @@ MarkNodeChanged:
     End Select
     ' The cut node exists only in _CuttedCopiedNode until pasted. A later cut or copy replaces it,
     ' and the node is lost.
-    TV1.Nodes.Remove(nTreeSel)
+    nTreeSel.Remove()
     _CuttedCopiedNode = nTreeSel
     _LastCopyCutAction = CopyCutAction.Cut
     Return True
