@@ -475,8 +475,8 @@ Public Class frmXmlTreeViewEditor
     End If
 MarkNodeChanged:
     If blnDidSomething Then
-      ' _Dirty is set only here and cleared by SaveTreeViewAsXml, so the close prompt tracks value
-      ' and name edits.
+      ' _Dirty is set here and by every change of the tree's structure, and cleared by
+      ' SaveTreeViewAsXml, so the close prompt tracks all edits.
       _Dirty = True
       _CurTreeNodeInEdit.BackColor = _BackColorNodeChanged
       _ChangedNodesList.Add(_CurTreeNodeInEdit)
@@ -723,6 +723,7 @@ MarkNodeChanged:
     End If
     nTreeNewNoDetail.Expand()
     TV1.SelectedNode = nTreeNewDetail
+    _Dirty = True
     Return nTreeNewDetail
   End Function
   Public Sub ExpandAllNodes()
@@ -758,6 +759,7 @@ MarkNodeChanged:
       nClone = CType(nTreeSel.Clone, TreeNode)
       nTreeParent.Nodes.Insert(nTreeSel.Index + 1, nClone)
       TV1.SelectedNode = nClone
+      _Dirty = True
     Else
       MsgBox("The root-Node can not be cloned!")
     End If
@@ -802,6 +804,7 @@ MarkNodeChanged:
       ' sibling. Reselecting keeps it selected after the removal.
       nParent.Nodes.Insert(minPosIdx - 1, nTreeSel)
       TV1.SelectedNode = nTreeSel
+      _Dirty = True
       Return True
     Else
       MsgBox("this node is on top position yet!")
@@ -838,6 +841,7 @@ MarkNodeChanged:
       nParent.Nodes.Remove(nTreeSel)
       nParent.Nodes.Insert(minPosIdx + 1, nTreeSel)
       TV1.SelectedNode = nTreeSel
+      _Dirty = True
       Return True
     Else
       MsgBox("this node is on bottom position yet!")
@@ -872,6 +876,7 @@ MarkNodeChanged:
     nTreeSel.Remove()
     nLevelUp.Nodes.Add(nTreeSel)
     TV1.SelectedNode = nTreeSel
+    _Dirty = True
     Return True
   End Function
   Public Function CutNode() As Boolean
@@ -888,6 +893,7 @@ MarkNodeChanged:
     nTreeSel.Remove()
     _CuttedCopiedNode = nTreeSel
     _LastCopyCutAction = CopyCutAction.Cut
+    _Dirty = True
     Return True
   End Function
   Public Function CopyNode() As Boolean
@@ -930,6 +936,7 @@ MarkNodeChanged:
     End Select
     Dim nTreePasted As TreeNode = nTreeSel.Nodes(nPasted)
     TV1.SelectedNode = nTreePasted
+    _Dirty = True
     Return True
   End Function
 #End Region

@@ -129,6 +129,47 @@ Public Class ScreenTests
         Assert.Equal("<Kunden><Kunde Nr=""2"">Stern</Kunde><Ort>Kiel</Ort></Kunden>", xml.DocumentElement.OuterXml)
     End Sub
 
+    ' XML editor: an empty tree, a top-level node, a structural edit, a default namespace and a file
+    ' that is not XML.
+    <Fact>
+    Public Sub XmlEditorTracksStructuralEditsAndKeepsNamespaces()
+        Dim f As New Global.TeldaRix.frmXmlTreeViewEditor
+        f.Show()
+        ' With no document, "add element" finds no parent element and says so.
+        Answer(Of Global.TeldaRix.frmGetValueFromDialog)(Sub(d)
+                                                             Answer(Of Form)(Sub(m) m.Close(), "MessageBoxForm")
+                                                             d.dgvValueList.CurrentCell = d.dgvValueList.Rows(0).Cells(1)
+                                                             d.btnOK.PerformClick()
+                                                         End Sub)
+        f.tsbAddNewElement.PerformClick()
+        Assert.Equal(0, f.TV1.Nodes.Count)
+
+        f.XmlStrIn = "<?xml version=""1.0"" encoding=""utf-8""?><Liste xmlns=""urn:kunden""><Kunde>Stern</Kunde><Ort>Hamburg</Ort></Liste>"
+        Assert.True(f.ShowXmlInTreeView())
+        Dim nRoot As TreeNode = f.TV1.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Liste")
+        Using box As New MsgBoxCatcher
+            Assert.False(f.MoveNodeUp())
+            Assert.False(f.MoveNodeDown())
+        End Using
+        f.TV1.SelectedNode = nRoot.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Ort")
+        f.tsbRemoveNode.PerformClick()
+        Assert.True(f.Dirty)
+        f.XmlFileFullPathOut = ExampleDb.NewTempPath(".xml")
+        Assert.True(f.SaveTreeViewAsXml())
+        Assert.Equal("urn:kunden", f.XmlDocOut.DocumentElement.FirstChild.NamespaceURI)
+        Dim xml As New Xml.XmlDocument
+        xml.Load(f.XmlFileFullPathOut)
+        Assert.Equal("<Liste xmlns=""urn:kunden""><Kunde>Stern</Kunde></Liste>", xml.DocumentElement.OuterXml)
+
+        Dim strBad As String = ExampleDb.NewTempPath(".xml")
+        File.WriteAllText(strBad, "<Liste>")
+        Dim docBefore As Xml.XmlDocument = f.XmlDocIn
+        Assert.ThrowsAny(Of Xml.XmlException)(Sub() f.XmlFileFullPathIn = strBad)
+        Assert.Same(docBefore, f.XmlDocIn)
+        Assert.NotEqual(strBad, f.XmlFileFullPathIn)
+        f.Close()
+    End Sub
+
     ' 7-Zip form with Debian's 7za.
     <Fact>
     Public Sub SevenZipFormZipsAndUnzips()
