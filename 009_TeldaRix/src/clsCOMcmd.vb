@@ -18,6 +18,7 @@ Public Class clsCOMcmd
             _Cnn = value
             If _Cnn IsNot Nothing Then
                 _Cmd = _Cnn.CreateCommand
+                _Cmd.CommandTimeout = _CmdTimeOut
             Else
                 _Cmd = Nothing
             End If
@@ -317,8 +318,11 @@ Public Class clsCOMcmd
         Dim Opened As CnnOpenRetEnum = clsDataSQLTools.OpenCnn(_Cnn)
         Dim intRowCount As Integer = _Cmd.ExecuteNonQuery
         If blnReturnROWCOUNT AndAlso intRowCount.Equals(-1) Then
+            ' The caller's command text is put back, so the command can be run again.
+            Dim strCmdText As String = Cmd.CommandText
             Cmd.CommandText = "SELECT @@ROWCOUNT"
             intRowCount = Cmd.ExecuteScalar
+            Cmd.CommandText = strCmdText
         End If
         clsDataSQLTools.CloseCnnIfOpenedBefore(_Cnn, Opened, False)
         Return intRowCount

@@ -55,6 +55,13 @@ Public Class SqlServerStandInPathsTests
         Finally
             cnn.Close()
         End Try
+        ' clsCOMcmd asks the same way, with its own timeout, and keeps the command for a second run
+        Dim cmd As New Global.TeldaRix.clsCOMcmd
+        cmd.Cnn = cnn
+        Assert.Equal(600, cmd.Cmd.CommandTimeout)
+        cmd.CommandText = "SET NOCOUNT ON; UPDATE Artikel SET Preis = 2 WHERE Name <> 'B'"
+        Assert.Equal(2, cmd.ExecuteNonQuery(True))
+        Assert.Equal(2, cmd.ExecuteNonQuery(True))
     End Sub
 
     <Fact>
