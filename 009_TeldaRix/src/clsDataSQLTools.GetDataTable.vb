@@ -61,11 +61,11 @@ Partial Public Class clsDataSQLTools
                     If strBuild.EndsWith(" ASC", StringComparison.OrdinalIgnoreCase) Then
                         'jetzt nur den Fld-Name als strFldName übergeben
                         strBuild = ""
-                        ' The tokens before the direction word are joined with no separator, and
-                        ' the keyword is written in upper case. Example: "[Name] desc" becomes
-                        ' "[Name] DESC".
+                        ' The tokens before the direction word are joined by a blank, and the
+                        ' keyword is written in upper case. Example: "[Kunden Name] desc" becomes
+                        ' "[Kunden Name] DESC".
                         For k = 0 To lngCnt - 2
-                            strBuild = strBuild & asOrderBy(k)
+                            strBuild = strBuild & " " & asOrderBy(k)
                         Next
                         strBuild = strBuild.Trim & " ASC"
                     Else
@@ -73,7 +73,7 @@ Partial Public Class clsDataSQLTools
                             'jetzt nur den Fld-Name als strFldName übergeben
                             strBuild = ""
                             For k = 0 To lngCnt - 2
-                                strBuild = strBuild & asOrderBy(k)
+                                strBuild = strBuild & " " & asOrderBy(k)
                             Next
                             strBuild = strBuild.Trim & " DESC"
                         Else

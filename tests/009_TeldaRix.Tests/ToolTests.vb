@@ -25,6 +25,7 @@ Public Class ToolTests
         Assert.Equal("3,14", Global.TeldaRix.clsFormat.FormatNumberXDigits(3.14159, ",", 2))
         ' A field given in both directions keeps its first one, also when it stands first.
         Assert.Equal("ORDER BY Name ASC, Ort DESC", SQLTools.CreateSQLOrderByTrimmed("ORDER BY Name, Ort desc, Name DESC"))
+        Assert.Equal("[Kunden Name] DESC, [Ort] ASC", SQLTools.CreateSQLOrderByTrimmed("[Kunden Name] desc, [Ort] asc"))
     End Sub
 
     ' Checks and codes.
